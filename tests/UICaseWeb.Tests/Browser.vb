@@ -9,7 +9,7 @@ Imports Npgsql
 ''' inputs, checked boxes, selected options) and posts it back with a button or an __EVENTTARGET.
 ''' </summary>
 Public Class Browser
-    Public Const Site As String = "http://127.0.0.1:8080"
+    Public Shared ReadOnly Site As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("UICASE_WEB_PORT"), "8080")
     Private ReadOnly client As New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer})
     Public Property Url As String
     Public Property Html As String
@@ -100,7 +100,7 @@ Public Class Browser
 
     ''' <summary>Rows of a query against the site's PostgreSQL database (names fold to lower case there).</summary>
     Public Shared Function Rows(sql As String, ParamArray values() As Object) As List(Of Dictionary(Of String, Object))
-        Using cn As New NpgsqlConnection("Host=127.0.0.1;Port=5432;Username=uicase;Password=uicase;Database=uicase")
+        Using cn As New NpgsqlConnection("Host=127.0.0.1;Port=5432;Username=uicase;Password=uicase;Database=" & If(Environment.GetEnvironmentVariable("UICASE_DB"), "uicase"))
             cn.Open()
             Using cmd As New NpgsqlCommand(sql, cn)
                 For i = 0 To values.Length - 1
