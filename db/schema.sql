@@ -38,3 +38,81 @@ CREATE TABLE bgtBudget (bgtYear int NOT NULL, bgtDepCode varchar(10) NOT NULL, p
   codCodeVer int NOT NULL, oulOutlayCode varchar(10) NOT NULL, bgtMonth int NOT NULL, bgtMoney money NOT NULL,
   PRIMARY KEY (bgtYear, bgtDepCode, plnCode, codCodeVer, oulOutlayCode, bgtMonth))
 GO
+-- Case kinds' code tables: base items (基本項目, value "kind:code"), visa kinds (簽證種類), procurement methods (採購方式).
+CREATE TABLE codBaseItems (baiKindCode varchar(10) NOT NULL, baiCode varchar(10) NOT NULL, baiName nvarchar(50) NOT NULL, PRIMARY KEY (baiKindCode, baiCode))
+GO
+CREATE TABLE codVisaKind (vskCode varchar(10) NOT NULL PRIMARY KEY, vskName nvarchar(50) NOT NULL)
+GO
+CREATE TABLE codProdMethod (pcmCode varchar(10) NOT NULL PRIMARY KEY, pcmName nvarchar(50) NOT NULL)
+GO
+-- Cases (簽案): acmNo is the case's serial within the ROC year, acmWordNum its 動支編號. Flags are "1"/"0".
+-- acmMonth is the accounting month of the mark date; acmBgtUnitNo is set only when the budget unit differs from acmWorkUnitNo.
+CREATE TABLE actMain (acmYear int NOT NULL, acmNo int NOT NULL, acmKidNum varchar(10) NULL, acmMonth int NULL, acmAccountDate datetime NULL,
+  acmWordNum varchar(20) NULL, acmWordNumSubNo int NULL, acmSourWordNum varchar(20) NULL, acmTopWordNum varchar(20) NULL, acmMarkDate datetime NULL,
+  acmTeaCode varchar(10) NULL, acmLoginUnitNo varchar(10) NULL, acmLoginUserNo varchar(10) NULL, acmWorkUnitNo varchar(10) NULL,
+  acmBgtUnitNo varchar(10) NULL, acmWorkUserNo nvarchar(20) NULL, acmEmpNo varchar(10) NULL, acmBgtKind varchar(2) NULL,
+  acmMoney money NULL, acmMemo nvarchar(200) NULL, acmSubMemo nvarchar(200) NULL, acmPayName nvarchar(50) NULL,
+  acmProdLevelKind varchar(1) NULL, acmProdVisaKind varchar(1) NULL, acmProdKind varchar(1) NULL,
+  acmPassFlag varchar(1) NULL, acmPassDate datetime NULL, acmPassUser nvarchar(30) NULL, acmPassMemo nvarchar(200) NULL,
+  acmUnitPassFlag varchar(1) NULL, acmUnitPassDate datetime NULL, acmUnitPassUser nvarchar(30) NULL,
+  acmEtcPayment varchar(1) NULL, acmAutoPrePayFlag varchar(1) NULL, acmAutoBidFlag varchar(1) NULL, acmSelfProdFlag varchar(1) NULL,
+  acmBaseItemsKindCode varchar(10) NULL, acmProdDepCode varchar(10) NULL, acmVisaKindCode varchar(10) NULL, acmProdMethodCode varchar(10) NULL,
+  acpPayHour int NULL, acpReturnDate varchar(20) NULL, acpPrePayDate varchar(20) NULL,
+  acmRequireDepCode varchar(10) NULL, acmRequireUserName nvarchar(30) NULL, acmRequireDate datetime NULL, acmCateGrpFlag varchar(1) NULL,
+  acmCreateDate datetime NULL, acmCreateUser nvarchar(30) NULL, acmModifyDate datetime NULL, acmModifyUser nvarchar(30) NULL,
+  PRIMARY KEY (acmYear, acmNo))
+GO
+-- Budget-visa lines (簽證) of a case: budget unit, plan, outlay (code version + code), memo, money; acmNoPrv the prior (補) case.
+CREATE TABLE actVisa (acmYear int NOT NULL, acmNo int NOT NULL, acvNo int NOT NULL, acvBgtDepCode varchar(10) NULL, acvPlanCode varchar(20) NULL,
+  codCodeVer int NULL, oulOutlayCode varchar(10) NULL, acvMemo nvarchar(200) NULL, acvMoney money NULL, acmNoPrv int NULL,
+  PRIMARY KEY (acmYear, acmNo, acvNo))
+GO
+-- Ready flag of a case once the accounting office has approved it.
+CREATE TABLE actMainStage (acmYear int NOT NULL, acmNo int NOT NULL, amsReadyFlag varchar(1) NULL, amsReadyDate datetime NULL,
+  PRIMARY KEY (acmYear, acmNo))
+GO
+-- Procurement and quotation data of a case (acmNo1 = 0) or of its re-signs; acmProdAss* is the secretary's confirmation.
+CREATE TABLE actMainProd (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL, acmProdBgtMoney money NULL,
+  acmQuotDate datetime NULL, acmQuotMoney money NULL, acmProdFac1 nvarchar(50) NULL, acmProdFac2 nvarchar(50) NULL,
+  acmProdFac3 nvarchar(50) NULL, acmProdFac nvarchar(50) NULL, acmProdAssFlag varchar(1) NULL, acmProdAssDate datetime NULL,
+  acmProdAssUser nvarchar(30) NULL, acmProdAssMemo nvarchar(200) NULL, PRIMARY KEY (acmYear, acmNo, acmNo1))
+GO
+-- Product lines (請購品項) of a case.
+CREATE TABLE actMainProdDtl (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL, apdNo int NOT NULL, apdName nvarchar(100) NULL,
+  apdQty numeric(12,2) NULL, apdPrice money NULL, apdMoney money NULL, PRIMARY KEY (acmYear, acmNo, acmNo1, apdNo))
+GO
+-- Bid awards (決標) under a case (acmNo1 = 0) or a re-sign, numbered acmNo2; acmAutoBidFlag marks the one the case wrote itself.
+CREATE TABLE actMain2 (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL, acmNo2 int NOT NULL, acmWordNum varchar(20) NULL,
+  acmMarkDate datetime NULL, acmMoney money NULL, acmMemo nvarchar(200) NULL, acmWorkUnitNo varchar(10) NULL, acmBgtUnitNo varchar(10) NULL,
+  acmAutoBidFlag varchar(1) NULL, acmPassFlag varchar(1) NULL, acmPassDate datetime NULL, acmPassUser nvarchar(30) NULL,
+  acmPassMemo nvarchar(200) NULL, acmUnitPassFlag varchar(1) NULL, acmUnitPassDate datetime NULL, acmUnitPassUser nvarchar(30) NULL,
+  acmReadyFlag varchar(1) NULL, PRIMARY KEY (acmYear, acmNo, acmNo1, acmNo2))
+GO
+CREATE TABLE actVisa2 (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL, acmNo2 int NOT NULL, acvNo int NOT NULL,
+  acvBgtDepCode varchar(10) NULL, acvPlanCode varchar(20) NULL, codCodeVer int NULL, oulOutlayCode varchar(10) NULL,
+  acvMemo nvarchar(200) NULL, acvMoney money NULL, acmNoPrv int NULL, PRIMARY KEY (acmYear, acmNo, acmNo1, acmNo2, acvNo))
+GO
+-- Payments (報支) under a case, numbered by pay year and pay no; acpAutoFlag marks the temporary payment the case wrote itself.
+CREATE TABLE actPay (acmYear int NOT NULL, acmNo int NOT NULL, acpPayYear int NOT NULL, acpPayNo int NOT NULL, acmNo1 int NULL,
+  acpMoney money NULL, acpMemo nvarchar(200) NULL, acpAutoFlag varchar(1) NULL,
+  acpUnitPassFlag varchar(1) NULL, acpUnitPassDate datetime NULL, acpUnitPassUser nvarchar(30) NULL,
+  acpPassFlag varchar(1) NULL, acpPassDate datetime NULL, acpPassUser nvarchar(30) NULL, acpPassMemo nvarchar(200) NULL,
+  acpReadyFlag varchar(1) NULL, PRIMARY KEY (acmYear, acmNo, acpPayYear, acpPayNo))
+GO
+CREATE TABLE actPayVisa (acmYear int NOT NULL, acmNo int NOT NULL, acpPayYear int NOT NULL, acpPayNo int NOT NULL, acvNo int NOT NULL,
+  acvBgtDepCode varchar(10) NULL, acvPlanCode varchar(20) NULL, codCodeVer int NULL, oulOutlayCode varchar(10) NULL,
+  acvMemo nvarchar(200) NULL, acvMoney money NULL, acmNoPrv int NULL, PRIMARY KEY (acmYear, acmNo, acpPayYear, acpPayNo, acvNo))
+GO
+-- Transfer records another subsystem hands over (acmTrlNo); acmNo links the case made from one.
+CREATE TABLE actMainTrl (acmYear int NOT NULL, acmTrlNo int NOT NULL, acmTrlMemo nvarchar(200) NULL, acmTrlMoney money NULL, acmNo int NULL,
+  PRIMARY KEY (acmYear, acmTrlNo))
+GO
+-- Attachment kinds (附件組) by menu name, their items, and the items ticked for a case's payment.
+CREATE TABLE attKind (atkCode varchar(10) NOT NULL PRIMARY KEY, atkName nvarchar(50) NOT NULL, atkMenuName nvarchar(50) NULL)
+GO
+CREATE TABLE attItem (atkCode varchar(10) NOT NULL, atiNo int NOT NULL, atiName nvarchar(50) NOT NULL, PRIMARY KEY (atkCode, atiNo))
+GO
+CREATE TABLE actPayGrpItem (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL, acpPayYear int NOT NULL, acpPayNo int NOT NULL,
+  acpPayNo1 int NOT NULL, atkCode varchar(10) NOT NULL, atiNo int NOT NULL,
+  PRIMARY KEY (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, atkCode, atiNo))
+GO

@@ -48,3 +48,24 @@ INSERT INTO bgtBudget (bgtYear, bgtDepCode, plnCode, codCodeVer, oulOutlayCode, 
           ('04', 'P01', '2003', 10000)) L(d, p, o, v),
   (VALUES (1), (2), (3), (4), (5), (6), (7), (8), (9), (10), (11), (12)) M(m)
 GO
+-- The case page's code tables, its menu entries (clerk, mod=5 unit supervisor, mod=3 secretary, mod=2 accounting),
+-- its attachment kind (found by the menu alias) and two transfer records another subsystem has handed over.
+INSERT INTO codBaseItems (baiKindCode, baiCode, baiName) VALUES ('01', '01', N'總務科'), ('01', '02', N'資訊科'), ('01', '03', N'工程科')
+GO
+INSERT INTO codVisaKind (vskCode, vskName) VALUES ('1', N'一般簽證'), ('2', N'預付簽證')
+GO
+INSERT INTO codProdMethod (pcmCode, pcmName) VALUES ('1', N'公開招標'), ('2', N'限制性招標'), ('3', N'小額採購')
+GO
+INSERT INTO sysMenu (PK_MnuNo, mnuName, mnuAlias, mnuUrl, mnuMode) VALUES
+ (1, N'簽案申請', N'簽案', 'FrmCaseApply.aspx', 'mod=1&AcmKidNum=Case&HisListFlag=0&AllowAdd=1&LoadSortDepFlag=0&NextYearFlag=0&CateGrpFlag=0&EnableWorkUserName=0&EnableMarkDate=1'),
+ (2, N'簽案單位主管審核', N'簽案', 'FrmCaseApply.aspx', 'mod=5&AcmKidNum=Case&AllowAdd=1&LoadSortDepFlag=1&EnableMarkDate=1'),
+ (3, N'簽案秘書室確認', N'簽案', 'FrmCaseApply.aspx', 'mod=3&AcmKidNum=Case&AllowAdd=0&ShowNotUnitPass=0'),
+ (4, N'簽案會計室審核', N'簽案', 'FrmCaseApply.aspx', 'mod=2&AcmKidNum=Case&AllowAdd=1&ShowNotUnitPass=0&CateGrpFlag=0&AutoPassByModify=0&AtkCodeForTmpPay=A1')
+GO
+INSERT INTO attKind (atkCode, atkName, atkMenuName) VALUES ('A1', N'支出憑證', N'簽案')
+GO
+INSERT INTO attItem (atkCode, atiNo, atiName) VALUES ('A1', 1, N'發票'), ('A1', 2, N'收據'), ('A1', 3, N'估價單')
+GO
+INSERT INTO actMainTrl (acmYear, acmTrlNo, acmTrlMemo, acmTrlMoney, acmNo)
+ SELECT YEAR(GETDATE()) - 1911, T.n, T.m, T.v, NULL FROM (VALUES (1, N'出差旅費轉入', 3600), (2, N'加班費轉入', 5200)) T(n, m, v)
+GO

@@ -1,6 +1,5 @@
 Imports System.Web
 Imports System.Web.UI.WebControls
-Imports System.IO.File
 Imports System.Web.UI
 Imports ComponentArt.Web.UI
 Imports DB.ActComFun.DAT

@@ -234,7 +234,7 @@ Partial Class FrmCaseApply
         ' intDefYear and intDefMonth.
         strStopDate = BaseBiz.GetBasicDataStopDate(intDefYear, intDefMonth)
 
-        objDDLList = CType(FindControl("DDLAcmProdDepCode1"), DropDownList)
+        objDDLList = CType(FindControl("DDLAcmProdDepCode"), DropDownList)
         If Not objDDLList Is Nothing Then
             DTTemp = DB.BasicData.DAT.codBaseItems.GetBaseItemsDT("01")
             ToolsFun.WebDDListFun.SetItems(objDDLList, DTTemp, , , , )

@@ -176,9 +176,8 @@ Partial Class FrmCaseApply
             Dim ddl As DropDownList
             ddl = FindControl("DDLStaffName")
             If ddl IsNot Nothing Then
-                ddl.Items.Clear()
+                txt.Text = GetWorkUserTel(ddl.SelectedValue)
             End If
-            txt.Text = GetWorkUserTel(ddl.SelectedValue)
         End If
 
         If objCtrl1 IsNot Nothing Then

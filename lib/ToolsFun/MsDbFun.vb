@@ -7,17 +7,18 @@ Namespace ToolsFun
     ''' Database helpers of the web application. The connection string is the "MSDB" entry of
     ''' web.config. Query, Exec and Scalar bind their values as @p0, @p1, ... in order; with a
     ''' transaction they run on its connection, otherwise on a connection of their own.
+    ''' GetDbTable, GetDbVal and GetDbExec run a caller's finished statement as it is.
     ''' </summary>
-    Public Class MsDbFun
+    Public Module MsDbFun
 
-        Public Shared Function NewConn(Optional ByVal strConnName As String = Nothing, Optional ByVal strConnString As String = Nothing) As SqlConnection
+        Public Function NewConn(Optional ByVal strConnName As String = Nothing, Optional ByVal strConnString As String = Nothing) As SqlConnection
             If String.IsNullOrEmpty(strConnString) Then
                 strConnString = ConfigurationManager.ConnectionStrings(If(String.IsNullOrEmpty(strConnName), "MSDB", strConnName)).ConnectionString
             End If
             Return New SqlConnection(strConnString)
         End Function
 
-        Private Shared Function NewCmd(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal values() As Object) As SqlCommand
+        Private Function NewCmd(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal values() As Object) As SqlCommand
             Dim cmd As New SqlCommand(strSql)
             If tr Is Nothing Then
                 cmd.Connection = NewConn()
@@ -34,12 +35,12 @@ Namespace ToolsFun
             Return cmd
         End Function
 
-        Private Shared Sub EndCmd(ByVal cmd As SqlCommand, ByVal tr As SqlTransaction)
+        Private Sub EndCmd(ByVal cmd As SqlCommand, ByVal tr As SqlTransaction)
             If tr Is Nothing Then cmd.Connection.Dispose()
             cmd.Dispose()
         End Sub
 
-        Public Shared Function Query(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal ParamArray values() As Object) As DataTable
+        Public Function Query(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal ParamArray values() As Object) As DataTable
             Dim cmd As SqlCommand = NewCmd(tr, strSql, values)
             Try
                 Dim dt As New DataTable
@@ -52,7 +53,7 @@ Namespace ToolsFun
             End Try
         End Function
 
-        Public Shared Function Exec(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal ParamArray values() As Object) As Integer
+        Public Function Exec(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal ParamArray values() As Object) As Integer
             Dim cmd As SqlCommand = NewCmd(tr, strSql, values)
             Try
                 Return cmd.ExecuteNonQuery()
@@ -61,7 +62,7 @@ Namespace ToolsFun
             End Try
         End Function
 
-        Public Shared Function Scalar(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal ParamArray values() As Object) As Object
+        Public Function Scalar(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal ParamArray values() As Object) As Object
             Dim cmd As SqlCommand = NewCmd(tr, strSql, values)
             Try
                 Return cmd.ExecuteScalar()
@@ -69,5 +70,37 @@ Namespace ToolsFun
                 EndCmd(cmd, tr)
             End Try
         End Function
-    End Class
+
+        ''' <summary>Rows of a finished statement, on a connection of its own (the other arguments are not used).</summary>
+        Public Function GetDbTable(ByVal strSql As String, Optional ByVal objP2 As Object = Nothing, Optional ByVal objP3 As Object = Nothing, _
+                                   Optional ByVal objP4 As Object = Nothing, Optional ByVal intP5 As Integer = -1) As DataTable
+            Return Query(Nothing, strSql)
+        End Function
+
+        ''' <summary>The first value of a finished statement; Nothing when there is no row or the value is NULL.</summary>
+        Public Function GetDbVal(ByVal strSql As String, Optional ByVal objP2 As Object = Nothing, Optional ByVal objP3 As Object = Nothing, _
+                                 Optional ByVal objP4 As Object = Nothing, Optional ByVal intP5 As Integer = -1) As Object
+            Dim objVal As Object = Scalar(Nothing, strSql)
+            Return If(IsDBNull(objVal), Nothing, objVal)
+        End Function
+
+        ''' <summary>Runs a finished statement on a connection of its own.</summary>
+        Public Function GetDbExec(ByVal strSql As String, Optional ByVal objP2 As Object = Nothing, Optional ByVal objP3 As Object = Nothing, _
+                                  Optional ByVal intP4 As Integer = -1) As Integer
+            Return Exec(Nothing, strSql)
+        End Function
+
+        ''' <summary>Runs a command as the caller prepared it: its text, parameters, connection and transaction.</summary>
+        Public Function GetDbExec(ByVal cmd As SqlCommand, Optional ByVal objP2 As Object = Nothing, Optional ByVal objP3 As Object = Nothing, _
+                                  Optional ByVal intP4 As Integer = -1) As Integer
+            Return cmd.ExecuteNonQuery()
+        End Function
+
+        ''' <summary>The next number of strNoField within the year: its largest value in the year plus intStep (intStep when none).</summary>
+        Public Function GetDbTableYearInc(ByVal strTable As String, ByVal strYearField As String, ByVal intYear As Integer, ByVal strNoField As String, _
+                                          Optional ByVal intStep As Integer = 1, Optional ByVal bolP6 As Boolean = False, _
+                                          Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing) As Integer
+            Return CInt(Scalar(tr, "SELECT ISNULL(MAX(" & strNoField & "),0)+@p1 FROM " & strTable & " WHERE " & strYearField & "=@p0", intYear, intStep))
+        End Function
+    End Module
 End Namespace

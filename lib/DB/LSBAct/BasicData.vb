@@ -1,8 +1,19 @@
 Imports System.Data
+Imports System.Web.UI
 Imports ToolsFun
 
 Namespace DB.LSBAct.DAT
     Public Class BasicData
+
+        ''' <summary>
+        ''' Ends the request with a message when the session has no signed-in user (it expired or the
+        ''' page was opened without signing in).
+        ''' </summary>
+        Public Shared Sub CheckSession(ByVal objPage As Page, ByVal objUserName As Object, Optional ByVal objSysCode As Object = Nothing)
+            If objUserName & "" <> "" Then Return
+            WebMsgFun.Show("連線已逾時或尚未登入，請重新登入。")
+            objPage.Response.End()
+        End Sub
 
         ''' <summary>Outlay codes of the code version in use in the year: Code "version:code", Name "code   name".</summary>
         Public Shared Function GetOutlayDT(Optional ByVal objP1 As Object = Nothing, Optional ByVal intYear As Integer = 0, Optional ByVal strDate As String = Nothing, _

@@ -1,0 +1,131 @@
+Imports System.Data
+Imports System.Data.SqlClient
+Imports System.Globalization
+Imports System.Web.UI.WebControls
+Imports DB.Base.BIZ
+Imports ToolsFun
+
+Namespace AppCtrls
+    ''' <summary>
+    ''' The case's procurement row (actMainProd, acmNo1 = 0): original budget, quotation, the firms
+    ''' (taken from the product lines through GetAcmProdFac) and the secretary's confirmation (asked
+    ''' from the page through GetCBStatus when saving, shown on the page through SetQuotFlag).
+    ''' </summary>
+    Public Class UCActMainProd
+        Inherits System.Web.UI.UserControl
+
+        Protected WithEvents TBBgtMoney As TextBox
+        Protected WithEvents TBQuotDate As TextBox
+        Protected WithEvents TBQuotMoney As TextBox
+        Protected WithEvents LBFac As Label
+
+        Public Event GetAcmProdFac()
+        Public Event GetCBStatus(ByRef strQuot As String, ByRef strUserName As String, ByRef strDateTime As String)
+        Public Event SetQuotFlag(ByRef strQuot As String, ByRef strUserName As String, ByRef strDateTime As String, ByRef strPassMemo As String, ByRef dblPassMoney As Double)
+
+        Public strAcmProdFac1 As String = ""
+        Public strAcmProdFac2 As String = ""
+        Public strAcmProdFac3 As String = ""
+        Public strAcmProdFac As String = ""
+        Public strCtrlModFlag As String
+        Private strWorkStatus As String = ""
+        Private intDefYear, intDefAcmNo As Integer
+
+        Public Sub New()
+            ID = "UCActMainProd"
+        End Sub
+
+        Public WriteOnly Property SetWorkStatus As String
+            Set(ByVal value As String)
+                strWorkStatus = value & ""
+            End Set
+        End Property
+        Public WriteOnly Property SetDefYear As Integer
+            Set(ByVal value As Integer)
+                intDefYear = value
+            End Set
+        End Property
+        Public WriteOnly Property SetDefAcmNo As Integer
+            Set(ByVal value As Integer)
+                intDefAcmNo = value
+            End Set
+        End Property
+
+        ''' <summary>The quotation date as typed (ROC).</summary>
+        Public ReadOnly Property GetAcmQuotDate As String
+            Get
+                Return TBQuotDate.Text.Trim()
+            End Get
+        End Property
+
+        Private Function IsEditing() As Boolean
+            Return strWorkStatus = "add" OrElse strWorkStatus = "edit"
+        End Function
+
+        Private Sub SetEnabled(ByVal bolEnabled As Boolean)
+            TBBgtMoney.Enabled = bolEnabled : TBQuotDate.Enabled = bolEnabled : TBQuotMoney.Enabled = bolEnabled
+        End Sub
+
+        Public Sub AddData()
+            TBBgtMoney.Text = "" : TBQuotDate.Text = "" : TBQuotMoney.Text = "" : LBFac.Text = ""
+            SetEnabled(True)
+        End Sub
+
+        Public Sub EditData()
+            SetEnabled(True)
+        End Sub
+
+        Public Sub CancelData()
+            SetEnabled(False)
+        End Sub
+
+        Public Sub BtnAddStatus()
+            SetEnabled(True)
+        End Sub
+
+        Private Sub UCActMainProd_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
+            SetEnabled(IsEditing())
+            If IsEditing() Then Return
+            Dim dt As DataTable = MsDbFun.Query(Nothing, "SELECT acmProdBgtMoney, CONVERT(varchar, acmQuotDate, 111) AS acmQuotDate, acmQuotMoney, acmProdFac1, acmProdFac2," & _
+                " acmProdFac3, acmProdFac, acmProdAssFlag, acmProdAssUser, acmProdAssDate, acmProdAssMemo FROM actMainProd WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=0", intDefYear, intDefAcmNo)
+            Dim dr As DataRow = If(dt.Rows.Count > 0, dt.Rows(0), dt.NewRow())
+            TBBgtMoney.Text = If(IsDBNull(dr("acmProdBgtMoney")), "", Format(dr("acmProdBgtMoney"), "#,0"))
+            TBQuotDate.Text = BaseBiz.WDateToCDate(dr("acmQuotDate") & "")
+            TBQuotMoney.Text = If(IsDBNull(dr("acmQuotMoney")), "", Format(dr("acmQuotMoney"), "#,0"))
+            LBFac.Text = String.Join(" ", New String() {dr("acmProdFac1") & "", dr("acmProdFac2") & "", dr("acmProdFac3") & ""}).Trim() & _
+                If(dr("acmProdFac") & "" = "", "", "（得標：" & dr("acmProdFac") & "）")
+            ' The secretary's confirmation is shown by the page's check box.
+            Dim strQuot As String = If(dr("acmProdAssFlag") & "" = "1", "1", "0")
+            Dim strUser As String = dr("acmProdAssUser") & ""
+            Dim strDateTime As String = If(IsDBNull(dr("acmProdAssDate")), "", CDate(dr("acmProdAssDate")).ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture))
+            Dim strMemo As String = dr("acmProdAssMemo") & ""
+            Dim dblMoney As Double = Val(dr("acmQuotMoney") & "")
+            RaiseEvent SetQuotFlag(strQuot, strUser, strDateTime, strMemo, dblMoney)
+        End Sub
+
+        ''' <summary>Writes the case's procurement row, within the page's transaction.</summary>
+        Public Sub SaveData(Optional ByVal objP1 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
+            RaiseEvent GetAcmProdFac()
+            Dim strQuot As String = "0", strUser As String = "", strDateTime As String = ""
+            RaiseEvent GetCBStatus(strQuot, strUser, strDateTime)
+            Dim d As Date, objAssDate As Object = Nothing
+            If strQuot = "1" AndAlso Date.TryParse(strDateTime, d) Then objAssDate = d
+            If strQuot = "1" AndAlso objAssDate Is Nothing Then objAssDate = Date.Now
+            DeleteData(objP1, tr)
+            MsDbFun.Exec(tr, "INSERT INTO actMainProd (acmYear, acmNo, acmNo1, acmProdBgtMoney, acmQuotDate, acmQuotMoney, acmProdFac1, acmProdFac2, acmProdFac3," & _
+                         " acmProdFac, acmProdAssFlag, acmProdAssUser, acmProdAssDate) VALUES (@p0, @p1, 0, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11)", _
+                         intDefYear, intDefAcmNo, Money(TBBgtMoney.Text), WebDateFun.StrToDate(TBQuotDate.Text), Money(TBQuotMoney.Text), _
+                         strAcmProdFac1 & "", strAcmProdFac2 & "", strAcmProdFac3 & "", strAcmProdFac & "", strQuot, If(strQuot = "1", strUser, Nothing), objAssDate)
+        End Sub
+
+        ' A typed amount, or Nothing (NULL) when the box is empty.
+        Private Function Money(ByVal strText As String) As Object
+            If strText.Trim() = "" Then Return Nothing
+            Return Val(Replace(strText, ",", ""))
+        End Function
+
+        Public Sub DeleteData(Optional ByVal objP1 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
+            MsDbFun.Exec(tr, "DELETE FROM actMainProd WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=0", intDefYear, intDefAcmNo)
+        End Sub
+    End Class
+End Namespace

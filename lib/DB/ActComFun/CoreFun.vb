@@ -1,0 +1,79 @@
+Imports System.Data
+Imports System.Data.SqlClient
+Imports ToolsFun
+
+Namespace DB.ActComFun.DAT
+    ''' <summary>Checks and links shared by the case pages.</summary>
+    Public Module CoreFun
+
+        ''' <summary>Links the case's budget-visa lines to the prior (補) case named by its 動支編號 (0 when there is none).</summary>
+        Public Sub UpdateAcmNoPrvInActVisa(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal strTopWordNum As String, _
+                                           Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal cn As SqlConnection = Nothing, _
+                                           Optional ByVal tr As SqlTransaction = Nothing)
+            MsDbFun.Exec(tr, "UPDATE actVisa SET acmNoPrv=ISNULL((SELECT MAX(P.acmNo) FROM actMain P WHERE P.acmYear=@p0 AND P.acmWordNum=@p2), 0)" & _
+                         " WHERE acmYear=@p0 AND acmNo=@p1", intYear, intAcmNo, strTopWordNum & "")
+        End Sub
+
+        ''' <summary>
+        ''' Checks a case's budget-visa lines before the unit approves it: each line's unit, plan and
+        ''' outlay must have a budget line in the year. "OK" or the message.
+        ''' </summary>
+        Public Function ChkPlanOulDataM(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal strAcmWordNum As String) As String
+            Dim dt As DataTable = MsDbFun.Query(Nothing, "SELECT V.acvNo FROM actVisa V WHERE V.acmYear=@p0 AND V.acmNo=@p1 AND NOT EXISTS (SELECT * FROM bgtBudget B" & _
+                " WHERE B.bgtYear=V.acmYear AND B.bgtDepCode=V.acvBgtDepCode AND B.plnCode=V.acvPlanCode AND B.codCodeVer=V.codCodeVer" & _
+                " AND B.oulOutlayCode=V.oulOutlayCode) ORDER BY V.acvNo", intYear, intAcmNo)
+            If dt.Rows.Count = 0 Then Return "OK"
+            Dim lstNo As New List(Of String)
+            For Each dr As DataRow In dt.Rows
+                lstNo.Add(dr(0).ToString())
+            Next
+            Return "動支編號 " & strAcmWordNum & " 第 " & String.Join("、", lstNo) & " 筆簽證的單位、計畫、用途別沒有預算，無法審核。"
+        End Function
+
+        ''' <summary>
+        ''' Finds the case with the 動支編號 (the text before a "-") for the quick search, within what
+        ''' the mode lets the user see; "OK" with its number, accounting month (as both months) and
+        ''' the unit the sort list filters on (budget unit in mode 5 or when strLoadSortDepFlag is
+        ''' not "0", else work unit), or the message.
+        ''' </summary>
+        Public Function ChkSearchAcmWordNumM(ByVal intYear As Integer, ByVal strSearch As String, ByVal strModFlag As String, ByVal strDepNo As String, _
+                                             ByVal strKidNum As String, ByVal strBgtKind As String, ByVal strP7 As String, ByVal strLoadSortDepFlag As String, _
+                                             ByVal strShowNotUnitPass As String, ByRef strAcmWordNum As String, ByRef intAcmNo As Integer, _
+                                             ByRef intEMonth As Integer, ByRef intSMonth As Integer, ByRef strWorkUnitNo As String) As String
+            Dim strWordNum As String = (strSearch & "").Split("-"c)(0).Trim()
+            Dim bolBgtUnit As Boolean = strModFlag = "5" OrElse strLoadSortDepFlag & "" <> "0"
+            Dim lstVals As New ArrayList From {intYear, strWordNum}
+            Dim strSql As String = "SELECT M.acmNo, M.acmWordNum, M.acmMonth, " & If(bolBgtUnit, "ISNULL(M.acmBgtUnitNo, M.acmWorkUnitNo)", "M.acmWorkUnitNo") & " AS UnitNo" & _
+                " FROM actMain M WHERE M.acmYear=@p0 AND M.acmWordNum=@p1"
+            If strKidNum & "" <> "" Then strSql &= " AND ISNULL(M.acmKidNum,'')=@p" & lstVals.Add(strKidNum)
+            If strBgtKind & "" <> "" Then strSql &= " AND ISNULL(M.acmBgtKind,'0')=@p" & lstVals.Add(strBgtKind)
+            If strModFlag = "2" OrElse strModFlag = "3" Then
+                If strShowNotUnitPass = "0" Then strSql &= " AND ISNULL(M.acmUnitPassFlag,'0')='1'"
+            Else
+                strSql &= " AND " & If(bolBgtUnit, "ISNULL(M.acmBgtUnitNo, M.acmWorkUnitNo)", "M.acmWorkUnitNo") & "=@p" & lstVals.Add(strDepNo & "")
+            End If
+            Dim dt As DataTable = MsDbFun.Query(Nothing, strSql, lstVals.ToArray())
+            If dt.Rows.Count = 0 Then Return "找不到 " & strSearch & " 該筆資料。"
+            strAcmWordNum = dt.Rows(0)("acmWordNum") & ""
+            intAcmNo = CInt(dt.Rows(0)("acmNo"))
+            intSMonth = CInt(Val(dt.Rows(0)("acmMonth") & ""))
+            intEMonth = intSMonth
+            strWorkUnitNo = dt.Rows(0)("UnitNo") & ""
+            Return "OK"
+        End Function
+    End Module
+
+    ''' <summary>States of a case's later stages.</summary>
+    Public Class ActDataStatus
+
+        ''' <summary>
+        ''' How many payments of the case (other than the temporary payment the case wrote itself)
+        ''' the accounting office has approved, as text; "0" when none.
+        ''' </summary>
+        Public Shared Function ChkPayDataPassStatus(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal strAcmWordNum As String, _
+                                                    Optional ByVal intAcmNo1 As Integer = -1) As String
+            Return MsDbFun.Scalar(Nothing, "SELECT COUNT(*) FROM actPay WHERE acmYear=@p0 AND acmNo=@p1 AND ISNULL(acpPassFlag,'0')='1'" & _
+                                  " AND ISNULL(acpAutoFlag,'0')<>'1' AND (@p2<0 OR ISNULL(acmNo1,0)=@p2)", intYear, intAcmNo, intAcmNo1).ToString()
+        End Function
+    End Class
+End Namespace

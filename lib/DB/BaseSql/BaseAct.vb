@@ -1,0 +1,199 @@
+Imports System.Data
+Imports System.Data.SqlClient
+Imports ToolsFun
+
+Namespace DB.BaseSql.DAT
+    ''' <summary>Cases (actMain) and the approval flags of a stage's table.</summary>
+    Public Module BaseAct
+
+        ' InsertActMainData / EditActMainData: the actMain column each argument position (1-based) fills.
+        ' Position 69 is "kind:dep" (base item), 64 the transaction; the other positions are not stored.
+        Private ReadOnly ActMainArgs As New Dictionary(Of Integer, String) From {
+            {3, "acmKidNum"}, {4, "acmMonth"}, {6, "acmAccountDate"}, {11, "acmBgtUnitNo"}, {14, "acmWordNum"}, {15, "acmWordNumSubNo"},
+            {16, "acmSourWordNum"}, {17, "acmTopWordNum"}, {18, "acmMarkDate"}, {19, "acmTeaCode"}, {20, "acmLoginUnitNo"},
+            {22, "acmLoginUserNo"}, {23, "acmWorkUnitNo"}, {25, "acmWorkUserNo"}, {32, "acmMoney"}, {33, "acmMemo"}, {34, "acmSubMemo"},
+            {38, "acmProdLevelKind"}, {39, "acmProdVisaKind"}, {40, "acmProdKind"}, {41, "acmPayName"}, {44, "acmCreateDate"},
+            {45, "acmCreateUser"}, {46, "acmModifyDate"}, {47, "acmModifyUser"}, {48, "acmPassFlag"}, {57, "acmEmpNo"},
+            {58, "acmUnitPassFlag"}, {60, "acmUnitPassDate"}, {61, "acmUnitPassUser"}, {66, "acmEtcPayment"}, {67, "acmAutoPrePayFlag"},
+            {70, "acmVisaKindCode"}, {71, "acmProdMethodCode"}, {73, "acmAutoBidFlag"}, {74, "acpPayHour"}, {75, "acpReturnDate"},
+            {77, "acpPrePayDate"}, {78, "acmRequireDepCode"}, {79, "acmRequireUserName"}, {80, "acmCateGrpFlag"}, {82, "acmSelfProdFlag"}}
+        Private ReadOnly ActMainDates As Integer() = {6, 18, 44, 46, 60}
+
+        ' Columns and values of an insert or edit, from the arguments (1-based positions).
+        Private Sub ActMainValues(ByVal objArgs() As Object, ByVal bolInsert As Boolean, ByVal lstCols As List(Of String), ByVal lstVals As ArrayList)
+            For Each kv As KeyValuePair(Of Integer, String) In ActMainArgs
+                If Not bolInsert AndAlso (kv.Key = 44 OrElse kv.Key = 45) Then Continue For
+                Dim objVal As Object = objArgs(kv.Key - 1)
+                lstCols.Add(kv.Value)
+                lstVals.Add(If(Array.IndexOf(ActMainDates, kv.Key) >= 0, DbDate(objVal), DbText(objVal)))
+            Next
+            Dim strItem() As String = (objArgs(68) & ":").Split(":"c)
+            lstCols.Add("acmBaseItemsKindCode") : lstVals.Add(DbText(strItem(0)))
+            lstCols.Add("acmProdDepCode") : lstVals.Add(DbText(strItem(1)))
+        End Sub
+
+        ''' <summary>
+        ''' Inserts a case from the page's 92 positional arguments (year, acmNo, kind, accounting month
+        ''' and day, ..., see ActMainArgs), within the transaction at position 64.
+        ''' </summary>
+        Public Sub InsertActMainData(ByVal ParamArray objArgs() As Object)
+            Dim lstCols As New List(Of String) From {"acmYear", "acmNo"}
+            Dim lstVals As New ArrayList From {CInt(objArgs(0)), CInt(objArgs(1))}
+            ActMainValues(objArgs, True, lstCols, lstVals)
+            Dim strPars As New List(Of String)
+            For i As Integer = 0 To lstCols.Count - 1
+                strPars.Add("@p" & i)
+            Next
+            MsDbFun.Exec(TryCast(objArgs(63), SqlTransaction), "INSERT INTO actMain (" & String.Join(", ", lstCols) & ") VALUES (" & String.Join(", ", strPars) & ")", lstVals.ToArray())
+        End Sub
+
+        ''' <summary>Updates a case from the same 92 positional arguments as InsertActMainData (creation date and user are kept).</summary>
+        Public Sub EditActMainData(ByVal ParamArray objArgs() As Object)
+            Dim lstCols As New List(Of String)
+            Dim lstVals As New ArrayList
+            ActMainValues(objArgs, False, lstCols, lstVals)
+            Dim strSets As New List(Of String)
+            For i As Integer = 0 To lstCols.Count - 1
+                strSets.Add(lstCols(i) & "=@p" & i)
+            Next
+            lstVals.Add(CInt(objArgs(0))) : lstVals.Add(CInt(objArgs(1)))
+            MsDbFun.Exec(TryCast(objArgs(63), SqlTransaction), "UPDATE actMain SET " & String.Join(", ", strSets) & _
+                         " WHERE acmYear=@p" & (lstVals.Count - 2) & " AND acmNo=@p" & (lstVals.Count - 1), lstVals.ToArray())
+        End Sub
+
+        ''' <summary>Deletes a case and its ready flag (its sub-forms delete their own rows).</summary>
+        Public Sub DeleteActMainData(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal strUserName As String, _
+                                     Optional ByVal objP4 As Object = Nothing, Optional ByVal objP5 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
+            MsDbFun.Exec(tr, "DELETE FROM actMainStage WHERE acmYear=@p0 AND acmNo=@p1; DELETE FROM actMain WHERE acmYear=@p0 AND acmNo=@p1", intYear, intAcmNo)
+        End Sub
+
+        ''' <summary>
+        ''' Cases of the year with their names, sums of later stages (BidMoney, TmpPayMoney, PayMoney)
+        ''' and a pass text, main table aliased M. An argument left at its default does not filter:
+        ''' intAcmNo -1, strAcmWordNum Nothing, months 0 (an end month 0 has no upper bound), units
+        ''' Nothing. strWhereTxt is appended to the conditions as it is, strOrderTxt is the order.
+        ''' intStage is the stage level: 0 the case itself (actMain); the re-sign (1) and bid (2)
+        ''' stages select their own tables into the same shape.
+        ''' </summary>
+        Public Function GetAllActMainDT(ByVal intYear As Integer, Optional ByVal strKidNum As String = Nothing, Optional ByVal objP3 As Object = Nothing, _
+                                        Optional ByVal intAcmNo As Integer = -1, Optional ByVal strAcmWordNum As String = Nothing, _
+                                        Optional ByVal strP6 As String = Nothing, Optional ByVal intSMonth As Integer = 0, Optional ByVal intEMonth As Integer = 0, _
+                                        Optional ByVal objP9 As Object = Nothing, Optional ByVal strWorkUnitNo As String = Nothing, _
+                                        Optional ByVal strBgtUnitNo As String = Nothing, Optional ByVal intP12 As Integer = -1, _
+                                        Optional ByVal intP13 As Integer = 0, Optional ByVal intP14 As Integer = 0, Optional ByVal intP15 As Integer = -1, _
+                                        Optional ByVal strField As String = Nothing, Optional ByVal strWhereTxt As String = Nothing, _
+                                        Optional ByVal strOrderTxt As String = Nothing, Optional ByVal intStage As Integer = 0, _
+                                        Optional ByVal objP20 As Object = Nothing, Optional ByVal objP21 As Object = Nothing, _
+                                        Optional ByVal objP22 As Object = Nothing, Optional ByVal objP23 As Object = Nothing) As DataTable
+            Dim strSql As String = ""
+            Select Case intStage
+                Case 0
+                    strSql = "SELECT M.acmYear, M.acmNo, M.acmKidNum, M.acmMonth, M.acmWordNum, M.acmWordNumSubNo, CONVERT(varchar, M.acmMarkDate, 111) AS acmMarkDate," & _
+                        " M.acmSourWordNum, M.acmTopWordNum, M.acmMoney, M.acmMemo, M.acmSubMemo, M.acmPayName, D.dptName AS DepName, M.acmWorkUnitNo," & _
+                        " M.acmBgtUnitNo, M.acmEmpNo, M.acmWorkUserNo, M.acmTeaCode, M.acmPassFlag, M.acmPassUser, CONVERT(varchar, M.acmPassDate, 111) AS acmPassDate," & _
+                        " M.acmPassMemo, M.acmUnitPassFlag, M.acmUnitPassUser, CONVERT(varchar, M.acmUnitPassDate, 111) AS acmUnitPassDate," & _
+                        " M.acmProdVisaKind, M.acmProdLevelKind, M.acmProdKind, M.acmEtcPayment, M.acmAutoBidFlag, M.acmAutoPrePayFlag, M.acmSelfProdFlag," & _
+                        " M.acmBaseItemsKindCode, M.acmProdDepCode, BI.baiName, M.acmVisaKindCode, VK.vskName, M.acmProdMethodCode, PM.pcmName," & _
+                        " M.acmRequireDepCode, RD.dptName AS acmRequireDepName, M.acmRequireUserName, CONVERT(varchar, M.acmRequireDate, 111) AS acmRequireDate," & _
+                        " M.acmCateGrpFlag, M.acpPayHour, M.acpReturnDate, M.acpPrePayDate," & _
+                        " CASE WHEN ISNULL(M.acmPassFlag,'0')='1' THEN N'會計已審' WHEN ISNULL(M.acmUnitPassFlag,'0')='1' THEN N'主管已審' ELSE N'' END AS PassText," & _
+                        " (SELECT SUM(B.acmMoney) FROM actMain2 B WHERE B.acmYear=M.acmYear AND B.acmNo=M.acmNo) AS BidMoney," & _
+                        " (SELECT SUM(P.acpMoney) FROM actPay P WHERE P.acmYear=M.acmYear AND P.acmNo=M.acmNo AND P.acpAutoFlag='1') AS TmpPayMoney," & _
+                        " (SELECT SUM(PV.acvMoney) FROM actPayVisa PV JOIN actPay P ON P.acmYear=PV.acmYear AND P.acmNo=PV.acmNo AND P.acpPayYear=PV.acpPayYear" & _
+                        "   AND P.acpPayNo=PV.acpPayNo WHERE PV.acmYear=M.acmYear AND (PV.acmNo=M.acmNo OR PV.acmNoPrv=M.acmNo) AND ISNULL(P.acpAutoFlag,'0')<>'1') AS PayMoney" & _
+                        If(strField & "" = "", "", ", " & strField) & _
+                        " FROM actMain M LEFT JOIN codDepartName D ON D.dptCode=M.acmWorkUnitNo LEFT JOIN codDepartName RD ON RD.dptCode=M.acmRequireDepCode" & _
+                        " LEFT JOIN codBaseItems BI ON BI.baiKindCode=M.acmBaseItemsKindCode AND BI.baiCode=M.acmProdDepCode" & _
+                        " LEFT JOIN codVisaKind VK ON VK.vskCode=M.acmVisaKindCode LEFT JOIN codProdMethod PM ON PM.pcmCode=M.acmProdMethodCode"
+            End Select
+            Dim lstVals As New ArrayList From {intYear}
+            strSql &= " WHERE M.acmYear=@p0"
+            If strKidNum & "" <> "" Then strSql &= " AND ISNULL(M.acmKidNum,'')=@p" & lstVals.Add(strKidNum)
+            If intAcmNo > 0 Then strSql &= " AND M.acmNo=@p" & lstVals.Add(intAcmNo)
+            If strAcmWordNum & "" <> "" Then strSql &= " AND M.acmWordNum=@p" & lstVals.Add(strAcmWordNum)
+            If intSMonth > 0 Then strSql &= " AND M.acmMonth>=@p" & lstVals.Add(intSMonth)
+            If intEMonth > 0 Then strSql &= " AND M.acmMonth<=@p" & lstVals.Add(intEMonth)
+            If strWorkUnitNo & "" <> "" Then strSql &= " AND M.acmWorkUnitNo=@p" & lstVals.Add(strWorkUnitNo)
+            If strBgtUnitNo & "" <> "" Then strSql &= " AND ISNULL(M.acmBgtUnitNo, M.acmWorkUnitNo)=@p" & lstVals.Add(strBgtUnitNo)
+            strSql &= " " & strWhereTxt & " ORDER BY " & If(strOrderTxt & "" = "", "M.acmNo", strOrderTxt)
+            Return MsDbFun.Query(Nothing, strSql, lstVals.ToArray())
+        End Function
+
+        ''' <summary>The case numbers (acmNo) that carry the word number, joined by ",".</summary>
+        Public Function GetAllAcmWordNum(ByVal strAcmWordNum As String) As String
+            Dim lstNo As New List(Of String)
+            For Each dr As DataRow In MsDbFun.Query(Nothing, "SELECT acmNo FROM actMain WHERE acmWordNum=@p0 ORDER BY acmYear, acmNo", strAcmWordNum & "").Rows
+                lstNo.Add(dr(0).ToString())
+            Next
+            Return String.Join(",", lstNo)
+        End Function
+
+        ' " AND acmNo1=.. AND acmNo2=.." for the sub numbers that are 0 or more (-1 leaves one out).
+        Private Function SubNoWhere(ByVal intAcmNo1 As Integer, ByVal intAcmNo2 As Integer, ByVal lstVals As ArrayList) As String
+            Dim strWhere As String = ""
+            If intAcmNo1 >= 0 Then strWhere &= " AND acmNo1=@p" & lstVals.Add(intAcmNo1)
+            If intAcmNo2 >= 0 Then strWhere &= " AND acmNo2=@p" & lstVals.Add(intAcmNo2)
+            Return strWhere
+        End Function
+
+        ''' <summary>
+        ''' Sets the unit supervisor's approval (flag, date, user) on a case of strTable ("actMain",
+        ''' "actMain1", "actMain2"); intAcmNo1 / intAcmNo2 of -1 take every sub number.
+        ''' </summary>
+        Public Sub UpdateAcmUnitPassFlag(ByVal strTable As String, ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal strFlag As String, _
+                                         ByVal objPassDate As Object, ByVal strUser As String, Optional ByVal intP7 As Integer = 0, _
+                                         Optional ByVal intAcmNo1 As Integer = -1, Optional ByVal intAcmNo2 As Integer = -1, _
+                                         Optional ByVal strP10 As String = Nothing, Optional ByVal cn As SqlConnection = Nothing, _
+                                         Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, _
+                                         Optional ByVal objP14 As Object = Nothing)
+            Dim lstVals As New ArrayList From {strFlag, DbDate(objPassDate), DbText(strUser), intYear, intAcmNo}
+            MsDbFun.Exec(tr, "UPDATE " & strTable & " SET acmUnitPassFlag=@p0, acmUnitPassDate=@p1, acmUnitPassUser=@p2 WHERE acmYear=@p3 AND acmNo=@p4" & _
+                         SubNoWhere(intAcmNo1, intAcmNo2, lstVals), lstVals.ToArray())
+        End Sub
+
+        ''' <summary>Sets the accounting office's approval (flag, date, user, memo) on a case of strTable, as UpdateAcmUnitPassFlag.</summary>
+        Public Sub UpdateAccPassFlag(ByVal strTable As String, ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal strFlag As String, _
+                                     ByVal objPassDate As Object, ByVal strUser As String, Optional ByVal intP7 As Integer = -1, _
+                                     Optional ByVal intAcmNo1 As Integer = -1, Optional ByVal intAcmNo2 As Integer = -1, _
+                                     Optional ByVal strMemo As String = Nothing, Optional ByVal cn As SqlConnection = Nothing, _
+                                     Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, _
+                                     Optional ByVal objP14 As Object = Nothing)
+            Dim lstVals As New ArrayList From {strFlag, DbDate(objPassDate), DbText(strUser), DbText(strMemo), intYear, intAcmNo}
+            MsDbFun.Exec(tr, "UPDATE " & strTable & " SET acmPassFlag=@p0, acmPassDate=@p1, acmPassUser=@p2, acmPassMemo=@p3 WHERE acmYear=@p4 AND acmNo=@p5" & _
+                         SubNoWhere(intAcmNo1, intAcmNo2, lstVals), lstVals.ToArray())
+        End Sub
+
+        ''' <summary>
+        ''' Sets the secretary's confirmation on the case's (or re-sign's) procurement row in
+        ''' actMainProd: flag, user, date (today when none is given), memo; a cleared flag clears the date.
+        ''' </summary>
+        Public Sub UpdateSecrearyFlag(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intAcmNo1 As Integer, ByVal strFlag As String, _
+                                      ByVal strUser As String, Optional ByVal objDate As Object = Nothing, Optional ByVal intP7 As Integer = -1, _
+                                      Optional ByVal strMemo As String = Nothing, Optional ByVal cn As SqlConnection = Nothing, _
+                                      Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, _
+                                      Optional ByVal objP12 As Object = Nothing)
+            Dim objAssDate As Object = If(strFlag = "1", If(DbDate(objDate), Date.Now), Nothing)
+            MsDbFun.Exec(tr, "UPDATE actMainProd SET acmProdAssFlag=@p0, acmProdAssUser=@p1, acmProdAssDate=@p2, acmProdAssMemo=@p3" & _
+                         " WHERE acmYear=@p4 AND acmNo=@p5 AND acmNo1=@p6", strFlag, DbText(strUser), objAssDate, DbText(strMemo), intYear, intAcmNo, intAcmNo1)
+        End Sub
+
+        ''' <summary>
+        ''' Writes the case's ready flag into its stage table ("1" once the accounting office has
+        ''' approved it), from the main table's pass flag.
+        ''' </summary>
+        Public Sub UpdateActReadyFlag(ByVal strStageTable As String, ByVal strMainTable As String, ByVal intYear As Integer, ByVal intAcmNo As Integer, _
+                                      ByVal intAcmNo1 As Integer, Optional ByVal intAcmNo2 As Integer = 0)
+            MsDbFun.Exec(Nothing, "DELETE FROM " & strStageTable & " WHERE acmYear=@p0 AND acmNo=@p1;" & _
+                         " INSERT INTO " & strStageTable & " (acmYear, acmNo, amsReadyFlag, amsReadyDate) SELECT acmYear, acmNo," & _
+                         " CASE WHEN ISNULL(acmPassFlag,'0')='1' THEN '1' ELSE '0' END, GETDATE() FROM " & strMainTable & " WHERE acmYear=@p0 AND acmNo=@p1", intYear, intAcmNo)
+        End Sub
+
+        ''' <summary>The same ready flag on the bid and the temporary payment the case wrote itself, from their own pass flags.</summary>
+        Public Sub UpdateAutoSaveDataReadyFlag(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intAcmNo1 As Integer)
+            MsDbFun.Exec(Nothing, "UPDATE actMain2 SET acmReadyFlag=CASE WHEN ISNULL(acmPassFlag,'0')='1' THEN '1' ELSE '0' END" & _
+                         " WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2 AND acmAutoBidFlag='1';" & _
+                         " UPDATE actPay SET acpReadyFlag=CASE WHEN ISNULL(acpPassFlag,'0')='1' THEN '1' ELSE '0' END" & _
+                         " WHERE acmYear=@p0 AND acmNo=@p1 AND ISNULL(acmNo1,0)=@p2 AND acpAutoFlag='1'", intYear, intAcmNo, intAcmNo1)
+        End Sub
+    End Module
+End Namespace

@@ -1,0 +1,63 @@
+Imports System.Data.SqlClient
+Imports ToolsFun
+
+Namespace DB.BaseSql.DAT
+    ''' <summary>Payments (actPay, actPayVisa).</summary>
+    Public Module BasePayMDL
+
+        ''' <summary>
+        ''' Writes the case's automatic temporary payment: pay no intPayNo of the case's year in
+        ''' actPay with the case's money, memo and approvals, and the case's budget-visa lines as its
+        ''' lines in actPayVisa.
+        ''' </summary>
+        Public Sub SaveAutoTempPay(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intAcmNo1 As Integer, ByVal intP4 As Integer, _
+                                   ByVal intP5 As Integer, ByVal intPayNo As Integer, Optional ByVal cmd As SqlCommand = Nothing, _
+                                   Optional ByVal tr As SqlTransaction = Nothing, Optional ByVal cn As SqlConnection = Nothing)
+            MsDbFun.Exec(tr, "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpMoney, acpMemo, acpAutoFlag, acpUnitPassFlag," & _
+                         " acpUnitPassDate, acpUnitPassUser, acpPassFlag, acpPassDate, acpPassUser) SELECT acmYear, acmNo, acmYear, @p3, @p2, acmMoney, acmMemo, '1'," & _
+                         " acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser, acmPassFlag, acmPassDate, acmPassUser FROM actMain WHERE acmYear=@p0 AND acmNo=@p1;" & _
+                         " INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv)" & _
+                         " SELECT acmYear, acmNo, acmYear, @p3, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv" & _
+                         " FROM actVisa WHERE acmYear=@p0 AND acmNo=@p1", intYear, intAcmNo, intAcmNo1, intPayNo)
+        End Sub
+
+        ''' <summary>Deletes the automatic temporary payment intPayNo of the case and its lines.</summary>
+        Public Sub DeleteAutoTempPay(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intAcmNo1 As Integer, ByVal intPayNo As Integer, _
+                                     Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, Optional ByVal cn As SqlConnection = Nothing)
+            MsDbFun.Exec(tr, "DELETE FROM actPayVisa WHERE acmYear=@p0 AND acmNo=@p1 AND acpPayYear=@p0 AND acpPayNo=@p2 AND EXISTS (SELECT * FROM actPay P" & _
+                         " WHERE P.acmYear=@p0 AND P.acmNo=@p1 AND P.acpPayYear=@p0 AND P.acpPayNo=@p2 AND P.acpAutoFlag='1');" & _
+                         " DELETE FROM actPay WHERE acmYear=@p0 AND acmNo=@p1 AND acpPayYear=@p0 AND acpPayNo=@p2 AND acpAutoFlag='1'", intYear, intAcmNo, intPayNo)
+        End Sub
+
+        ' " AND ISNULL(acmNo1,0)=.." when intAcmNo1 is 0 or more.
+        Private Function AcmNo1Where(ByVal intAcmNo1 As Integer, ByVal lstVals As ArrayList) As String
+            Return If(intAcmNo1 >= 0, " AND ISNULL(acmNo1,0)=@p" & lstVals.Add(intAcmNo1), "")
+        End Function
+
+        ''' <summary>Sets the unit supervisor's approval on a payment (pay year, pay no) of the case; intAcmNo1 -1 takes any.</summary>
+        Public Sub UpdateAcpUnitPassFlag(ByVal strTable As String, ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal strFlag As String, _
+                                         ByVal objPassDate As Object, ByVal strUser As String, Optional ByVal intP7 As Integer = -1, _
+                                         Optional ByVal intAcmNo1 As Integer = -1, Optional ByVal intP9 As Integer = -1, _
+                                         Optional ByVal intPayYear As Integer = 0, Optional ByVal intPayNo As Integer = 1, _
+                                         Optional ByVal intP12 As Integer = -1, Optional ByVal strP13 As String = Nothing, _
+                                         Optional ByVal cn As SqlConnection = Nothing, Optional ByVal cmd As SqlCommand = Nothing, _
+                                         Optional ByVal tr As SqlTransaction = Nothing)
+            Dim lstVals As New ArrayList From {strFlag, DbDate(objPassDate), DbText(strUser), intYear, intAcmNo, intPayYear, intPayNo}
+            MsDbFun.Exec(tr, "UPDATE " & strTable & " SET acpUnitPassFlag=@p0, acpUnitPassDate=@p1, acpUnitPassUser=@p2" & _
+                         " WHERE acmYear=@p3 AND acmNo=@p4 AND acpPayYear=@p5 AND acpPayNo=@p6" & AcmNo1Where(intAcmNo1, lstVals), lstVals.ToArray())
+        End Sub
+
+        ''' <summary>Sets the accounting office's approval (flag, date, user, memo) on a payment of the case; intAcmNo1 -1 takes any.</summary>
+        Public Sub UpdateAccPassFlag(ByVal strTable As String, ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intPayYear As Integer, _
+                                     ByVal intPayNo As Integer, ByVal strFlag As String, ByVal objPassDate As Object, _
+                                     Optional ByVal intP8 As Integer = -1, Optional ByVal intP9 As Integer = 0, Optional ByVal strMemo As String = Nothing, _
+                                     Optional ByVal strUser As String = Nothing, Optional ByVal intAcmNo1 As Integer = -1, _
+                                     Optional ByVal intP13 As Integer = 0, Optional ByVal cn As SqlConnection = Nothing, _
+                                     Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, _
+                                     Optional ByVal objP17 As Object = Nothing)
+            Dim lstVals As New ArrayList From {strFlag, DbDate(objPassDate), DbText(strUser), DbText(strMemo), intYear, intAcmNo, intPayYear, intPayNo}
+            MsDbFun.Exec(tr, "UPDATE " & strTable & " SET acpPassFlag=@p0, acpPassDate=@p1, acpPassUser=@p2, acpPassMemo=@p3" & _
+                         " WHERE acmYear=@p4 AND acmNo=@p5 AND acpPayYear=@p6 AND acpPayNo=@p7" & AcmNo1Where(intAcmNo1, lstVals), lstVals.ToArray())
+        End Sub
+    End Module
+End Namespace
