@@ -42,6 +42,15 @@ Public Class Browser
         Return PostForm(form)
     End Function
 
+    ''' <summary>Posts the form as a click on a button with a PostBackUrl, to the page that URL names (a cross-page post).</summary>
+    Public Function CrossPost(button As String) As Browser
+        Dim onclick = HtmlEntity.DeEntitize(Doc.GetElementbyId(button).GetAttributeValue("onclick", ""))
+        Dim target = Regex.Match(onclick, "WebForm_DoPostback\(""[^""]*"",""[^""]*"",""([^""]*)""").Groups(1).Value
+        Dim form As New Dictionary(Of String, String)(Fields)
+        form(button) = Doc.GetElementbyId(button).GetAttributeValue("value", "")
+        Return Load(client.PostAsync(New Uri(New Uri(Url), target), New FormUrlEncodedContent(form)).Result)
+    End Function
+
     ''' <summary>Posts the form back the way __doPostBack(target, argument) does.</summary>
     Public Function PostBack(target As String, Optional argument As String = "") As Browser
         Dim form As New Dictionary(Of String, String)(Fields)
