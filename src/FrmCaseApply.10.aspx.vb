@@ -187,8 +187,8 @@ Partial Public Class FrmCaseApply
     End Sub
 
     Protected Sub DDLWorkDep_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DDLWorkDep.SelectedIndexChanged
-        Call LoadDDLStaffData()
         AutoSetBgtDepData()
+        Call LoadDDLStaffData()
     End Sub
 
     Private Function GetWorkUserTel(ByVal parAcmEmpNo As String) As String

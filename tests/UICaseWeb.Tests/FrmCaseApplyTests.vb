@@ -371,7 +371,12 @@ Public Class FrmCaseApplyTests
     Public Sub ApprovalsOnBehalfAreMarkedAndApprovalsStopOnBudgetAndApprovedPayments()
         ' Accounting adding a case approves all three; those it made for the others carry "-(代)" and go when it withdraws.
         Dim b = Browser.SignIn(5).OpenMenu(Accounting)
-        Dim no = AddCase(b, Tag(), 900)
+        Dim no = AddCase(b, Tag(), 900, Sub(x)
+                                            ' Choosing the work unit moves the budget unit and the staff list with it.
+                                            x.Fields("DDLWorkDep") = "03" : x.PostBack("DDLWorkDep")
+                                            Assert.Equal({"A001", "A002", "A010"}, x.Options("DDLStaffName").Select(Function(o) o.Value))
+                                            Assert.Equal("03", x.Fields("UCActVisa$DDLBgtDep"))
+                                        End Sub)
         Assert.Equal("1|張會計-(代)|1", Vals(CaseRow(no), "acmpassflag", "acmunitpassuser", "acmunitpassflag"))
         Assert.Equal("張會計-(代)", Vals(Row("SELECT acmprodassuser FROM actmainprod WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acmprodassuser"))
         b.Check("CBAccPassFlag", False) : b.PostBack("CBAccPassFlag")
