@@ -71,18 +71,18 @@ Namespace AppCtrlGrpItem
         End Function
 
         ''' <summary>Replaces the ticked items of the case's payment, within the page's transaction.</summary>
-        Public Sub SaveData(Optional ByVal objP1 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
-            DeleteData(objP1, tr)
+        Public Sub SaveData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
+            DeleteData(comtmp, trtmp)
             For Each li As ListItem In CBLItem.Items
                 If li.Selected Then
-                    MsDbFun.Exec(tr, "INSERT INTO actPayGrpItem (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, atkCode, atiNo)" & _
+                    MsDbFun.Exec(trtmp, "INSERT INTO actPayGrpItem (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, atkCode, atiNo)" & _
                                  " VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)", KeyValues(CInt(li.Value)))
                 End If
             Next
         End Sub
 
-        Public Sub DeleteData(Optional ByVal objP1 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
-            MsDbFun.Exec(tr, "DELETE FROM actPayGrpItem WHERE " & KeyWhere, KeyValues())
+        Public Sub DeleteData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
+            MsDbFun.Exec(trtmp, "DELETE FROM actPayGrpItem WHERE " & KeyWhere, KeyValues())
         End Sub
     End Class
 End Namespace

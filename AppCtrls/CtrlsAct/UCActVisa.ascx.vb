@@ -181,21 +181,21 @@ Namespace AppCtrls
         End Sub
 
         ''' <summary>Replaces the case's lines with the ones shown (budget unit and prior case from the page), within the page's transaction.</summary>
-        Public Sub SaveData(Optional ByVal objP1 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
+        Public Sub SaveData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
             Dim intAcmNoPrv As Integer = 0
             RaiseEvent GetSuppliemtAcmNo(intAcmNoPrv)
-            DeleteData(objP1, tr)
+            DeleteData(comtmp, trtmp)
             Dim i As Integer = 0
             For Each dr As DataRow In Lines.Rows
                 i += 1
-                MsDbFun.Exec(tr, "INSERT INTO actVisa (acmYear, acmNo, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv)" & _
+                MsDbFun.Exec(trtmp, "INSERT INTO actVisa (acmYear, acmNo, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv)" & _
                              " VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9)", intDefYear, intDefAcmNo, i, GetBgtDep, dr("acvPlanCode"), _
                              dr("codCodeVer"), dr("oulOutlayCode"), dr("acvMemo"), dr("acvMoney"), intAcmNoPrv)
             Next
         End Sub
 
-        Public Sub DeleteData(Optional ByVal objP1 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
-            MsDbFun.Exec(tr, "DELETE FROM actVisa WHERE acmYear=@p0 AND acmNo=@p1", intDefYear, intDefAcmNo)
+        Public Sub DeleteData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
+            MsDbFun.Exec(trtmp, "DELETE FROM actVisa WHERE acmYear=@p0 AND acmNo=@p1", intDefYear, intDefAcmNo)
         End Sub
     End Class
 End Namespace

@@ -104,15 +104,15 @@ Namespace AppCtrls
         End Sub
 
         ''' <summary>Writes the case's procurement row, within the page's transaction.</summary>
-        Public Sub SaveData(Optional ByVal objP1 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
+        Public Sub SaveData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
             RaiseEvent GetAcmProdFac()
             Dim strQuot As String = "0", strUser As String = "", strDateTime As String = ""
             RaiseEvent GetCBStatus(strQuot, strUser, strDateTime)
             Dim d As Date, objAssDate As Object = Nothing
             If strQuot = "1" AndAlso Date.TryParse(strDateTime, d) Then objAssDate = d
             If strQuot = "1" AndAlso objAssDate Is Nothing Then objAssDate = Date.Now
-            DeleteData(objP1, tr)
-            MsDbFun.Exec(tr, "INSERT INTO actMainProd (acmYear, acmNo, acmNo1, acmProdBgtMoney, acmQuotDate, acmQuotMoney, acmProdFac1, acmProdFac2, acmProdFac3," & _
+            DeleteData(comtmp, trtmp)
+            MsDbFun.Exec(trtmp, "INSERT INTO actMainProd (acmYear, acmNo, acmNo1, acmProdBgtMoney, acmQuotDate, acmQuotMoney, acmProdFac1, acmProdFac2, acmProdFac3," & _
                          " acmProdFac, acmProdAssFlag, acmProdAssUser, acmProdAssDate) VALUES (@p0, @p1, 0, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11)", _
                          intDefYear, intDefAcmNo, Money(TBBgtMoney.Text), WebDateFun.StrToDate(TBQuotDate.Text), Money(TBQuotMoney.Text), _
                          strAcmProdFac1 & "", strAcmProdFac2 & "", strAcmProdFac3 & "", strAcmProdFac & "", strQuot, If(strQuot = "1", strUser, Nothing), objAssDate)
@@ -124,8 +124,8 @@ Namespace AppCtrls
             Return Val(Replace(strText, ",", ""))
         End Function
 
-        Public Sub DeleteData(Optional ByVal objP1 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
-            MsDbFun.Exec(tr, "DELETE FROM actMainProd WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=0", intDefYear, intDefAcmNo)
+        Public Sub DeleteData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
+            MsDbFun.Exec(trtmp, "DELETE FROM actMainProd WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=0", intDefYear, intDefAcmNo)
         End Sub
     End Class
 End Namespace

@@ -170,18 +170,18 @@ Namespace AppCtrls
         End Sub
 
         ''' <summary>Replaces the case's lines with the ones shown, within the page's transaction.</summary>
-        Public Sub SaveData(Optional ByVal objP1 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
-            DeleteData(objP1, tr)
+        Public Sub SaveData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
+            DeleteData(comtmp, trtmp)
             Dim i As Integer = 0
             For Each dr As DataRow In Lines.Rows
                 i += 1
-                MsDbFun.Exec(tr, "INSERT INTO actMainProdDtl (acmYear, acmNo, acmNo1, apdNo, apdName, apdQty, apdPrice, apdMoney) VALUES (@p0, @p1, 0, @p2, @p3, @p4, @p5, @p6)", _
+                MsDbFun.Exec(trtmp, "INSERT INTO actMainProdDtl (acmYear, acmNo, acmNo1, apdNo, apdName, apdQty, apdPrice, apdMoney) VALUES (@p0, @p1, 0, @p2, @p3, @p4, @p5, @p6)", _
                              intDefYear, intDefAcmNo, i, dr("apdName"), dr("apdQty"), dr("apdPrice"), dr("apdMoney"))
             Next
         End Sub
 
-        Public Sub DeleteData(Optional ByVal objP1 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
-            MsDbFun.Exec(tr, "DELETE FROM actMainProdDtl WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=0", intDefYear, intDefAcmNo)
+        Public Sub DeleteData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
+            MsDbFun.Exec(trtmp, "DELETE FROM actMainProdDtl WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=0", intDefYear, intDefAcmNo)
         End Sub
     End Class
 End Namespace

@@ -1,15 +1,21 @@
 Imports System.Data
 Imports ToolsFun
 
-Namespace DB.BasicData.DAT
+' The pages call DB.BasicData.DAT.BasicData.GetStaffDataForDDL, and some import both DB.BasicData.DAT
+' and DB.LSBAct.DAT to call DB.LSBAct.DAT.BasicData.CheckSession as BasicData.CheckSession. A class
+' named BasicData here would make that name ambiguous; a namespace holding a module does not.
+Namespace DB.BasicData.DAT.BasicData
     ''' <summary>Staff of the units.</summary>
-    Public Class BasicData
+    Public Module StaffDT
 
         ''' <summary>Payees of the kind (1 = staff) in the unit as Code (staff no) / Name.</summary>
-        Public Shared Function GetStaffDataForDDL(ByVal intPayKind As Integer, ByVal strDepNo As String) As DataTable
+        Public Function GetStaffDataForDDL(ByVal intPayKind As Integer, ByVal strDepNo As String) As DataTable
             Return MsDbFun.Query(Nothing, "SELECT payCode AS Code, payName AS Name FROM basPayName WHERE payKind=@p0 AND dptCode=@p1 ORDER BY payCode", CStr(intPayKind), strDepNo & "")
         End Function
-    End Class
+    End Module
+End Namespace
+
+Namespace DB.BasicData.DAT
 
     ''' <summary>Base items (基本項目) as Code "kind:code" / Name.</summary>
     Public Class codBaseItems
