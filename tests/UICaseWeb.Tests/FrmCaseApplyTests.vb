@@ -269,6 +269,7 @@ Public Class FrmCaseApplyTests
 
     <Fact>
     Public Sub Job8_HandOverOpensAddWithTheHandedAmountAndLinksTheTransferRecord()
+        Browser.Rows("UPDATE actmaintrl SET acmno=NULL WHERE acmyear=@p0 AND acmtrlno=1", Year)
         Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOver.aspx")
         Dim trlNo = CInt(b.Fields("txt_acmTrlNo"))
         Dim trl = Row("SELECT * FROM actmaintrl WHERE acmyear=@p0 AND acmtrlno=@p1", Year, trlNo)
