@@ -116,3 +116,26 @@ CREATE TABLE actPayGrpItem (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int
   acpPayNo1 int NOT NULL, atkCode varchar(10) NOT NULL, atiNo int NOT NULL,
   PRIMARY KEY (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, atkCode, atiNo))
 GO
+-- Re-signs (再簽) of a case, numbered acmNo1 from 1 under (acmYear, acmNo); acmWordNum and acmBgtUnitNo are the case's.
+-- The Doc/Separate/Allowance/EtcPayment/AutoBid/AutoPrePay flags are the re-sign's options, "1"/"0".
+CREATE TABLE actMain1 (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL, acmWordNum varchar(20) NULL, acmMonth int NULL,
+  acmMarkDate datetime NULL, acmWorkUnitNo varchar(10) NULL, acmBgtUnitNo varchar(10) NULL, acmWorkUserNo nvarchar(20) NULL,
+  acmMoney money NULL, acmMemo nvarchar(200) NULL, acmDocFlag varchar(1) NULL, acmSeparateFlag varchar(1) NULL, acmAllowanceFlag varchar(1) NULL,
+  acmEtcPayment varchar(1) NULL, acmAutoBidFlag varchar(1) NULL, acmAutoPrePayFlag varchar(1) NULL,
+  acmPassFlag varchar(1) NULL, acmPassDate datetime NULL, acmPassUser nvarchar(30) NULL, acmPassMemo nvarchar(200) NULL,
+  acmUnitPassFlag varchar(1) NULL, acmUnitPassDate datetime NULL, acmUnitPassUser nvarchar(30) NULL,
+  acmCreateDate datetime NULL, acmCreateUser nvarchar(30) NULL, PRIMARY KEY (acmYear, acmNo, acmNo1))
+GO
+-- Budget-visa lines of a re-sign: acvNo is the case's line (actVisa) the money is added to, with its unit, plan and outlay;
+-- acmNoPrv the case (acmNo) the re-sign hangs under.
+CREATE TABLE actVisa1 (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL, acvNo int NOT NULL, acvBgtDepCode varchar(10) NULL,
+  acvPlanCode varchar(20) NULL, codCodeVer int NULL, oulOutlayCode varchar(10) NULL, acvMemo nvarchar(200) NULL, acvMoney money NULL,
+  acmNoPrv int NULL, PRIMARY KEY (acmYear, acmNo, acmNo1, acvNo))
+GO
+-- Ready flag of a re-sign once the accounting office has approved it.
+CREATE TABLE actMain1Stage (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL, amsReadyFlag varchar(1) NULL, amsReadyDate datetime NULL,
+  PRIMARY KEY (acmYear, acmNo, acmNo1))
+GO
+-- A payment's lines carry the re-sign they pay (0 = the case itself).
+ALTER TABLE actPayVisa ADD acmNo1 int NOT NULL DEFAULT 0
+GO

@@ -61,6 +61,40 @@ Namespace DB.ActComFun.DAT
             strWorkUnitNo = dt.Rows(0)("UnitNo") & ""
             Return "OK"
         End Function
+
+        ''' <summary>
+        ''' Finds "動支編號" or "動支編號-再簽次號" for the re-sign page's quick search, as
+        ''' ChkSearchAcmWordNumM finds the case (of any kind, as the page lists them), and a given
+        ''' re-sign must exist. "OK" with the unit the sort list filters on, the case's month and the
+        ''' pass state the mode's list shows it under ("1" passed, "0" not: the re-sign's, or the
+        ''' lowest of the case's re-signs), or the message.
+        ''' </summary>
+        Public Function ChkSearchAcmWordNumM1(ByVal intYear As Integer, ByVal strSearch As String, ByVal strModFlag As String, ByVal strDepNo As String, _
+                                              ByVal strKidNum As String, ByVal strBgtKind As String, ByVal strBaseKidNum As String, ByVal strLoadSortDepFlag As String, _
+                                              ByVal strShowNotUnitPass As String, ByRef strGroup As String, ByRef intMonth As Integer, ByRef strPassKind As String) As String
+            Dim strWordNum As String = "", intAcmNo, intSMonth As Integer
+            Dim strMsg As String = ChkSearchAcmWordNumM(intYear, strSearch, strModFlag, strDepNo, Nothing, strBgtKind, Nothing, _
+                                                        strLoadSortDepFlag, strShowNotUnitPass, strWordNum, intAcmNo, intMonth, intSMonth, strGroup)
+            If strMsg <> "OK" Then Return strMsg
+            Dim strParts() As String = (strSearch & "").Split("-"c)
+            Dim intAcmNo1 As Integer = If(strParts.Length > 1, CInt(Val(strParts(1))), -1)
+            If intAcmNo1 > 0 AndAlso CInt(MsDbFun.Scalar(Nothing, "SELECT COUNT(*) FROM actMain1 WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2", intYear, intAcmNo, intAcmNo1)) = 0 Then
+                Return "找不到 " & strSearch & " 該筆資料。"
+            End If
+            Dim strFlagSql As String = "SELECT MIN(ISNULL(acmUnitPassFlag,'0')) FROM actMain1"
+            If strModFlag = "2" Then strFlagSql = "SELECT MIN(ISNULL(acmPassFlag,'0')) FROM actMain1"
+            If strModFlag = "3" Then strFlagSql = "SELECT MIN(ISNULL(acmProdAssFlag,'0')) FROM actMainProd"
+            strPassKind = MsDbFun.Scalar(Nothing, strFlagSql & " WHERE acmYear=@p0 AND acmNo=@p1 AND (@p2<0 OR acmNo1=@p2)", intYear, intAcmNo, intAcmNo1) & ""
+            If strPassKind = "" Then strPassKind = "0"
+            Return "OK"
+        End Function
+
+        ''' <summary>The work unit of the re-sign "動支編號-再簽次號"; "" when there is no such re-sign.</summary>
+        Public Function GetM1AcmWorkUnitNoData(ByVal intYear As Integer, ByVal strSearch As String) As String
+            Dim strParts() As String = (strSearch & "-").Split("-"c)
+            Return MsDbFun.Scalar(Nothing, "SELECT MAX(acmWorkUnitNo) FROM actMain1 WHERE acmYear=@p0 AND acmWordNum=@p1 AND acmNo1=@p2", _
+                                  intYear, strParts(0).Trim(), CInt(Val(strParts(1)))) & ""
+        End Function
     End Module
 
     ''' <summary>States of a case's later stages.</summary>

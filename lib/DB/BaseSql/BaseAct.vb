@@ -72,8 +72,9 @@ Namespace DB.BaseSql.DAT
         ''' and a pass text, main table aliased M. An argument left at its default does not filter:
         ''' intAcmNo -1, strAcmWordNum Nothing, months 0 (an end month 0 has no upper bound), units
         ''' Nothing. strWhereTxt is appended to the conditions as it is, strOrderTxt is the order.
-        ''' intStage is the stage level: 0 the case itself (actMain); the re-sign (1) and bid (2)
-        ''' stages select their own tables into the same shape.
+        ''' intStage is the stage level: 0 the case itself (actMain); 1 the cases with their re-signs
+        ''' (actMain1), newest first, the re-signs' work unit as MA.assWorkUnitNo; the bid (2) stage
+        ''' selects its own tables.
         ''' </summary>
         Public Function GetAllActMainDT(ByVal intYear As Integer, Optional ByVal strKidNum As String = Nothing, Optional ByVal objP3 As Object = Nothing, _
                                         Optional ByVal intAcmNo As Integer = -1, Optional ByVal strAcmWordNum As String = Nothing, _
@@ -105,6 +106,15 @@ Namespace DB.BaseSql.DAT
                         " FROM actMain M LEFT JOIN codDepartName D ON D.dptCode=M.acmWorkUnitNo LEFT JOIN codDepartName RD ON RD.dptCode=M.acmRequireDepCode" & _
                         " LEFT JOIN codBaseItems BI ON BI.baiKindCode=M.acmBaseItemsKindCode AND BI.baiCode=M.acmProdDepCode" & _
                         " LEFT JOIN codVisaKind VK ON VK.vskCode=M.acmVisaKindCode LEFT JOIN codProdMethod PM ON PM.pcmCode=M.acmProdMethodCode"
+                Case 1
+                    ' One row per case with its re-signs (MA: their count, money and work unit) and its rows of the later stages.
+                    strSql = "SELECT M.acmYear, M.acmNo, M.acmKidNum, M.acmMonth, M.acmWordNum, M.acmWordNumSubNo, CONVERT(varchar, M.acmMarkDate, 111) AS acmMarkDate," & _
+                        " M.acmMoney, M.acmMemo, D.dptName AS DepName, M.acmWorkUnitNo, M.acmWorkUserNo, ISNULL(MA.ReSignCnt,0) AS ReSignCnt, MA.ReSignMoney," & _
+                        " (SELECT COUNT(*) FROM actMain2 B WHERE B.acmYear=M.acmYear AND B.acmNo=M.acmNo) AS BidCnt," & _
+                        " (SELECT COUNT(*) FROM actPay P WHERE P.acmYear=M.acmYear AND P.acmNo=M.acmNo) AS PayCnt" & _
+                        If(strField & "" = "", "", ", " & strField) & _
+                        " FROM actMain M LEFT JOIN codDepartName D ON D.dptCode=M.acmWorkUnitNo LEFT JOIN (SELECT acmYear, acmNo, MAX(acmWorkUnitNo) AS assWorkUnitNo," & _
+                        " COUNT(*) AS ReSignCnt, SUM(acmMoney) AS ReSignMoney FROM actMain1 GROUP BY acmYear, acmNo) MA ON MA.acmYear=M.acmYear AND MA.acmNo=M.acmNo"
             End Select
             Dim lstVals As New ArrayList From {intYear}
             strSql &= " WHERE M.acmYear=@p0"
@@ -115,7 +125,7 @@ Namespace DB.BaseSql.DAT
             If intEMonth > 0 Then strSql &= " AND M.acmMonth<=@p" & lstVals.Add(intEMonth)
             If strWorkUnitNo & "" <> "" Then strSql &= " AND M.acmWorkUnitNo=@p" & lstVals.Add(strWorkUnitNo)
             If strBgtUnitNo & "" <> "" Then strSql &= " AND ISNULL(M.acmBgtUnitNo, M.acmWorkUnitNo)=@p" & lstVals.Add(strBgtUnitNo)
-            strSql &= " " & strWhereTxt & " ORDER BY " & If(strOrderTxt & "" = "", "M.acmNo", strOrderTxt)
+            strSql &= " " & strWhereTxt & " ORDER BY " & If(strOrderTxt & "" = "", If(intStage = 1, "M.acmNo DESC", "M.acmNo"), strOrderTxt)
             Return MsDbFun.Query(Nothing, strSql, lstVals.ToArray())
         End Function
 
@@ -179,13 +189,15 @@ Namespace DB.BaseSql.DAT
 
         ''' <summary>
         ''' Writes the case's ready flag into its stage table ("1" once the accounting office has
-        ''' approved it), from the main table's pass flag.
+        ''' approved it), from the main table's pass flag; for the re-signs ("actMain1") that of
+        ''' re-sign intAcmNo1.
         ''' </summary>
         Public Sub UpdateActReadyFlag(ByVal strStageTable As String, ByVal strMainTable As String, ByVal intYear As Integer, ByVal intAcmNo As Integer, _
                                       ByVal intAcmNo1 As Integer, Optional ByVal intAcmNo2 As Integer = 0)
-            MsDbFun.Exec(Nothing, "DELETE FROM " & strStageTable & " WHERE acmYear=@p0 AND acmNo=@p1;" & _
-                         " INSERT INTO " & strStageTable & " (acmYear, acmNo, amsReadyFlag, amsReadyDate) SELECT acmYear, acmNo," & _
-                         " CASE WHEN ISNULL(acmPassFlag,'0')='1' THEN '1' ELSE '0' END, GETDATE() FROM " & strMainTable & " WHERE acmYear=@p0 AND acmNo=@p1", intYear, intAcmNo)
+            Dim strNo1 As String = If(strMainTable = "actMain1", " AND acmNo1=@p2", ""), strCol As String = If(strNo1 = "", "", " acmNo1,")
+            MsDbFun.Exec(Nothing, "DELETE FROM " & strStageTable & " WHERE acmYear=@p0 AND acmNo=@p1" & strNo1 & ";" & _
+                         " INSERT INTO " & strStageTable & " (acmYear, acmNo," & strCol & " amsReadyFlag, amsReadyDate) SELECT acmYear, acmNo," & strCol & _
+                         " CASE WHEN ISNULL(acmPassFlag,'0')='1' THEN '1' ELSE '0' END, GETDATE() FROM " & strMainTable & " WHERE acmYear=@p0 AND acmNo=@p1" & strNo1, intYear, intAcmNo, intAcmNo1)
         End Sub
 
         ''' <summary>The same ready flag on the bid and the temporary payment the case wrote itself, from their own pass flags.</summary>

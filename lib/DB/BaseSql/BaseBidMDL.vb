@@ -6,19 +6,21 @@ Namespace DB.BaseSql.DAT
     Public Module BaseBidMDL
 
         ''' <summary>
-        ''' Writes the case's automatic bid award: the next acmNo2 under (acmNo, acmNo1) in actMain2
-        ''' with the case's money, memo, units and approvals, and its budget-visa lines in actVisa2.
+        ''' Writes the automatic bid award of the case (acmNo1 0) or of its re-sign acmNo1: the next
+        ''' acmNo2 under (acmNo, acmNo1) in actMain2 with the money, memo, units and approvals of the
+        ''' case (actMain) or re-sign (actMain1), and their budget-visa lines in actVisa2.
         ''' </summary>
         Public Sub SaveAutoBidData(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intAcmNo1 As Integer, _
                                    Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, Optional ByVal cn As SqlConnection = Nothing)
             Dim intAcmNo2 As Integer = CInt(MsDbFun.Scalar(tr, "SELECT ISNULL(MAX(acmNo2),0)+1 FROM actMain2 WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2", intYear, intAcmNo, intAcmNo1))
+            Dim strSub As String = If(intAcmNo1 > 0, "1", ""), strNo1 As String = If(intAcmNo1 > 0, " AND acmNo1=@p2", "")
             MsDbFun.Exec(tr, "INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmWordNum, acmMarkDate, acmMoney, acmMemo, acmWorkUnitNo, acmBgtUnitNo," & _
                          " acmAutoBidFlag, acmPassFlag, acmPassDate, acmPassUser, acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser)" & _
                          " SELECT acmYear, acmNo, @p2, @p3, acmWordNum, acmMarkDate, acmMoney, acmMemo, acmWorkUnitNo, acmBgtUnitNo, '1', acmPassFlag, acmPassDate," & _
-                         " acmPassUser, acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser FROM actMain WHERE acmYear=@p0 AND acmNo=@p1;" & _
+                         " acmPassUser, acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser FROM actMain" & strSub & " WHERE acmYear=@p0 AND acmNo=@p1" & strNo1 & ";" & _
                          " INSERT INTO actVisa2 (acmYear, acmNo, acmNo1, acmNo2, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv)" & _
                          " SELECT acmYear, acmNo, @p2, @p3, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv" & _
-                         " FROM actVisa WHERE acmYear=@p0 AND acmNo=@p1", intYear, intAcmNo, intAcmNo1, intAcmNo2)
+                         " FROM actVisa" & strSub & " WHERE acmYear=@p0 AND acmNo=@p1" & strNo1, intYear, intAcmNo, intAcmNo1, intAcmNo2)
         End Sub
 
         ''' <summary>Deletes the automatic bid award under (acmNo, acmNo1) and its lines.</summary>

@@ -6,27 +6,28 @@ Namespace DB.BaseSql.DAT
     Public Module BasePayMDL
 
         ''' <summary>
-        ''' Writes the case's automatic temporary payment: pay no intPayNo of the case's year in
-        ''' actPay with the case's money, memo and approvals, and the case's budget-visa lines as its
-        ''' lines in actPayVisa.
+        ''' Writes the automatic temporary payment of the case (acmNo1 0) or of its re-sign acmNo1:
+        ''' pay no intPayNo of the case's year in actPay with the money, memo and approvals of the
+        ''' case (actMain) or re-sign (actMain1), and their budget-visa lines as its lines in actPayVisa.
         ''' </summary>
         Public Sub SaveAutoTempPay(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intAcmNo1 As Integer, ByVal intP4 As Integer, _
                                    ByVal intP5 As Integer, ByVal intPayNo As Integer, Optional ByVal cmd As SqlCommand = Nothing, _
                                    Optional ByVal tr As SqlTransaction = Nothing, Optional ByVal cn As SqlConnection = Nothing)
+            Dim strSub As String = If(intAcmNo1 > 0, "1", ""), strNo1 As String = If(intAcmNo1 > 0, " AND acmNo1=@p2", "")
             MsDbFun.Exec(tr, "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpMoney, acpMemo, acpAutoFlag, acpUnitPassFlag," & _
                          " acpUnitPassDate, acpUnitPassUser, acpPassFlag, acpPassDate, acpPassUser) SELECT acmYear, acmNo, acmYear, @p3, @p2, acmMoney, acmMemo, '1'," & _
-                         " acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser, acmPassFlag, acmPassDate, acmPassUser FROM actMain WHERE acmYear=@p0 AND acmNo=@p1;" & _
-                         " INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv)" & _
-                         " SELECT acmYear, acmNo, acmYear, @p3, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv" & _
-                         " FROM actVisa WHERE acmYear=@p0 AND acmNo=@p1", intYear, intAcmNo, intAcmNo1, intPayNo)
+                         " acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser, acmPassFlag, acmPassDate, acmPassUser FROM actMain" & strSub & " WHERE acmYear=@p0 AND acmNo=@p1" & strNo1 & ";" & _
+                         " INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv)" & _
+                         " SELECT acmYear, acmNo, acmYear, @p3, @p2, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv" & _
+                         " FROM actVisa" & strSub & " WHERE acmYear=@p0 AND acmNo=@p1" & strNo1, intYear, intAcmNo, intAcmNo1, intPayNo)
         End Sub
 
-        ''' <summary>Deletes the automatic temporary payment intPayNo of the case and its lines.</summary>
+        ''' <summary>Deletes the automatic temporary payment intPayNo of the case's re-sign intAcmNo1 (0: the case's own) and its lines.</summary>
         Public Sub DeleteAutoTempPay(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intAcmNo1 As Integer, ByVal intPayNo As Integer, _
                                      Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, Optional ByVal cn As SqlConnection = Nothing)
             MsDbFun.Exec(tr, "DELETE FROM actPayVisa WHERE acmYear=@p0 AND acmNo=@p1 AND acpPayYear=@p0 AND acpPayNo=@p2 AND EXISTS (SELECT * FROM actPay P" & _
-                         " WHERE P.acmYear=@p0 AND P.acmNo=@p1 AND P.acpPayYear=@p0 AND P.acpPayNo=@p2 AND P.acpAutoFlag='1');" & _
-                         " DELETE FROM actPay WHERE acmYear=@p0 AND acmNo=@p1 AND acpPayYear=@p0 AND acpPayNo=@p2 AND acpAutoFlag='1'", intYear, intAcmNo, intPayNo)
+                         " WHERE P.acmYear=@p0 AND P.acmNo=@p1 AND P.acpPayYear=@p0 AND P.acpPayNo=@p2 AND P.acpAutoFlag='1' AND ISNULL(P.acmNo1,0)=@p3);" & _
+                         " DELETE FROM actPay WHERE acmYear=@p0 AND acmNo=@p1 AND acpPayYear=@p0 AND acpPayNo=@p2 AND acpAutoFlag='1' AND ISNULL(acmNo1,0)=@p3", intYear, intAcmNo, intPayNo, intAcmNo1)
         End Sub
 
         ' " AND ISNULL(acmNo1,0)=.." when intAcmNo1 is 0 or more.

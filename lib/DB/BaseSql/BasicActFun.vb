@@ -1,3 +1,4 @@
+Imports System.Data.SqlClient
 Imports ToolsFun
 
 Namespace DB.BaseSql.DAT
@@ -11,6 +12,19 @@ Namespace DB.BaseSql.DAT
             Dim strMax As String = MsDbFun.Scalar(Nothing, "SELECT MAX(acmWordNum) FROM actMain WHERE acmYear=@p0 AND acmWordNum LIKE @p1", intYear, intYear & "_____") & ""
             Return intYear & Format(CInt(Val(Mid(strMax, CStr(intYear).Length + 1))) + 1, "00000")
         End Function
+
+        ''' <summary>
+        ''' Checks, within the saving transaction, the money the work unit has on the 動支編號: the
+        ''' case's and its re-signs' money of that unit together may not fall below 0 (a re-sign may
+        ''' take money back, not more than there is). Throws with the message otherwise.
+        ''' </summary>
+        Public Shared Sub ChkWorkDepMoney(ByVal intYear As Integer, ByVal strAcmWordNum As String, ByVal strWorkUnitNo As String, _
+                                          Optional ByVal cn As SqlConnection = Nothing, Optional ByVal cmd As SqlCommand = Nothing, _
+                                          Optional ByVal tr As SqlTransaction = Nothing)
+            Dim dblMoney As Double = Val(MsDbFun.Scalar(tr, "SELECT ISNULL((SELECT SUM(acmMoney) FROM actMain WHERE acmYear=@p0 AND acmWordNum=@p1 AND acmWorkUnitNo=@p2),0)" & _
+                " + ISNULL((SELECT SUM(acmMoney) FROM actMain1 WHERE acmYear=@p0 AND acmWordNum=@p1 AND acmWorkUnitNo=@p2),0)", intYear, strAcmWordNum & "", strWorkUnitNo & "") & "")
+            If dblMoney < 0 Then Throw New ApplicationException("動支編號 " & strAcmWordNum & " 承辦單位的動支金額合計(" & Format(dblMoney, "#,0") & ")不可小於 0。")
+        End Sub
     End Class
 
     ''' <summary>Checks on the budget data of a case.</summary>
