@@ -106,7 +106,7 @@ Namespace AppCtrls
         End Property
 
         Private Function LoadLines() As DataTable
-            Return MsDbFun.Query(Nothing, "SELECT apdName, apdQty, apdPrice, apdMoney FROM actMainProdDtl WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=0 ORDER BY apdNo", intDefYear, intDefAcmNo)
+            Return MsDbFun.Query(Nothing, "SELECT apdName, apdQty, apdPrice, apdMoney FROM actMainProdDtl WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2 ORDER BY apdNo", intDefYear, intDefAcmNo, intDefAcmNo1)
         End Function
 
         Private Function IsEditing() As Boolean
@@ -157,7 +157,7 @@ Namespace AppCtrls
         Private Sub UCProdApply_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
             If Not IsEditing() Then
                 Lines = LoadLines()
-                Dim dt As DataTable = MsDbFun.Query(Nothing, "SELECT acmProdFac1, acmProdFac2, acmProdFac3, acmProdFac FROM actMainProd WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=0", intDefYear, intDefAcmNo)
+                Dim dt As DataTable = MsDbFun.Query(Nothing, "SELECT acmProdFac1, acmProdFac2, acmProdFac3, acmProdFac FROM actMainProd WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2", intDefYear, intDefAcmNo, intDefAcmNo1)
                 Dim objFac() As TextBox = {TBFac1, TBFac2, TBFac3, TBFac}
                 For i As Integer = 0 To 3
                     objFac(i).Text = If(dt.Rows.Count > 0, dt.Rows(0)(i) & "", "")
@@ -175,13 +175,21 @@ Namespace AppCtrls
             Dim i As Integer = 0
             For Each dr As DataRow In Lines.Rows
                 i += 1
-                MsDbFun.Exec(trtmp, "INSERT INTO actMainProdDtl (acmYear, acmNo, acmNo1, apdNo, apdName, apdQty, apdPrice, apdMoney) VALUES (@p0, @p1, 0, @p2, @p3, @p4, @p5, @p6)", _
-                             intDefYear, intDefAcmNo, i, dr("apdName"), dr("apdQty"), dr("apdPrice"), dr("apdMoney"))
+                MsDbFun.Exec(trtmp, "INSERT INTO actMainProdDtl (acmYear, acmNo, acmNo1, apdNo, apdName, apdQty, apdPrice, apdMoney) VALUES (@p0, @p1, @p7, @p2, @p3, @p4, @p5, @p6)", _
+                             intDefYear, intDefAcmNo, i, dr("apdName"), dr("apdQty"), dr("apdPrice"), dr("apdMoney"), intDefAcmNo1)
             Next
         End Sub
 
         Public Sub DeleteData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
-            MsDbFun.Exec(trtmp, "DELETE FROM actMainProdDtl WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=0", intDefYear, intDefAcmNo)
+            MsDbFun.Exec(trtmp, "DELETE FROM actMainProdDtl WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2", intDefYear, intDefAcmNo, intDefAcmNo1)
         End Sub
+
+        ' The re-sign page: the re-sign whose lines are shown and written (0, the default, is the case itself).
+        Private intDefAcmNo1 As Integer
+        Public WriteOnly Property SetDefAcmNo1 As Integer
+            Set(ByVal value As Integer)
+                intDefAcmNo1 = value
+            End Set
+        End Property
     End Class
 End Namespace
