@@ -69,3 +69,11 @@ GO
 INSERT INTO actMainTrl (acmYear, acmTrlNo, acmTrlMemo, acmTrlMoney, acmNo)
  SELECT YEAR(GETDATE()) - 1911, T.n, T.m, T.v, NULL FROM (VALUES (1, N'出差旅費轉入', 3600), (2, N'加班費轉入', 5200)) T(n, m, v)
 GO
+-- The re-sign page's menu entries (applicant, mod=5 unit accountant, mod=3 supervisor, mod=2 accounting office), over the
+-- cases of every kind; with the procurement sub-forms (kind Prod) and the case pages' attachment kind (alias 簽案).
+INSERT INTO sysMenu (PK_MnuNo, mnuName, mnuAlias, mnuUrl, mnuMode) VALUES
+ (30, N'再簽申請', N'簽案', 'FrmCaseSubApply.aspx', 'mod=1&AcmKidNum=Prod&HisListFlag=9&LoadSortDepFlag=0&EnableMarkDate=1'),
+ (31, N'再簽單位會計審核', N'簽案', 'FrmCaseSubApply.aspx', 'mod=5&AcmKidNum=Prod&HisListFlag=0&LoadSortDepFlag=1'),
+ (32, N'再簽主管審核', N'簽案', 'FrmCaseSubApply.aspx', 'mod=3&AcmKidNum=Prod&HisListFlag=0'),
+ (33, N'再簽會計室審核', N'簽案', 'FrmCaseSubApply.aspx', 'mod=2&AcmKidNum=Prod&HisListFlag=0&ShowNotUnitPass=0')
+GO

@@ -866,8 +866,7 @@ Public Class FrmCaseSubApply
                     Val(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(11).Text) > 0 Then
 
                     If strAutoBid = "1" And Val(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(11).Text) = 0 Or strAutoTmpPay = "1" Then
-                        BtnDelete.Enabled = True
-                        BtnEdit.Enabled = True
+                        '自動開標或自動暫付的資料不鎖定，審核所設定的照舊
                     Else
                         BtnDelete.Enabled = False
                         BtnEdit.Enabled = False
