@@ -8,16 +8,16 @@ Public Class FrmCaseApplyTests
     Private Shared ReadOnly Year As Integer = Date.Today.Year - 1911
     Private Const Clerk = "簽案申請", Supervisor = "簽案單位主管審核", Secretary = "簽案秘書室確認", Accounting = "簽案會計室審核"
 
-    Private Shared Function Tag() As String
+    Friend Shared Function Tag() As String
         Return "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
 
-    Private Shared Function PostTarget(a As HtmlNode) As String
+    Friend Shared Function PostTarget(a As HtmlNode) As String
         Return Regex.Match(HtmlEntity.DeEntitize(a.GetAttributeValue("href", "")), "__doPostBack\('([^']*)'").Groups(1).Value
     End Function
 
     ''' <summary>The grid's case rows as cell texts; a row's select link gives its postback target instead.</summary>
-    Private Shared Function Grid(b As Browser) As List(Of String())
+    Friend Shared Function Grid(b As Browser) As List(Of String())
         Dim rows As New List(Of String())
         For Each tr In b.Doc.GetElementbyId("DataGrid1").SelectNodes("tr")
             Dim cells = tr.SelectNodes("td")
@@ -27,12 +27,12 @@ Public Class FrmCaseApplyTests
         Return rows
     End Function
 
-    Private Shared Function GridLink(b As Browser, text As String) As String
+    Friend Shared Function GridLink(b As Browser, text As String) As String
         Return PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) HtmlEntity.DeEntitize(a.InnerText) = text))
     End Function
 
     ''' <summary>The acmNo of the case the form shows (TBAcmWordNum's tooltip).</summary>
-    Private Shared Function Current(b As Browser) As String
+    Friend Shared Function Current(b As Browser) As String
         Return b.Doc.GetElementbyId("TBAcmWordNum").GetAttributeValue("title", "")
     End Function
 
@@ -40,16 +40,16 @@ Public Class FrmCaseApplyTests
         Return CInt(b.Doc.GetElementbyId("LBRecordCnt").InnerText)
     End Function
 
-    Private Shared Function Disabled(b As Browser, id As String) As Boolean
+    Friend Shared Function Disabled(b As Browser, id As String) As Boolean
         Return b.Doc.GetElementbyId(id).Attributes.Contains("disabled")
     End Function
 
-    Private Shared Function Row(sql As String, ParamArray values() As Object) As Dictionary(Of String, Object)
+    Friend Shared Function Row(sql As String, ParamArray values() As Object) As Dictionary(Of String, Object)
         Return Browser.Rows(sql, values).Single()
     End Function
 
     ''' <summary>The row's values of the columns as text, joined by "|" (amounts without trailing zeros).</summary>
-    Private Shared Function Vals(r As Dictionary(Of String, Object), ParamArray cols() As String) As String
+    Friend Shared Function Vals(r As Dictionary(Of String, Object), ParamArray cols() As String) As String
         Return String.Join("|", cols.Select(Function(c) If(TypeOf r(c) Is Decimal, CDec(r(c)).ToString("0.##"), Convert.ToString(r(c)))))
     End Function
 

@@ -1,62 +1,21 @@
-Imports System.Text.RegularExpressions
-Imports HtmlAgilityPack
 Imports Jint
 Imports Xunit
+Imports UICaseWeb.Tests.FrmCaseApplyTests
 
 ''' <summary>FrmCaseSubApply (再簽): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
 Public Class FrmCaseSubApplyTests
     Private Shared ReadOnly Year As Integer = Date.Today.Year - 1911
     Private Const Entry = "再簽申請", UnitAcc = "再簽單位會計審核", Supervisor = "再簽主管審核", Accounting = "再簽會計室審核"
 
-    Private Shared Function Tag() As String
-        Return "S" & Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
-    Private Shared Function PostTarget(a As HtmlNode) As String
-        Return Regex.Match(HtmlEntity.DeEntitize(a.GetAttributeValue("href", "")), "__doPostBack\('([^']*)'").Groups(1).Value
-    End Function
-
-    ''' <summary>The grid's case rows as cell texts; a row's select link gives its postback target instead.</summary>
-    Private Shared Function Grid(b As Browser) As List(Of String())
-        Dim rows As New List(Of String())
-        For Each tr In b.Doc.GetElementbyId("DataGrid1").SelectNodes("tr")
-            Dim cells = tr.SelectNodes("td")
-            If cells Is Nothing OrElse cells.Count <> 9 OrElse Not Integer.TryParse(cells(2).InnerText, Nothing) Then Continue For
-            rows.Add(cells.Select(Function(c) If(c.SelectSingleNode("a") Is Nothing, HtmlEntity.DeEntitize(c.InnerText).Trim(), PostTarget(c.SelectSingleNode("a")))).ToArray())
-        Next
-        Return rows
-    End Function
-
     Private Shared Function Nos(b As Browser) As List(Of String)
         Return Grid(b).Select(Function(r) r(2)).ToList()
-    End Function
-
-    ''' <summary>The acmNo of the case the form shows (TBAcmWordNum's tooltip).</summary>
-    Private Shared Function Current(b As Browser) As String
-        Return b.Doc.GetElementbyId("TBAcmWordNum").GetAttributeValue("title", "")
-    End Function
-
-    Private Shared Function Disabled(b As Browser, id As String) As Boolean
-        Return b.Doc.GetElementbyId(id).Attributes.Contains("disabled")
-    End Function
-
-    Private Shared Function Checked(b As Browser, id As String) As Boolean
-        Return b.Doc.GetElementbyId(id).Attributes.Contains("checked")
-    End Function
-
-    Private Shared Function Row(sql As String, ParamArray values() As Object) As Dictionary(Of String, Object)
-        Return Browser.Rows(sql, values).Single()
-    End Function
-
-    Private Shared Function Vals(r As Dictionary(Of String, Object), ParamArray cols() As String) As String
-        Return String.Join("|", cols.Select(Function(c) If(TypeOf r(c) Is Decimal, CDec(r(c)).ToString("0.##"), Convert.ToString(r(c)))))
     End Function
 
     Private Shared Function ReSign(no As Integer, no1 As Integer) As Dictionary(Of String, Object)
         Return Row("SELECT * FROM actmain1 WHERE acmyear=@p0 AND acmno=@p1 AND acmno1=@p2", Year, no, no1)
     End Function
 
-    ''' <summary>Rows of the table under the case's re-sign (actPayVisa: through its payment).</summary>
+    ''' <summary>Rows of the table under the case's re-sign no1 (0: the case itself).</summary>
     Private Shared Function Count(table As String, no As Integer, no1 As Integer) As Integer
         Return CInt(Row("SELECT count(*) AS n FROM " & table & " WHERE acmyear=@p0 AND acmno=@p1 AND COALESCE(acmno1,0)=@p2", Year, no, no1)("n"))
     End Function
@@ -112,7 +71,7 @@ Public Class FrmCaseSubApplyTests
         Assert.Equal(CInt(Row(own, Year, Date.Today.Month)("n")), CInt(b.Doc.GetElementbyId("LBRecordCnt").InnerText))
         Assert.Equal(mine.AsEnumerable().Reverse().Take(10).Select(Function(n) n.ToString()), Nos(b))
         Assert.Equal(mine(10).ToString(), Current(b))
-        b.PostBack(PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) a.InnerText = "2")))
+        b.PostBack(GridLink(b, "2"))
         Assert.Equal(mine(0).ToString(), Nos(b)(0))
         Assert.DoesNotContain(other.ToString(), Nos(b))
         b.Fields("DDLSortMonth") = "1" : b.PostBack("DDLSortMonth")
