@@ -88,6 +88,12 @@ Public Class FrmCaseSubApplyTests
         Assert.Equal("30", b.Doc.GetElementbyId("UCActVisa1_LBTotal").InnerText)
         b.Fields("UCActMain1$DDLAcmNo1") = "1" : b.PostBack("UCActMain1$DDLAcmNo1")
         Assert.Equal("20", b.Doc.GetElementbyId("UCActVisa1_LBTotal").InnerText)
+        ' The accounting office starts on its own unit and may choose any.
+        b = Browser.SignIn(5).OpenMenu(Accounting)
+        Assert.Equal(("", "02"), (b.Options("DDLSortDep")(0).Value, b.Fields("DDLSortDep")))
+        Assert.DoesNotContain(mine(10).ToString(), Nos(b))
+        b.Fields("DDLSortDep") = "03" : b.PostBack("DDLSortDep")
+        Assert.Equal(mine(10).ToString(), Nos(b)(0))
         For Each path In {"/src/FrmCaseSubApply.aspx", "/src/FrmCaseSubApply.aspx?MenuID=999"}
             b.Open(path)
             Assert.Equal({"您沒有權限進入此單元。"}, b.Alerts())
