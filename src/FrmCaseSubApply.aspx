@@ -55,7 +55,7 @@
         <asp:BoundColumn DataField="DepName" HeaderText="承辦單位" />
         <asp:BoundColumn DataField="acmWorkUserNo" HeaderText="經辦" />
         <asp:BoundColumn DataField="acmMemo" HeaderText="事由" />
-        <asp:BoundColumn DataField="ReSignMoney" Visible="False" />
+        <asp:BoundColumn DataField="acmYear" Visible="False" />
         <asp:BoundColumn DataField="BidCnt" Visible="False" />
         <asp:BoundColumn DataField="PayCnt" Visible="False" />
       </Columns>

@@ -107,14 +107,14 @@ Namespace DB.BaseSql.DAT
                         " LEFT JOIN codBaseItems BI ON BI.baiKindCode=M.acmBaseItemsKindCode AND BI.baiCode=M.acmProdDepCode" & _
                         " LEFT JOIN codVisaKind VK ON VK.vskCode=M.acmVisaKindCode LEFT JOIN codProdMethod PM ON PM.pcmCode=M.acmProdMethodCode"
                 Case 1
-                    ' One row per case with its re-signs (MA: their count, money and work unit) and its rows of the later stages.
+                    ' One row per case with its re-signs (MA: their count and work unit) and its rows of the later stages.
                     strSql = "SELECT M.acmYear, M.acmNo, M.acmKidNum, M.acmMonth, M.acmWordNum, M.acmWordNumSubNo, CONVERT(varchar, M.acmMarkDate, 111) AS acmMarkDate," & _
-                        " M.acmMoney, M.acmMemo, D.dptName AS DepName, M.acmWorkUnitNo, M.acmWorkUserNo, ISNULL(MA.ReSignCnt,0) AS ReSignCnt, MA.ReSignMoney," & _
+                        " M.acmMoney, M.acmMemo, D.dptName AS DepName, M.acmWorkUnitNo, M.acmWorkUserNo, ISNULL(MA.ReSignCnt,0) AS ReSignCnt," & _
                         " (SELECT COUNT(*) FROM actMain2 B WHERE B.acmYear=M.acmYear AND B.acmNo=M.acmNo) AS BidCnt," & _
                         " (SELECT COUNT(*) FROM actPay P WHERE P.acmYear=M.acmYear AND P.acmNo=M.acmNo) AS PayCnt" & _
                         If(strField & "" = "", "", ", " & strField) & _
                         " FROM actMain M LEFT JOIN codDepartName D ON D.dptCode=M.acmWorkUnitNo LEFT JOIN (SELECT acmYear, acmNo, MAX(acmWorkUnitNo) AS assWorkUnitNo," & _
-                        " COUNT(*) AS ReSignCnt, SUM(acmMoney) AS ReSignMoney FROM actMain1 GROUP BY acmYear, acmNo) MA ON MA.acmYear=M.acmYear AND MA.acmNo=M.acmNo"
+                        " COUNT(*) AS ReSignCnt FROM actMain1 GROUP BY acmYear, acmNo) MA ON MA.acmYear=M.acmYear AND MA.acmNo=M.acmNo"
             End Select
             Dim lstVals As New ArrayList From {intYear}
             strSql &= " WHERE M.acmYear=@p0"
