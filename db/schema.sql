@@ -116,3 +116,50 @@ CREATE TABLE actPayGrpItem (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int
   acpPayNo1 int NOT NULL, atkCode varchar(10) NOT NULL, atiNo int NOT NULL,
   PRIMARY KEY (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, atkCode, atiNo))
 GO
+-- Payment cases (FrmCaseOther): a case of a kind (actKind) with its own payment, pay no 1 of the case's year in actPay,
+-- whose lines (actPayVisa) use the budget. acmFinal* mark the case finished once its payment is approved.
+ALTER TABLE actMain ADD acmFinalFlag varchar(1) NULL
+GO
+ALTER TABLE actMain ADD acmFinalDate datetime NULL
+GO
+CREATE TABLE actKind (kidNum varchar(10) NOT NULL PRIMARY KEY, kidName nvarchar(50) NOT NULL)
+GO
+-- Payees of a payment, and its ready flag ("1" once the accounting office has approved it).
+CREATE TABLE actPayName (acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL, acpPayYear int NOT NULL, acpPayNo int NOT NULL, apnNo int NOT NULL,
+  payKind char(1) NULL, payCode varchar(10) NULL, payName nvarchar(50) NULL, apnMoney money NULL,
+  PRIMARY KEY (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, apnNo))
+GO
+CREATE TABLE actPayStage (acmYear int NOT NULL, acmNo int NOT NULL, acpPayYear int NOT NULL, acpPayNo int NOT NULL, apsReadyFlag varchar(1) NULL,
+  apsReadyDate datetime NULL, PRIMARY KEY (acmYear, acmNo, acpPayYear, acpPayNo))
+GO
+-- Records other subsystems hand over to be paid: duty pay (值班費, actPayExtra) and short travel (短差費, actPayExtraTrl) with
+-- their amounts, their detail rows (actPayDtlExtra, actPayDtlExtraTrl) and travel rows (actPayDtlTrl); a detail row
+-- carries the payment that pays it (acmNo .. acpPayNo, NULL while unpaid).
+CREATE TABLE actPayExtra (acmYear int NOT NULL, acpExtNo varchar(20) NOT NULL, acpExtMemo nvarchar(100) NULL, acpExtMoney money NULL,
+  PRIMARY KEY (acmYear, acpExtNo))
+GO
+CREATE TABLE actPayExtraTrl (acmYear int NOT NULL, acpExtNo varchar(20) NOT NULL, acpExtMemo nvarchar(100) NULL, acpExtMoney money NULL,
+  PRIMARY KEY (acmYear, acpExtNo))
+GO
+CREATE TABLE actPayDtlExtra (acmYear int NOT NULL, acpExtNo varchar(20) NOT NULL, apdNo int NOT NULL, apdName nvarchar(50) NULL, apdMoney money NULL,
+  acmNo int NULL, acmNo1 int NULL, acpPayYear int NULL, acpPayNo int NULL, PRIMARY KEY (acmYear, acpExtNo, apdNo))
+GO
+CREATE TABLE actPayDtlExtraTrl (acmYear int NOT NULL, acpExtNo varchar(20) NOT NULL, apdNo int NOT NULL, apdName nvarchar(50) NULL, apdMoney money NULL,
+  acmNo int NULL, acmNo1 int NULL, acpPayYear int NULL, acpPayNo int NULL, PRIMARY KEY (acmYear, acpExtNo, apdNo))
+GO
+CREATE TABLE actPayDtlTrl (acmYear int NOT NULL, acpExtNo varchar(20) NOT NULL, apdNo int NOT NULL, apdName nvarchar(50) NULL, apdMoney money NULL,
+  acmNo int NULL, acvNo int NULL, acmNo1 int NULL, acvNo1 int NULL, acpPayYear int NULL, acpPayNo int NULL, acvSubNo int NULL,
+  PRIMARY KEY (acmYear, acpExtNo, apdNo))
+GO
+-- The old accounting system (SentVisaDataToAccSys=1): one disbursement order (撥款單) a month, and the approved payments'
+-- lines sent under it; that system notes its voucher number (accVoucherNo) or that petty cash paid a line (accCashFlag "1").
+CREATE TABLE accExch (accYear int NOT NULL, accExchNo int NOT NULL, accMonth int NOT NULL, accExchDate datetime NULL, PRIMARY KEY (accYear, accExchNo))
+GO
+CREATE TABLE accExchVisa (accYear int NOT NULL, accExchNo int NOT NULL, acmYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL,
+  acpPayYear int NOT NULL, acpPayNo int NOT NULL, acvNo int NOT NULL, acvBgtDepCode varchar(10) NULL, acvPlanCode varchar(20) NULL,
+  codCodeVer int NULL, oulOutlayCode varchar(10) NULL, acvMemo nvarchar(200) NULL, acvMoney money NULL, accVoucherNo varchar(20) NULL,
+  accCashFlag varchar(1) NULL, PRIMARY KEY (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acvNo))
+GO
+-- The budget units (funding units) each user has power over, by power set (usePowerNo, 1 by default).
+CREATE TABLE sysUserDepPower (usrSysNo int NOT NULL, usePowerNo int NOT NULL, dptCode varchar(10) NOT NULL, PRIMARY KEY (usrSysNo, usePowerNo, dptCode))
+GO

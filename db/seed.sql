@@ -69,3 +69,43 @@ GO
 INSERT INTO actMainTrl (acmYear, acmTrlNo, acmTrlMemo, acmTrlMoney, acmNo)
  SELECT YEAR(GETDATE()) - 1911, T.n, T.m, T.v, NULL FROM (VALUES (1, N'出差旅費轉入', 3600), (2, N'加班費轉入', 5200)) T(n, m, v)
 GO
+-- The payment page (FrmCaseOther): case kinds, its menu entries (one per kind for clerks; kind Other also for the
+-- unit supervisor mod=5, the secretary mod=3, the accounting office mod=2, and for one's own cases only), its
+-- attachment kind, the users' budget units, a budget line its tests use, and duty pay and short travel records to hand over.
+INSERT INTO actKind (kidNum, kidName) VALUES ('Case', N'簽案'), ('Other', N'其他報支'), ('Extra', N'值班費'), ('Trl1', N'國內差旅'),
+ ('Trl2', N'國外差旅'), ('STrl', N'短差費'), ('ProdEx', N'採購報支')
+GO
+INSERT INTO sysMenu (PK_MnuNo, mnuName, mnuAlias, mnuUrl, mnuMode) VALUES
+ (10, N'其他報支', N'報支', 'FrmCaseOther.aspx', 'mod=1&AcmKidNum=Other&AllowAdd=1&LoadSortDepFlag=0&EnableMarkDate=1&EnableWorkUserName=1&chkPower=1&ShowPassFlag=1'),
+ (11, N'其他報支單位主管審核', N'報支', 'FrmCaseOther.aspx', 'mod=5&AcmKidNum=Other&AllowAdd=1&LoadSortDepFlag=1&EnableMarkDate=1'),
+ (12, N'其他報支秘書室確認', N'報支', 'FrmCaseOther.aspx', 'mod=3&AcmKidNum=Other&AllowAdd=0&ShowNotUnitPass=0'),
+ (13, N'其他報支會計室審核', N'報支', 'FrmCaseOther.aspx', 'mod=2&AcmKidNum=Other&AllowAdd=1&ShowNotUnitPass=0&EnableMarkDate=1&ShowPassFlag=1'),
+ (14, N'值班費報支', N'報支', 'FrmCaseOther.aspx', 'mod=1&AcmKidNum=Extra&AllowAdd=1&EnableMarkDate=1'),
+ (15, N'國內差旅報支', N'報支', 'FrmCaseOther.aspx', 'mod=1&AcmKidNum=Trl1&AllowAdd=1&EnableMarkDate=1'),
+ (16, N'國外差旅報支', N'報支', 'FrmCaseOther.aspx', 'mod=1&AcmKidNum=Trl2&AllowAdd=1&EnableMarkDate=1'),
+ (17, N'短差費報支', N'報支', 'FrmCaseOther.aspx', 'mod=1&AcmKidNum=STrl&AllowAdd=1&EnableMarkDate=1'),
+ (18, N'採購報支', N'報支', 'FrmCaseOther.aspx', 'mod=1&AcmKidNum=ProdEx&AllowAdd=1&EnableMarkDate=1'),
+ (19, N'其他報支(本人)', N'報支', 'FrmCaseOther.aspx', 'mod=1&AcmKidNum=Other&AllowAdd=1&HisListFlag=9&EnableMarkDate=1')
+GO
+INSERT INTO attKind (atkCode, atkName, atkMenuName) VALUES ('A2', N'報支憑證', N'報支')
+GO
+INSERT INTO attItem (atkCode, atiNo, atiName) VALUES ('A2', 1, N'發票'), ('A2', 2, N'收據'), ('A2', 3, N'領據')
+GO
+INSERT INTO sysUserDepPower (usrSysNo, usePowerNo, dptCode) VALUES (1, 1, '03'), (2, 1, '03'), (3, 1, '03'), (4, 1, '01'),
+ (5, 1, '01'), (5, 1, '02'), (5, 1, '03'), (5, 1, '04')
+GO
+INSERT INTO bgtBudget (bgtYear, bgtDepCode, plnCode, codCodeVer, oulOutlayCode, bgtMonth, bgtMoney)
+ SELECT YEAR(GETDATE()) - 1911, '03', 'P02', 1, '2054', M.m, 3000 FROM (VALUES (1), (2), (3), (4), (5), (6), (7), (8), (9), (10), (11), (12)) M(m)
+GO
+INSERT INTO actPayExtra (acmYear, acpExtNo, acpExtMemo, acpExtMoney)
+ SELECT YEAR(GETDATE()) - 1911, E.n, E.m, E.v FROM (VALUES ('E001', N'一月值班費', 3000), ('E002', N'二月值班費', 2200)) E(n, m, v)
+GO
+INSERT INTO actPayDtlExtra (acmYear, acpExtNo, apdNo, apdName, apdMoney)
+ SELECT YEAR(GETDATE()) - 1911, D.n, D.i, D.m, D.v FROM (VALUES ('E001', 1, N'王小明', 1800), ('E001', 2, N'陳大同', 1200), ('E002', 1, N'王小明', 2200)) D(n, i, m, v)
+GO
+INSERT INTO actPayExtraTrl (acmYear, acpExtNo, acpExtMemo, acpExtMoney)
+ SELECT YEAR(GETDATE()) - 1911, 'S001', N'市區短差', 800
+GO
+INSERT INTO actPayDtlExtraTrl (acmYear, acpExtNo, apdNo, apdName, apdMoney)
+ SELECT YEAR(GETDATE()) - 1911, 'S001', 1, N'李主任', 800
+GO

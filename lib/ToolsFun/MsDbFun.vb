@@ -102,5 +102,12 @@ Namespace ToolsFun
                                           Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing) As Integer
             Return CInt(Scalar(tr, "SELECT ISNULL(MAX(" & strNoField & "),0)+@p1 FROM " & strTable & " WHERE " & strYearField & "=@p0", intYear, intStep))
         End Function
+
+        ''' <summary>Closes and releases a connection the caller opened (Nothing is left alone).</summary>
+        Public Sub CloseConn(ByVal cn As SqlConnection)
+            If cn Is Nothing Then Return
+            cn.Close()
+            cn.Dispose()
+        End Sub
     End Module
 End Namespace

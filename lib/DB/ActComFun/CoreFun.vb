@@ -75,5 +75,19 @@ Namespace DB.ActComFun.DAT
             Return MsDbFun.Scalar(Nothing, "SELECT COUNT(*) FROM actPay WHERE acmYear=@p0 AND acmNo=@p1 AND ISNULL(acpPassFlag,'0')='1'" & _
                                   " AND ISNULL(acpAutoFlag,'0')<>'1' AND (@p2<0 OR ISNULL(acmNo1,0)=@p2)", intYear, intAcmNo, intAcmNo1).ToString()
         End Function
+
+        ''' <summary>
+        ''' Whether the old accounting system has already taken a payment of the case on (its lines
+        ''' sent there carry a voucher number, or petty cash has paid them): the message to show,
+        ''' "" when it has not. The caller decides by the user's level what the message locks.
+        ''' </summary>
+        Public Shared Function ChkActDataInCash(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intPayYear As Integer, ByVal intPayNo As Integer, _
+                                                Optional ByVal strLevel As String = Nothing) As String
+            Dim dt As DataTable = MsDbFun.Query(Nothing, "SELECT MAX(accVoucherNo) AS VoucherNo, MAX(ISNULL(accCashFlag,'0')) AS CashFlag FROM accExchVisa" & _
+                " WHERE acmYear=@p0 AND acmNo=@p1 AND acpPayYear=@p2 AND acpPayNo=@p3", intYear, intAcmNo, intPayYear, intPayNo)
+            If dt.Rows(0)("CashFlag") & "" = "1" Then Return "本案已由零用金付款，無法修改或刪除。"
+            If dt.Rows(0)("VoucherNo") & "" <> "" Then Return "本案已開立傳票（" & dt.Rows(0)("VoucherNo") & "），無法修改或刪除。"
+            Return ""
+        End Function
     End Class
 End Namespace

@@ -55,5 +55,10 @@ Namespace DB.Base.BIZ
         Public Function GetBasicDataStopDate(ByVal intYear As Integer, ByVal intMonth As Integer) As String
             Return New Date(intYear + 1911, Math.Max(1, intMonth), 1).ToString("yyyy/MM/dd", CultureInfo.InvariantCulture)
         End Function
+
+        ''' <summary>The whole text of a file (UTF-8).</summary>
+        Public Function ReadFromTextFile(ByVal strPath As String) As String
+            Return System.IO.File.ReadAllText(strPath, System.Text.Encoding.UTF8)
+        End Function
     End Module
 End Namespace

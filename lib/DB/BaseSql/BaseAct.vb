@@ -195,5 +195,46 @@ Namespace DB.BaseSql.DAT
                          " UPDATE actPay SET acpReadyFlag=CASE WHEN ISNULL(acpPassFlag,'0')='1' THEN '1' ELSE '0' END" & _
                          " WHERE acmYear=@p0 AND acmNo=@p1 AND ISNULL(acmNo1,0)=@p2 AND acpAutoFlag='1'", intYear, intAcmNo, intAcmNo1)
         End Sub
+
+        ''' <summary>
+        ''' The cases of the year as GetAllActMainDT gives them (main table aliased M), for the pages
+        ''' whose cases carry their own payment, with acmNoParent: the case the payment's lines draw
+        ''' on when it is another one, else 0. intMonth above 0 keeps that accounting month only;
+        ''' the other filters, strField, strWhereTxt and strOrderTxt are as in GetAllActMainDT. The
+        ''' parameters named by position only are not used.
+        ''' </summary>
+        Public Function GetAllVisaDT(ByVal intYear As Integer, Optional ByVal intAcmNo As Integer = -1, Optional ByVal objP3 As Object = Nothing, _
+                                     Optional ByVal objP4 As Object = Nothing, Optional ByVal objP5 As Object = Nothing, Optional ByVal objP6 As Object = Nothing, _
+                                     Optional ByVal objP7 As Object = Nothing, Optional ByVal objP8 As Object = Nothing, Optional ByVal strKidNum As String = Nothing, _
+                                     Optional ByVal intMonth As Integer = 0, Optional ByVal strAcmWordNum As String = Nothing, Optional ByVal objP12 As Object = Nothing, _
+                                     Optional ByVal intSMonth As Integer = 0, Optional ByVal intEMonth As Integer = 0, Optional ByVal objP15 As Object = Nothing, _
+                                     Optional ByVal strWorkUnitNo As String = Nothing, Optional ByVal strBgtUnitNo As String = Nothing, _
+                                     Optional ByVal objP18 As Object = Nothing, Optional ByVal objP19 As Object = Nothing, Optional ByVal objP20 As Object = Nothing, _
+                                     Optional ByVal objP21 As Object = Nothing, Optional ByVal objP22 As Object = Nothing, Optional ByVal objP23 As Object = Nothing, _
+                                     Optional ByVal objP24 As Object = Nothing, Optional ByVal objP25 As Object = Nothing, Optional ByVal objP26 As Object = Nothing, _
+                                     Optional ByVal objP27 As Object = Nothing, Optional ByVal objP28 As Object = Nothing, Optional ByVal strField As String = Nothing, _
+                                     Optional ByVal strWhereTxt As String = Nothing, Optional ByVal strOrderTxt As String = Nothing, _
+                                     Optional ByVal objP32 As Object = Nothing, Optional ByVal objP33 As Object = Nothing, Optional ByVal objP34 As Object = Nothing, _
+                                     Optional ByVal objP35 As Object = Nothing) As DataTable
+            Dim strFields As String = "ISNULL((SELECT MAX(PV.acmNoPrv) FROM actPayVisa PV WHERE PV.acmYear=M.acmYear AND PV.acmNo=M.acmNo AND PV.acmNoPrv<>M.acmNo), 0) AS acmNoParent" & _
+                If(strField & "" = "", "", ", " & strField)
+            Dim strWhere As String = If(intMonth > 0, " AND M.acmMonth=" & intMonth, "") & " " & strWhereTxt
+            Return GetAllActMainDT(intYear, strKidNum, Nothing, intAcmNo, strAcmWordNum, Nothing, intSMonth, intEMonth, Nothing, strWorkUnitNo, strBgtUnitNo, _
+                                   -1, 0, 0, -1, strFields, strWhere, strOrderTxt)
+        End Function
+
+        ''' <summary>
+        ''' Writes a payment's ready flag into its stage table strStageTable ("1" once the accounting
+        ''' office has approved it in strPayTable), within the caller's transaction if one is given.
+        ''' </summary>
+        Public Sub UpdatePayReadyFlag(ByVal strStageTable As String, ByVal strPayTable As String, ByVal intYear As Integer, ByVal intAcmNo As Integer, _
+                                      ByVal intAcmNo1 As Integer, ByVal intAcmNo2 As Integer, ByVal intPayYear As Integer, ByVal intPayNo As Integer, _
+                                      Optional ByVal intP9 As Integer = 0, Optional ByVal cn As SqlConnection = Nothing, _
+                                      Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing)
+            MsDbFun.Exec(tr, "DELETE FROM " & strStageTable & " WHERE acmYear=@p0 AND acmNo=@p1 AND acpPayYear=@p2 AND acpPayNo=@p3;" & _
+                         " INSERT INTO " & strStageTable & " (acmYear, acmNo, acpPayYear, acpPayNo, apsReadyFlag, apsReadyDate) SELECT acmYear, acmNo, acpPayYear, acpPayNo," & _
+                         " CASE WHEN ISNULL(acpPassFlag,'0')='1' THEN '1' ELSE '0' END, GETDATE() FROM " & strPayTable & _
+                         " WHERE acmYear=@p0 AND acmNo=@p1 AND acpPayYear=@p2 AND acpPayNo=@p3", intYear, intAcmNo, intPayYear, intPayNo)
+        End Sub
     End Module
 End Namespace

@@ -59,5 +59,16 @@ Namespace DB.BaseSql.DAT
             MsDbFun.Exec(tr, "UPDATE " & strTable & " SET acpPassFlag=@p0, acpPassDate=@p1, acpPassUser=@p2, acpPassMemo=@p3" & _
                          " WHERE acmYear=@p4 AND acmNo=@p5 AND acpPayYear=@p6 AND acpPayNo=@p7" & AcmNo1Where(intAcmNo1, lstVals), lstVals.ToArray())
         End Sub
+
+        ''' <summary>
+        ''' Marks the case with the 動支編號 finished ("1", with the date its payment was approved, today
+        ''' when none is given) or open again ("0", no date), within the caller's transaction.
+        ''' </summary>
+        Public Sub UpdateMyFinalFlag(ByVal intYear As Integer, ByVal strAcmWordNum As String, ByVal strFlag As String, ByVal objPassDate As Object, _
+                                     ByVal objP5 As Object, ByVal strP6 As String, Optional ByVal comtmp As SqlCommand = Nothing, _
+                                     Optional ByVal contmp As SqlConnection = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
+            MsDbFun.Exec(trtmp, "UPDATE actMain SET acmFinalFlag=@p0, acmFinalDate=@p1 WHERE acmYear=@p2 AND acmWordNum=@p3", _
+                         strFlag, If(strFlag = "1", If(DbDate(objPassDate), Date.Today), Nothing), intYear, strAcmWordNum & "")
+        End Sub
     End Module
 End Namespace
