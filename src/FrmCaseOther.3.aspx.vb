@@ -292,7 +292,7 @@ Partial Public Class FrmCaseOther
             If DataGrid1.Items.Count > 0 Then
                 Call CheckGrid1IndexValide()
                 DataGrid1.Items(DataGrid1.SelectedIndex).Cells(0).Text = "V"
-                Call GetCurrentData(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(1).Text, DataGrid1.Items(DataGrid1.SelectedIndex).Cells(2).Text)
+                Call GetCurrentData(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(2).Text, DataGrid1.Items(DataGrid1.SelectedIndex).Cells(4).Text)
             Else
 
             End If
