@@ -1,0 +1,390 @@
+Imports System.Text.RegularExpressions
+Imports HtmlAgilityPack
+Imports Jint
+Imports Xunit
+
+''' <summary>FrmCaseOther (報支): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
+Public Class FrmCaseOtherTests
+    Private Shared ReadOnly Year As Integer = Date.Today.Year - 1911
+    Private Const Clerk = "其他報支", Supervisor = "其他報支單位主管審核", Accounting = "其他報支會計室審核", Own = "其他報支(本人)"
+
+    Private Shared Function Tag() As String
+        Return "O" & Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
+
+    Private Shared Function PostTarget(a As HtmlNode) As String
+        Return Regex.Match(HtmlEntity.DeEntitize(a.GetAttributeValue("href", "")), "__doPostBack\('([^']*)'").Groups(1).Value
+    End Function
+
+    ''' <summary>The grid's case rows as cell texts; a row's select link gives its postback target instead.</summary>
+    Private Shared Function Grid(b As Browser) As List(Of String())
+        Dim rows As New List(Of String())
+        For Each tr In b.Doc.GetElementbyId("DataGrid1").SelectNodes("tr")
+            Dim cells = tr.SelectNodes("td")
+            If cells Is Nothing OrElse cells.Count <> 9 OrElse Not Integer.TryParse(cells(2).InnerText, Nothing) Then Continue For
+            rows.Add(cells.Select(Function(c) If(c.SelectSingleNode("a") Is Nothing, HtmlEntity.DeEntitize(c.InnerText).Trim(), PostTarget(c.SelectSingleNode("a")))).ToArray())
+        Next
+        Return rows
+    End Function
+
+    ''' <summary>The acmNo of the case the main sub-form shows.</summary>
+    Private Shared Function Current(b As Browser) As String
+        Return b.Doc.GetElementbyId("UCActMain_TBAcmWordNum").GetAttributeValue("title", "")
+    End Function
+
+    Private Shared Function Value(b As Browser, id As String) As String
+        Return HtmlEntity.DeEntitize(b.Doc.GetElementbyId(id).GetAttributeValue("value", ""))
+    End Function
+
+    Private Shared Function Count(b As Browser) As Integer
+        Return CInt(b.Doc.GetElementbyId("LBRecordCnt").InnerText)
+    End Function
+
+    Private Shared Function Disabled(b As Browser, id As String) As Boolean
+        Return b.Doc.GetElementbyId(id).Attributes.Contains("disabled")
+    End Function
+
+    Private Shared Function Row(sql As String, ParamArray values() As Object) As Dictionary(Of String, Object)
+        Return Browser.Rows(sql, values).Single()
+    End Function
+
+    ''' <summary>The row's values of the columns as text, joined by "|" (amounts without trailing zeros).</summary>
+    Private Shared Function Vals(r As Dictionary(Of String, Object), ParamArray cols() As String) As String
+        Return String.Join("|", cols.Select(Function(c) If(TypeOf r(c) Is Decimal, CDec(r(c)).ToString("0.##"), Convert.ToString(r(c)))))
+    End Function
+
+    Private Shared Function CaseRow(no As Integer) As Dictionary(Of String, Object)
+        Return Row("SELECT * FROM actmain WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+    End Function
+
+    Private Shared Function Rows(table As String, no As Integer) As Integer
+        Return CInt(Row("SELECT count(*) AS n FROM " & table & " WHERE acmyear=@p0 AND acmno=@p1", Year, no)("n"))
+    End Function
+
+    Private Shared Sub AddLine(b As Browser, money As Integer, Optional plan As String = "P01", Optional outlay As String = "1:2051")
+        b.Fields("UCActPayVisa$DDLPlan") = plan : b.Fields("UCActPayVisa$DDLOul") = outlay : b.Fields("UCActPayVisa$TBAcvMoney") = money.ToString()
+        b.Click("UCActPayVisa$BtnAddVisa")
+    End Sub
+
+    ''' <summary>Adds a case on the open page: one payment line of the money, then Save; its acmNo (0 when it was not saved).</summary>
+    Private Shared Function AddCase(b As Browser, subject As String, money As Integer, Optional more As Action(Of Browser) = Nothing,
+                                    Optional plan As String = "P01", Optional outlay As String = "1:2051") As Integer
+        b.Click("BtnAdd")
+        AddLine(b, money, plan, outlay)
+        b.Fields("UCActMain$TBAcmMemo") = subject : b.Fields("UCActMain$TBAcmMoney") = money.ToString()
+        more?.Invoke(b)
+        b.Click("BtnSave")
+        Dim r = Browser.Rows("SELECT acmno FROM actmain WHERE acmsubmemo=@p0", subject)
+        Return If(r.Count = 0, 0, CInt(r.Single()("acmno")))
+    End Function
+
+    ''' <summary>A case of the kind written straight into the database, with its payment of one line.</summary>
+    Private Shared Function InsertCase(unit As String, month As Integer, money As Integer, Optional unitPass As String = "0", Optional kind As String = "Other",
+                                       Optional lineUnit As String = Nothing, Optional empNo As String = "x") As Integer
+        Dim no = CInt(Row("INSERT INTO actmain (acmyear, acmno, acmkidnum, acmmonth, acmwordnum, acmmarkdate, acmworkunitno, acmempno, acmmoney, acmsubmemo, acmunitpassflag)" &
+                          " SELECT @p0, n, @p5, @p2, @p0::text || lpad(n::text, 5, '0'), make_date(@p0 + 1911, @p2, 1), @p1, @p6, @p3, 'm' || n, @p4" &
+                          " FROM (SELECT COALESCE(MAX(acmno), 0) + 1 AS n FROM actmain WHERE acmyear=@p0) s RETURNING acmno", Year, unit, month, money, unitPass, kind, empNo)("acmno"))
+        Browser.Rows("INSERT INTO actpay (acmyear, acmno, acppayyear, acppayno, acmno1, acpmoney) VALUES (@p0, @p1, @p0, 1, 0, @p2);" &
+                     " INSERT INTO actpayvisa (acmyear, acmno, acppayyear, acppayno, acvno, acvbgtdepcode, acvplancode, codcodever, ouloutlaycode, acvmemo, acvmoney, acmnoprv)" &
+                     " VALUES (@p0, @p1, @p0, 1, 1, @p3, 'P01', 1, '2051', 'line' || @p1, @p2, @p1)", Year, no, money, If(lineUnit, unit))
+        Return no
+    End Function
+
+    Private Shared Function Find(b As Browser, no As Integer) As Browser
+        b.Fields("TBSearchSql") = CStr(CaseRow(no)("acmwordnum"))
+        Return b.PostBack("TBSearchSql")
+    End Function
+
+    ' ---- the jobs ----
+
+    <Fact>
+    Public Sub Job1_OpenListsTheYearsCasesOfTheKindFilteredPagedSortedAndShowsTheChosenOne()
+        For Each path In {"/src/FrmCaseOther.aspx", "/src/FrmCaseOther.aspx?MenuID=999"}
+            Dim r = Browser.SignIn(4).Open(path)
+            Assert.Equal({"您沒有權限進入此單元。"}, r.Alerts())
+            Assert.Null(r.Doc.GetElementbyId("DataGrid1"))
+        Next
+        Browser.Rows("DELETE FROM actmain WHERE acmyear=@p0 AND acmworkunitno='01'", Year)
+        Dim nos = Enumerable.Range(1, 12).Select(Function(i) InsertCase("01", i Mod 3 + 1, 100 * i, If(i <= 4, "1", "0"))).ToList()
+        InsertCase("01", 2, 5, kind:="Case")
+        Dim b = Browser.SignIn(4).OpenMenu(Clerk)
+        Assert.Equal({"01"}, b.Options("DDLSortDep").Select(Function(o) o.Value))
+        Assert.Equal(Date.Today.Month.ToString(), b.Fields("DDLSortMonth"))
+        b.Fields("DDLSortMonth") = "0" : b.PostBack("DDLSortMonth")
+        Assert.Equal(12, Count(b))
+        Assert.Equal(nos.Take(10).Select(Function(n) n.ToString()), Grid(b).Select(Function(r) r(2)))
+        b.PostBack(PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) a.InnerText = "2")))
+        Assert.Equal(nos.Skip(10).Select(Function(n) n.ToString()), Grid(b).Select(Function(r) r(2)))
+        b.Fields("DDLSortMonth") = "2" : b.PostBack("DDLSortMonth")
+        Assert.Equal({0, 3, 6, 9}.Select(Function(i) nos(i).ToString()), Grid(b).Select(Function(r) r(2)))
+        b.Fields("DDLSortMonth") = "0" : b.Fields("DDLSortAccPassFlag") = "1" : b.PostBack("DDLSortAccPassFlag")
+        Assert.Equal(nos.Take(4).Select(Function(n) n.ToString()), Grid(b).Select(Function(r) r(2)))
+        b.Fields("DDLSortAccPassFlag") = "" : b.PostBack("DDLSortAccPassFlag")
+        For i = 1 To 2
+            b.PostBack(PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) a.InnerText.StartsWith("金額"))))
+        Next
+        Assert.Equal("M.acmMoney DESC", b.Fields("TBOrderTxt"))
+        Dim top = Grid(b)
+        Assert.Equal(nos(11).ToString(), top(0)(2))
+        b.PostBack(top(5)(0))
+        Assert.Equal(nos(6).ToString(), Current(b))
+        Assert.Equal("V", Grid(b)(5)(0))
+        Assert.Contains("line" & nos(6), b.Doc.GetElementbyId("UCActPayVisa_DGVisa").InnerText)
+        Assert.Equal("700", Value(b, "UCActMain_TBAcmMoney"))
+    End Sub
+
+    <Fact>
+    Public Sub Job2_FindByWordNumberAndSearchThroughFrmSearch()
+        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
+        Dim subject = Tag()
+        Dim no = AddCase(b, subject, 300)
+        b.Fields("DDLSortMonth") = "1" : b.PostBack("DDLSortMonth")
+        Assert.Equal(no.ToString(), Current(Find(b, no)))
+        Assert.Equal("尋找動支編號", b.Fields("TBSearchSql"))
+        Dim other = InsertCase("03", Date.Today.Month, 5, kind:="Case")
+        Assert.Equal({"動支編號：" & CStr(CaseRow(other)("acmwordnum")) & " 是《簽案》的資料，請至該單元尋找。"}, Find(b, other).Alerts())
+        b.Fields("TBSearchSql") = Year & "99999" : b.PostBack("TBSearchSql")
+        Assert.Equal({"找不到 " & Year & "99999 該筆資料。"}, b.Alerts())
+        ' Under HisListFlag=9 only one's own cases are listed and found.
+        Dim mine = Browser.SignIn(2).OpenMenu(Own)
+        Assert.DoesNotContain(no.ToString(), Grid(mine).Select(Function(r) r(2)))
+        Assert.Equal({"動支編號：" & CStr(CaseRow(no)("acmwordnum")) & " 不是您本人的資料。"}, Find(mine, no).Alerts())
+        ' The search button opens FrmSearch on the payments' lines; its OK hands the condition back.
+        Dim opened As String = Nothing
+        Dim engine As New Engine()
+        engine.SetValue("fnOpen", New Action(Of String, String, String)(Sub(u, n, f) opened = u))
+        engine.SetValue("fnField", New Func(Of String, Object)(Function(id) New Dictionary(Of String, Object) From {{"value", b.Fields(id)}}))
+        engine.Execute("var window = { open: fnOpen, event: null }; var document = { getElementById: fnField };")
+        engine.Execute(String.Join(vbLf, b.Doc.DocumentNode.SelectNodes("//head/script").Select(Function(s) s.InnerText)))
+        engine.Execute("fnCallSearchDialog();")
+        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=P", opened)
+        Dim dialog = Browser.SignIn(1).Open(New Uri(New Uri(b.Url), opened).PathAndQuery)
+        dialog.Fields("TBMemo") = subject : dialog.Fields("DDLPlan") = "P01" : dialog.Fields("DDLOul") = "1:2051"
+        Dim ok = FrmSearchTests.RunOK(dialog)
+        Assert.Contains("actPayVisa", ok.FindSql)
+        b.Fields("TBFindSql") = ok.FindSql
+        b.PostBack(ok.PostBack)
+        Assert.Equal({no.ToString()}, Grid(b).Select(Function(r) r(2)))
+        Assert.Equal(no.ToString(), Current(b))
+    End Sub
+
+    <Fact>
+    Public Sub Job3_AddSavesTheCaseItsPaymentLinesAndPayeesInOneGo()
+        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
+        Dim nextNo = CInt(Row("SELECT COALESCE(MAX(acmno), 0) + 1 AS n FROM actmain WHERE acmyear=@p0", Year)("n"))
+        b.Click("BtnAdd")
+        Assert.Equal(nextNo.ToString(), Current(b))
+        Assert.Equal($"{Year}/{Date.Today:MM/dd}", b.Fields("UCActMain$TBAcmMarkDate"))
+        Assert.Equal("A001", b.Fields("UCActMain$DDLStaff"))
+        AddLine(b, 200) : AddLine(b, 150, outlay:="1:2054")
+        b.Fields("UCPayName$DDLPayName") = "A002" : b.Fields("UCPayName$TBPayMoney") = "350"
+        b.Click("UCPayName$BtnAddPayName")
+        b.Fields("CtrlPayGrpItemData$CBLItem$1") = "2"
+        Dim subject = Tag()
+        b.Fields("UCActMain$TBAcmMemo") = subject : b.Fields("UCActMain$TBAcmMoney") = "350" : b.Fields("UCActMain$TBAcmMarkDate") = $"{Year}/01/20"
+        b.Click("BtnSave")
+        Assert.Empty(b.Alerts())
+        Dim c = CaseRow(nextNo)
+        Assert.Matches("^" & Year & "\d{5}$", CStr(c("acmwordnum")))
+        Assert.Equal($"Other|1|03|A001|王小明|350|{subject}|0|0", Vals(c, "acmkidnum", "acmmonth", "acmworkunitno", "acmempno", "acmworkuserno", "acmmoney", "acmsubmemo", "acmpassflag", "acmunitpassflag"))
+        Assert.Equal($"0|350|{subject}", Vals(Row("SELECT * FROM actpay WHERE acmyear=@p0 AND acmno=@p1 AND acppayyear=@p0 AND acppayno=1", Year, nextNo), "acmno1", "acpmoney", "acpmemo"))
+        Assert.Equal({$"03 P01 2051 200 {nextNo}", $"03 P01 2054 150 {nextNo}"}, Browser.Rows("SELECT concat_ws(' ', acvbgtdepcode, acvplancode, ouloutlaycode, acvmoney::int, acmnoprv) AS x" &
+                     " FROM actpayvisa WHERE acmyear=@p0 AND acmno=@p1 ORDER BY acvno", Year, nextNo).Select(Function(r) CStr(r("x"))))
+        Assert.Equal("1|A002|陳大同|350", Vals(Row("SELECT * FROM actpayname WHERE acmyear=@p0 AND acmno=@p1", Year, nextNo), "paykind", "paycode", "payname", "apnmoney"))
+        Assert.Equal("2", Vals(Row("SELECT atino FROM actpaygrpitem WHERE acmyear=@p0 AND acmno=@p1", Year, nextNo), "atino"))
+        Assert.Equal(nextNo.ToString(), Current(b))
+        Assert.Equal("V", Grid(b).Single(Function(r) r(2) = nextNo.ToString())(0))
+    End Sub
+
+    <Fact>
+    Public Sub Job4_EditCancelAndDeleteAfterTwoConfirmations()
+        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
+        Dim no = AddCase(b, Tag(), 400)
+        b.Click("BtnEdit")
+        Dim subject = Tag()
+        b.Fields("UCActMain$TBAcmMemo") = subject : b.Fields("UCActMain$TBAcmMoney") = "500"
+        AddLine(b, 100)
+        b.Click("BtnSave")
+        Assert.Equal(subject & "|500", Vals(CaseRow(no), "acmsubmemo", "acmmoney"))
+        Assert.Equal((2, "500"), (Rows("actpayvisa", no), Vals(Row("SELECT acpmoney FROM actpay WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acpmoney")))
+        b.Click("BtnEdit")
+        b.Fields("UCActMain$TBAcmMemo") = "不存"
+        b.Click("BtnCancel")
+        Assert.Equal(subject, Value(b, "UCActMain_TBAcmMemo"))
+        Assert.Equal(subject, Vals(CaseRow(no), "acmsubmemo"))
+        Assert.Equal(2, Regex.Matches(b.Doc.GetElementbyId("BtnDelete").GetAttributeValue("onclick", ""), "confirm\(").Count)
+        b.Click("BtnDelete")
+        Assert.All({"actmain", "actpay", "actpayvisa", "actpaystage"}, Sub(t) Assert.Equal(0, Rows(t, no)))
+        Assert.DoesNotContain(no.ToString(), Grid(b).Select(Function(r) r(2)))
+    End Sub
+
+    <Fact>
+    Public Sub Job5_UnitAndAccountingPassSetAndClearTheirFlagsAndTheOldAccountingRows()
+        Dim no = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 600)
+        Dim pay = Function() Row("SELECT * FROM actpay WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+        Dim b = Find(Browser.SignIn(3).OpenMenu(Supervisor), no)
+        b.Check("CBAcmUnitPassFlag") : b.PostBack("CBAcmUnitPassFlag")
+        Assert.Equal("1|李主任", Vals(CaseRow(no), "acmunitpassflag", "acmunitpassuser"))
+        Assert.Equal("1|李主任", Vals(pay(), "acpunitpassflag", "acpunitpassuser"))
+        b.Check("CBAcmUnitPassFlag", False) : b.PostBack("CBAcmUnitPassFlag")
+        Assert.Equal("0|0", Vals(CaseRow(no), "acmunitpassflag") & "|" & Vals(pay(), "acpunitpassflag"))
+        b.Check("CBAcmUnitPassFlag") : b.PostBack("CBAcmUnitPassFlag")
+        b = Browser.SignIn(5).OpenMenu(Accounting)
+        b.Fields("DDLSortDep") = "" : b.PostBack("DDLSortDep")
+        Find(b, no)
+        b.Fields("TBAcmPassMemo") = "核准" : b.Fields("TBAcmPassDate") = $"{Year}/01/05"
+        b.Check("CBAccPassFlag") : b.PostBack("CBAccPassFlag")
+        Assert.Equal("1|張會計|核准|1", Vals(CaseRow(no), "acmpassflag", "acmpassuser", "acmpassmemo", "acmfinalflag"))
+        Assert.Equal(New Date(Date.Today.Year, 1, 5), CDate(CaseRow(no)("acmpassdate")))
+        Assert.Equal("1|張會計", Vals(pay(), "acppassflag", "acppassuser"))
+        Assert.Equal("1", Vals(Row("SELECT apsreadyflag FROM actpaystage WHERE acmyear=@p0 AND acmno=@p1", Year, no), "apsreadyflag"))
+        Dim sent = Row("SELECT V.acvmoney, E.accmonth FROM accexchvisa V JOIN accexch E ON E.accyear=V.accyear AND E.accexchno=V.accexchno WHERE V.acmyear=@p0 AND V.acmno=@p1", Year, no)
+        Assert.Equal($"600|{Date.Today.Month}", Vals(sent, "acvmoney", "accmonth"))
+        ' Approved: the clerk can no longer change it; paid by petty cash: not even the accounting office.
+        Dim c = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
+        Assert.True(Disabled(c, "BtnEdit") AndAlso Disabled(c, "BtnDelete"))
+        b.Click("BtnDelete")
+        Assert.Equal({"資料已到下個關卡，無法編輯或刪除。"}, b.Alerts())
+        Browser.Rows("UPDATE accexchvisa SET acccashflag='1' WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+        b.Click("BtnEdit")
+        Assert.Equal({"資料已到零用金系統，無法編輯或刪除。"}, b.Alerts())
+        Assert.Equal("本案已由零用金付款，無法修改或刪除。", b.Doc.GetElementbyId("LBDataMsg").InnerText)
+        Browser.Rows("UPDATE accexchvisa SET acccashflag=NULL WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+        b.Check("CBAccPassFlag", False) : b.PostBack("CBAccPassFlag")
+        Assert.Equal("0||0", Vals(CaseRow(no), "acmpassflag", "acmpassdate", "acmfinalflag"))
+        Assert.Equal("0", Vals(pay(), "acppassflag"))
+        Assert.Equal(0, Rows("accexchvisa", no))
+    End Sub
+
+    <Fact>
+    Public Sub Job6_HandOverStartsAddWithTheAmountAndLinksTheHandedRows()
+        Browser.Rows("UPDATE actpaydtlextra SET acmno=NULL, acmno1=NULL, acppayyear=NULL, acppayno=NULL WHERE acmyear=@p0", Year)
+        Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx")
+        b.Fields("CBLRecord$0") = "E001" : b.Fields("CBLRecord$1") = "E002"
+        b.Click("BtnSend")
+        Assert.Equal("5,200", b.Fields("UCActMain$TBAcmMoney"))
+        Assert.Equal("5200", b.Fields("UCActPayVisa$TBAcvMoney"))
+        Assert.False(Disabled(b, "BtnSave"))
+        Dim no = CInt(Current(b))
+        b.Fields("UCActMain$TBAcmMemo") = Tag()
+        AddLine(b, 5000)
+        b.Click("BtnSave")
+        Assert.Equal({"值班費資料總金額($5,200)，與報支總金額($5,000)不相符，請確認金額。"}, b.Alerts())
+        AddLine(b, 200)
+        b.Click("BtnSave")
+        Assert.Empty(b.Alerts())
+        Assert.Equal("Extra|5200", Vals(CaseRow(no), "acmkidnum", "acmmoney"))
+        Assert.Equal({$"E001 {no} 0 {Year} 1", $"E001 {no} 0 {Year} 1", $"E002 {no} 0 {Year} 1"},
+                     Browser.Rows("SELECT concat_ws(' ', acpextno, acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtlextra WHERE acmyear=@p0 ORDER BY acpextno, apdno", Year).Select(Function(r) CStr(r("x"))))
+        ' Handed rows are not listed again.
+        Assert.Null(Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx").Doc.DocumentNode.SelectNodes("//input[@type='checkbox']"))
+    End Sub
+
+    <Fact>
+    Public Sub Job7_ProdExShowsAndSavesTheProcurementAndProductSubForms()
+        Dim b = Browser.SignIn(1).OpenMenu("採購報支")
+        Assert.Contains("display:black", b.Doc.GetElementbyId("UCProdApply_DGProd").ParentNode.ParentNode.OuterHtml)
+        Dim subject = Tag()
+        Dim no = AddCase(b, subject, 300, Sub(x)
+                                              x.Fields("UCProdApply$TBName") = "紙" : x.Fields("UCProdApply$TBQty") = "3" : x.Fields("UCProdApply$TBPrice") = "100"
+                                              x.Click("UCProdApply$BtnAddItem")
+                                              x.Fields("UCProdApply$TBFac1") = "大成文具行" : x.Fields("UCProdApply$TBFac") = "大成文具行"
+                                              x.Fields("UCActMainProd$TBQuotMoney") = "300"
+                                          End Sub)
+        Assert.Equal("ProdEx", Vals(CaseRow(no), "acmkidnum"))
+        Assert.Equal("紙|300", Vals(Row("SELECT * FROM actmainproddtl WHERE acmyear=@p0 AND acmno=@p1", Year, no), "apdname", "apdmoney"))
+        Assert.Equal("大成文具行|大成文具行|300", Vals(Row("SELECT * FROM actmainprod WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acmprodfac1", "acmprodfac", "acmquotmoney"))
+        Assert.Contains("紙", b.Doc.GetElementbyId("UCProdApply_DGProd").InnerText)
+    End Sub
+    ' ---- the rules the jobs rest on ----
+
+    <Fact>
+    Public Sub AfterASearchTheFormAndButtonsFollowTheFoundCase()
+        Dim passed = InsertCase("03", Date.Today.Month, 10, unitPass:="1")
+        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), passed)
+        Assert.True(Disabled(b, "BtnEdit"))
+        Dim subject = Tag()
+        Dim open = InsertCase("03", Date.Today.Month, 20)
+        Browser.Rows("UPDATE actmain SET acmsubmemo=@p2, acmmemo=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, open, subject)
+        b.Fields("TBFindSql") = " And M.acmMemo Like '" & subject & "'"
+        b.PostBack("BtnSearch")
+        Assert.Equal(open.ToString(), Current(b))
+        Assert.DoesNotContain("checked", b.Doc.GetElementbyId("CBAcmUnitPassFlag").OuterHtml)
+        Assert.False(Disabled(b, "BtnEdit"))
+    End Sub
+
+    <Fact>
+    Public Sub SaveChecksAnswerWithTheirMessagesAndKeepTheNewCase()
+        Dim b = Browser.SignIn(2).OpenMenu(Clerk)
+        b.Click("BtnAdd")
+        Dim no = Current(b)
+        AddLine(b, 300)
+        b.Fields("UCActMain$TBAcmMoney") = "500"
+        b.Click("BtnSave")
+        Assert.Equal({"請輸入事由。"}, b.Alerts())
+        Dim subject = Tag()
+        b.Fields("UCActMain$TBAcmMemo") = subject
+        b.Click("BtnSave")
+        Assert.Equal({"報支明細合計(300)與金額(500)不符。"}, b.Alerts())
+        AddLine(b, 200)
+        b.Fields("UCPayName$DDLPayKind") = "2" : b.PostBack("UCPayName$DDLPayKind")
+        b.Fields("UCPayName$DDLPayName") = "12345678" : b.Fields("UCPayName$TBPayMoney") = "100"
+        b.Click("UCPayName$BtnAddPayName")
+        b.Click("BtnSave")
+        Assert.Equal({"受款人金額合計(100)與報支金額(500)不符。"}, b.Alerts())
+        Assert.Empty(Browser.Rows("SELECT * FROM actmain WHERE acmsubmemo=@p0", subject))
+        Assert.Equal((no, False), (Current(b), Disabled(b, "BtnSave")))
+        b.Fields("UCPayName$DDLPayName") = "87654321" : b.Fields("UCPayName$TBPayMoney") = "400"
+        b.Click("UCPayName$BtnAddPayName")
+        b.Click("BtnSave")
+        Assert.Empty(b.Alerts())
+        Assert.Equal(subject & "|A002", Vals(CaseRow(CInt(no)), "acmsubmemo", "acmempno"))
+        Assert.Equal(2, Rows("actpayname", CInt(no)))
+    End Sub
+
+    <Fact>
+    Public Sub ABudgetLineRefusesWhatItHasNotGotUpToEachMonthFromTheCasesMonthOn()
+        Browser.Rows("DELETE FROM actpayvisa WHERE acmyear=@p0 AND acvplancode='P02' AND ouloutlaycode='2054'", Year)
+        Dim m = Date.Today.Month, budget = 3000 * m
+        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
+        Dim over = Tag()
+        Assert.Equal(0, AddCase(b, over, budget + 1, plan:="P02", outlay:="1:2054"))
+        Assert.Equal({$"預算不足，無法存檔：{vbCrLf}{Year}年度 單位 03 計畫 P02 用途別 2054 截至 {m} 月預算 {budget:#,0} 元，已用 {budget + 1:#,0} 元，超出 1 元。"}, b.Alerts())
+        b.Click("BtnCancel")
+        Assert.NotEqual(0, AddCase(b, Tag(), budget, plan:="P02", outlay:="1:2054"))
+        ' One more in January fits January's amount but not what is left up to this month.
+        Assert.Equal(0, AddCase(b, Tag(), 1, Sub(x) x.Fields("UCActMain$TBAcmMarkDate") = $"{Year}/01/02", "P02", "1:2054"))
+        Assert.Contains($"截至 {m} 月", b.Alerts().Single())
+    End Sub
+
+    <Fact>
+    Public Sub ChangesNeedPowerOverEveryBudgetUnitOfTheCase()
+        Dim no = InsertCase("03", Date.Today.Month, 10, lineUnit:="04", empNo:="A001")
+        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
+        For Each btn In {"BtnEdit", "BtnDelete"}
+            b.Click(btn)
+            Assert.Equal({"本筆資料無經費單位的管理權限，故無法異動。"}, b.Alerts())
+        Next
+        Assert.Equal(1, Rows("actmain", no))
+        Browser.Rows("UPDATE actpayvisa SET acvbgtdepcode='03' WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+        b.Click("BtnEdit")
+        Assert.False(Disabled(b, "BtnSave"))
+    End Sub
+
+    <Fact>
+    Public Sub AccountingAddingACaseApprovesItAndTheUnitPassOnBehalf()
+        Dim b = Browser.SignIn(5).OpenMenu(Accounting)
+        ' Its own unit has no budget: choosing the work unit moves the budget unit and the staff list with it.
+        Dim no = AddCase(b, Tag(), 700, Sub(x)
+                                            x.Fields("UCActMain$DDLWorkDep") = "03" : x.PostBack("UCActMain$DDLWorkDep")
+                                            Assert.Equal("03", x.Fields("UCActPayVisa$DDLBgtDep"))
+                                            Assert.Equal({"A001", "A002", "A010"}, x.Options("UCActMain_DDLStaff").Select(Function(o) o.Value))
+                                        End Sub)
+        Assert.Equal("1|張會計|1|張會計-(代)", Vals(CaseRow(no), "acmpassflag", "acmpassuser", "acmunitpassflag", "acmunitpassuser"))
+        Assert.Equal("1|張會計", Vals(Row("SELECT * FROM actpay WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acppassflag", "acppassuser"))
+        Assert.Equal(1, Rows("accexchvisa", no))
+        b.Check("CBAccPassFlag", False) : b.PostBack("CBAccPassFlag")
+        Assert.Equal("0|0", Vals(CaseRow(no), "acmpassflag", "acmunitpassflag"))
+        Assert.Equal(0, Rows("accexchvisa", no))
+    End Sub
+End Class
