@@ -1,64 +1,14 @@
 Imports System.Text.RegularExpressions
-Imports HtmlAgilityPack
 Imports Jint
 Imports Xunit
 
 ''' <summary>FrmCaseOther (報支): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
 Public Class FrmCaseOtherTests
-    Private Shared ReadOnly Year As Integer = Date.Today.Year - 1911
     Private Const Clerk = "其他報支", Supervisor = "其他報支單位主管審核", Accounting = "其他報支會計室審核", Own = "其他報支(本人)"
-
-    Private Shared Function Tag() As String
-        Return "O" & Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
-    Private Shared Function PostTarget(a As HtmlNode) As String
-        Return Regex.Match(HtmlEntity.DeEntitize(a.GetAttributeValue("href", "")), "__doPostBack\('([^']*)'").Groups(1).Value
-    End Function
-
-    ''' <summary>The grid's case rows as cell texts; a row's select link gives its postback target instead.</summary>
-    Private Shared Function Grid(b As Browser) As List(Of String())
-        Dim rows As New List(Of String())
-        For Each tr In b.Doc.GetElementbyId("DataGrid1").SelectNodes("tr")
-            Dim cells = tr.SelectNodes("td")
-            If cells Is Nothing OrElse cells.Count <> 9 OrElse Not Integer.TryParse(cells(2).InnerText, Nothing) Then Continue For
-            rows.Add(cells.Select(Function(c) If(c.SelectSingleNode("a") Is Nothing, HtmlEntity.DeEntitize(c.InnerText).Trim(), PostTarget(c.SelectSingleNode("a")))).ToArray())
-        Next
-        Return rows
-    End Function
 
     ''' <summary>The acmNo of the case the main sub-form shows.</summary>
     Private Shared Function Current(b As Browser) As String
         Return b.Doc.GetElementbyId("UCActMain_TBAcmWordNum").GetAttributeValue("title", "")
-    End Function
-
-    Private Shared Function Value(b As Browser, id As String) As String
-        Return HtmlEntity.DeEntitize(b.Doc.GetElementbyId(id).GetAttributeValue("value", ""))
-    End Function
-
-    Private Shared Function Count(b As Browser) As Integer
-        Return CInt(b.Doc.GetElementbyId("LBRecordCnt").InnerText)
-    End Function
-
-    Private Shared Function Disabled(b As Browser, id As String) As Boolean
-        Return b.Doc.GetElementbyId(id).Attributes.Contains("disabled")
-    End Function
-
-    Private Shared Function Row(sql As String, ParamArray values() As Object) As Dictionary(Of String, Object)
-        Return Browser.Rows(sql, values).Single()
-    End Function
-
-    ''' <summary>The row's values of the columns as text, joined by "|" (amounts without trailing zeros).</summary>
-    Private Shared Function Vals(r As Dictionary(Of String, Object), ParamArray cols() As String) As String
-        Return String.Join("|", cols.Select(Function(c) If(TypeOf r(c) Is Decimal, CDec(r(c)).ToString("0.##"), Convert.ToString(r(c)))))
-    End Function
-
-    Private Shared Function CaseRow(no As Integer) As Dictionary(Of String, Object)
-        Return Row("SELECT * FROM actmain WHERE acmyear=@p0 AND acmno=@p1", Year, no)
-    End Function
-
-    Private Shared Function Rows(table As String, no As Integer) As Integer
-        Return CInt(Row("SELECT count(*) AS n FROM " & table & " WHERE acmyear=@p0 AND acmno=@p1", Year, no)("n"))
     End Function
 
     Private Shared Sub AddLine(b As Browser, money As Integer, Optional plan As String = "P01", Optional outlay As String = "1:2051")

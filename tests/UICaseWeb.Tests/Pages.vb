@@ -1,0 +1,61 @@
+Imports System.Text.RegularExpressions
+Imports HtmlAgilityPack
+
+''' <summary>
+''' What the case pages' tests read the same way on every page: the list (DataGrid1), a control's
+''' state and the rows in PostgreSQL.
+''' </summary>
+Friend Module Pages
+    Friend ReadOnly Year As Integer = Date.Today.Year - 1911
+
+    ''' <summary>A text no other test uses.</summary>
+    Friend Function Tag() As String
+        Return "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
+
+    Friend Function PostTarget(a As HtmlNode) As String
+        Return Regex.Match(HtmlEntity.DeEntitize(a.GetAttributeValue("href", "")), "__doPostBack\('([^']*)'").Groups(1).Value
+    End Function
+
+    ''' <summary>The grid's case rows (9 visible cells, acmNo in the third) as cell texts; a row's select link gives its postback target instead.</summary>
+    Friend Function Grid(b As Browser) As List(Of String())
+        Dim rows As New List(Of String())
+        For Each tr In b.Doc.GetElementbyId("DataGrid1").SelectNodes("tr")
+            Dim cells = tr.SelectNodes("td")
+            If cells Is Nothing OrElse cells.Count <> 9 OrElse Not Integer.TryParse(cells(2).InnerText, Nothing) Then Continue For
+            rows.Add(cells.Select(Function(c) If(c.SelectSingleNode("a") Is Nothing, HtmlEntity.DeEntitize(c.InnerText).Trim(), PostTarget(c.SelectSingleNode("a")))).ToArray())
+        Next
+        Return rows
+    End Function
+
+    ''' <summary>The value a control shows (also when it is disabled and so not among the form's fields).</summary>
+    Friend Function Value(b As Browser, id As String) As String
+        Return HtmlEntity.DeEntitize(b.Doc.GetElementbyId(id).GetAttributeValue("value", ""))
+    End Function
+
+    Friend Function Count(b As Browser) As Integer
+        Return CInt(b.Doc.GetElementbyId("LBRecordCnt").InnerText)
+    End Function
+
+    Friend Function Disabled(b As Browser, id As String) As Boolean
+        Return b.Doc.GetElementbyId(id).Attributes.Contains("disabled")
+    End Function
+
+    Friend Function Row(sql As String, ParamArray values() As Object) As Dictionary(Of String, Object)
+        Return Browser.Rows(sql, values).Single()
+    End Function
+
+    ''' <summary>The row's values of the columns as text, joined by "|" (amounts without trailing zeros).</summary>
+    Friend Function Vals(r As Dictionary(Of String, Object), ParamArray cols() As String) As String
+        Return String.Join("|", cols.Select(Function(c) If(TypeOf r(c) Is Decimal, CDec(r(c)).ToString("0.##"), Convert.ToString(r(c)))))
+    End Function
+
+    Friend Function CaseRow(no As Integer) As Dictionary(Of String, Object)
+        Return Row("SELECT * FROM actmain WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+    End Function
+
+    ''' <summary>How many rows of the table belong to the case.</summary>
+    Friend Function Rows(table As String, no As Integer) As Integer
+        Return CInt(Row("SELECT count(*) AS n FROM " & table & " WHERE acmyear=@p0 AND acmno=@p1", Year, no)("n"))
+    End Function
+End Module
