@@ -162,13 +162,13 @@ Namespace AppCtrls
             Next
         End Sub
 
-        ' Shows a saved case (an empty form when dr is Nothing).
+        ' Shows a saved case (an empty form in the budget unit's unit when dr is Nothing).
         Private Sub ShowRow(ByVal dr As DataRow)
             Dim strGet As Func(Of String, String) = Function(strName) If(dr Is Nothing, "", dr(strName) & "")
             TBAcmWordNum.Text = strGet("acmWordNum")
             TBAcmMarkDate.Text = BaseBiz.WDateToCDate(strGet("acmMarkDate"))
             TBAcmTopWordNum.Text = strGet("acmTopWordNum")
-            DDLWorkDep.SelectedIndex = Math.Max(0, WebDDListFun.FindIdx(DDLWorkDep.Items, strGet("acmWorkUnitNo")))
+            DDLWorkDep.SelectedIndex = Math.Max(0, WebDDListFun.FindIdx(DDLWorkDep.Items, If(dr Is Nothing, strCtrlBgtDepNo, strGet("acmWorkUnitNo"))))
             LoadDDLStaff(DDLWorkDep.SelectedValue)
             If dr IsNot Nothing Then DDLStaff.SelectedIndex = WebDDListFun.FindIdx(DDLStaff.Items, strGet("acmEmpNo"))
             TBAcmMoney.Text = If(strGet("acmMoney") = "", "", Format(dr("acmMoney"), "#,0"))
@@ -183,8 +183,6 @@ Namespace AppCtrls
             ViewState("NewWordNum") = ""
             ShowRow(Nothing)
             TBAcmMarkDate.Text = BaseBiz.WDateToCDate(Date.Today.ToString("yyyy/MM/dd"))
-            DDLWorkDep.SelectedIndex = Math.Max(0, WebDDListFun.FindIdx(DDLWorkDep.Items, strCtrlBgtDepNo))
-            LoadDDLStaff(DDLWorkDep.SelectedValue)
             SetEnabled(True)
         End Sub
 

@@ -214,15 +214,16 @@ Namespace AppCtrls
         Public Sub SaveData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
             If Lines.Rows.Count = 0 Then Throw New Exception("請輸入報支明細。")
             Dim dblAcmMoney As Double = Val(MsDbFun.Scalar(trtmp, "SELECT acmMoney FROM actMain WHERE acmYear=@p0 AND acmNo=@p1", intDefYear, intDefAcmNo) & "")
-            If GetVisaTotalMoney <> dblAcmMoney Then
-                Throw New Exception("報支明細合計(" & Format(GetVisaTotalMoney, "#,0") & ")與金額(" & Format(dblAcmMoney, "#,0") & ")不符。")
+            Dim dblTotal As Double = GetVisaTotalMoney
+            If dblTotal <> dblAcmMoney Then
+                Throw New Exception("報支明細合計(" & Format(dblTotal, "#,0") & ")與金額(" & Format(dblAcmMoney, "#,0") & ")不符。")
             End If
             MsDbFun.Exec(trtmp, "DELETE FROM actPayVisa WHERE " & KeyWhere, intDefYear, intDefAcmNo, intDefPayYear, intDefPayNo)
             If CInt(MsDbFun.Scalar(trtmp, "SELECT COUNT(*) FROM actPay WHERE " & KeyWhere, intDefYear, intDefAcmNo, intDefPayYear, intDefPayNo)) = 0 Then
                 MsDbFun.Exec(trtmp, "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1) VALUES (@p0, @p1, @p2, @p3, 0)", intDefYear, intDefAcmNo, intDefPayYear, intDefPayNo)
             End If
             MsDbFun.Exec(trtmp, "UPDATE actPay SET acpMoney=@p4, acpMemo=(SELECT acmSubMemo FROM actMain M WHERE M.acmYear=@p0 AND M.acmNo=@p1) WHERE " & KeyWhere, _
-                         intDefYear, intDefAcmNo, intDefPayYear, intDefPayNo, GetVisaTotalMoney)
+                         intDefYear, intDefAcmNo, intDefPayYear, intDefPayNo, dblTotal)
             Dim i As Integer = 0
             For Each dr As DataRow In Lines.Rows
                 i += 1
