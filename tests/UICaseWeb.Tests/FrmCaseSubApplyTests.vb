@@ -1,11 +1,14 @@
 Imports Jint
 Imports Xunit
-Imports UICaseWeb.Tests.FrmCaseApplyTests
 
 ''' <summary>FrmCaseSubApply (再簽): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
 Public Class FrmCaseSubApplyTests
-    Private Shared ReadOnly Year As Integer = Date.Today.Year - 1911
     Private Const Entry = "再簽申請", UnitAcc = "再簽單位會計審核", Supervisor = "再簽主管審核", Accounting = "再簽會計室審核"
+
+    ''' <summary>The acmNo of the case the form shows (TBAcmWordNum's tooltip).</summary>
+    Private Shared Function Current(b As Browser) As String
+        Return b.Doc.GetElementbyId("TBAcmWordNum").GetAttributeValue("title", "")
+    End Function
 
     Private Shared Function Nos(b As Browser) As List(Of String)
         Return Grid(b).Select(Function(r) r(2)).ToList()
@@ -16,17 +19,17 @@ Public Class FrmCaseSubApplyTests
     End Function
 
     ''' <summary>Rows of the table under the case's re-sign no1 (0: the case itself).</summary>
-    Private Shared Function Count(table As String, no As Integer, no1 As Integer) As Integer
+    Private Shared Function SubRows(table As String, no As Integer, no1 As Integer) As Integer
         Return CInt(Row("SELECT count(*) AS n FROM " & table & " WHERE acmyear=@p0 AND acmno=@p1 AND COALESCE(acmno1,0)=@p2", Year, no, no1)("n"))
     End Function
 
-    ''' <summary>A procurement case (kind Prod, which the case page's entries do not list) of unit 03, approved by its unit, with one visa line (P01, 2051).</summary>
+    ''' <summary>A procurement case (kind Prod, which the case page's entries do not list) of unit 03, approved by its unit, with one visa line (P02, 3030: a budget line the other pages' tests leave alone).</summary>
     Private Shared Function InsertCase(emp As String, money As Integer, Optional month As Integer = 1, Optional markDate As Date? = Nothing) As Integer
         Dim no = CInt(Row("INSERT INTO actmain (acmyear, acmno, acmkidnum, acmmonth, acmwordnum, acmmarkdate, acmworkunitno, acmworkuserno, acmempno, acmmoney, acmmemo, acmunitpassflag)" &
                           " SELECT @p0, n, 'Prod', @p2, @p0::text || lpad(n::text, 5, '0'), @p4, '03', 'x', @p1, @p3, 'm' || n, '1'" &
                           " FROM (SELECT COALESCE(MAX(acmno), 0) + 1 AS n FROM actmain WHERE acmyear=@p0) s RETURNING acmno",
                           Year, emp, month, money, If(markDate, New Date(Year + 1911, month, 1)))("acmno"))
-        Browser.Rows("INSERT INTO actvisa (acmyear, acmno, acvno, acvbgtdepcode, acvplancode, codcodever, ouloutlaycode, acvmemo, acvmoney) VALUES (@p0, @p1, 1, '03', 'P01', 1, '2051', 'v', @p2)", Year, no, money)
+        Browser.Rows("INSERT INTO actvisa (acmyear, acmno, acvno, acvbgtdepcode, acvplancode, codcodever, ouloutlaycode, acvmemo, acvmoney) VALUES (@p0, @p1, 1, '03', 'P02', 1, '3030', 'v', @p2)", Year, no, money)
         Return no
     End Function
 
@@ -35,7 +38,7 @@ Public Class FrmCaseSubApplyTests
         Browser.Rows("INSERT INTO actmain1 (acmyear, acmno, acmno1, acmwordnum, acmmonth, acmmarkdate, acmworkunitno, acmworkuserno, acmmoney, acmmemo, acmunitpassflag)" &
                      " SELECT acmyear, acmno, @p2, acmwordnum, acmmonth, acmmarkdate, acmworkunitno, 'x', @p3, acmmemo, @p4 FROM actmain WHERE acmyear=@p0 AND acmno=@p1;" &
                      " INSERT INTO actvisa1 (acmyear, acmno, acmno1, acvno, acvbgtdepcode, acvplancode, codcodever, ouloutlaycode, acvmemo, acvmoney, acmnoprv)" &
-                     " VALUES (@p0, @p1, @p2, 1, '03', 'P01', 1, '2051', @p5, @p3, @p1)", Year, no, no1, money, unitPass, memo)
+                     " VALUES (@p0, @p1, @p2, 1, '03', 'P02', 1, '3030', @p5, @p3, @p1)", Year, no, no1, money, unitPass, memo)
     End Sub
 
     Private Shared Function WordNum(no As Integer) As String
@@ -68,14 +71,14 @@ Public Class FrmCaseSubApplyTests
         InsertReSign(mine(5), 1, 20) : InsertReSign(mine(5), 2, 30)
         Dim b = Browser.SignIn(1).OpenMenu(Entry)
         Dim own = "SELECT count(*) AS n FROM actmain WHERE acmyear=@p0 AND acmempno='A001' AND acmmonth<=@p1"
-        Assert.Equal(CInt(Row(own, Year, Date.Today.Month)("n")), CInt(b.Doc.GetElementbyId("LBRecordCnt").InnerText))
+        Assert.Equal(CInt(Row(own, Year, Date.Today.Month)("n")), Count(b))
         Assert.Equal(mine.AsEnumerable().Reverse().Take(10).Select(Function(n) n.ToString()), Nos(b))
         Assert.Equal(mine(10).ToString(), Current(b))
-        b.PostBack(GridLink(b, "2"))
+        b.PostBack(PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) a.InnerText = "2")))
         Assert.Equal(mine(0).ToString(), Nos(b)(0))
         Assert.DoesNotContain(other.ToString(), Nos(b))
         b.Fields("DDLSortMonth") = "1" : b.PostBack("DDLSortMonth")
-        Assert.Equal(CInt(Row(own, Year, 1)("n")), CInt(b.Doc.GetElementbyId("LBRecordCnt").InnerText))
+        Assert.Equal(CInt(Row(own, Year, 1)("n")), Count(b))
         Assert.DoesNotContain(later.ToString(), Nos(b))
         b.Fields("DDLSortPassFlag") = "1" : b.PostBack("DDLSortPassFlag")
         Assert.Equal({mine(3)}, mine.Where(Function(n) Nos(b).Contains(n.ToString())))
@@ -151,9 +154,9 @@ Public Class FrmCaseSubApplyTests
         b.Click("BtnSave")
         Assert.Empty(b.Alerts())
         Assert.Equal("250|03|王小明|m" & no & "|1|1|" & WordNum(no), Vals(ReSign(no, 1), "acmmoney", "acmworkunitno", "acmworkuserno", "acmmemo", "acmautobidflag", "acmautoprepayflag", "acmwordnum"))
-        Assert.Equal("1|加購|250|P01|2051|" & no, Vals(Row("SELECT * FROM actvisa1 WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acvno", "acvmemo", "acvmoney", "acvplancode", "ouloutlaycode", "acmnoprv"))
-        Assert.Equal((1, 1, 1, 1, 1, 1, 1), (Count("actmainprod", no, 1), Count("actmainproddtl", no, 1), Count("actmain2", no, 1), Count("actvisa2", no, 1),
-                                             Count("actpay", no, 1), Count("actpayvisa", no, 1), Count("actpaygrpitem", no, 1)))
+        Assert.Equal("1|加購|250|P02|3030|" & no, Vals(Row("SELECT * FROM actvisa1 WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acvno", "acvmemo", "acvmoney", "acvplancode", "ouloutlaycode", "acmnoprv"))
+        Assert.Equal((1, 1, 1, 1, 1, 1, 1), (SubRows("actmainprod", no, 1), SubRows("actmainproddtl", no, 1), SubRows("actmain2", no, 1), SubRows("actvisa2", no, 1),
+                                             SubRows("actpay", no, 1), SubRows("actpayvisa", no, 1), SubRows("actpaygrpitem", no, 1)))
         ' The re-sign's payment takes a number after the case's own (1).
         Assert.Equal("2|250|1", Vals(Row("SELECT * FROM actpay WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acppayno", "acpmoney", "acpautoflag"))
         Assert.Equal(no.ToString(), Current(b))
@@ -165,7 +168,7 @@ Public Class FrmCaseSubApplyTests
         b.Click("BtnAdd")
         Assert.Equal({"此筆動支不可進行再簽。原因為決標或報支階段已經有資料存在。"}, b.Alerts())
         Assert.True(Disabled(b, "BtnSave"))
-        Assert.Equal(0, Count("actmain1", bid, 1))
+        Assert.Equal(0, SubRows("actmain1", bid, 1))
     End Sub
 
     <Fact>
@@ -184,7 +187,7 @@ Public Class FrmCaseSubApplyTests
         b.Check("CBAutoBid", False)
         b.Click("BtnSave")
         Assert.Equal("改過|260|0", Vals(ReSign(no, 2), "acmmemo", "acmmoney", "acmautobidflag"))
-        Assert.Equal((0, 1, 260D), (Count("actmain2", no, 2), Count("actpay", no, 2), CDec(Row("SELECT acpmoney FROM actpay WHERE acmyear=@p0 AND acmno=@p1", Year, no)("acpmoney"))))
+        Assert.Equal((0, 1, 260D), (SubRows("actmain2", no, 2), SubRows("actpay", no, 2), CDec(Row("SELECT acpmoney FROM actpay WHERE acmyear=@p0 AND acmno=@p1", Year, no)("acpmoney"))))
         b.Click("BtnEdit")
         b.Fields("UCActMain1$TBMemo") = "不存"
         b.Click("BtnCancel")
@@ -193,12 +196,12 @@ Public Class FrmCaseSubApplyTests
         b.Click("BtnDelete")
         Assert.Empty(b.Alerts())
         For Each t In {"actmain1", "actvisa1", "actmainprod", "actpay", "actpayvisa", "actpaygrpitem"}
-            Assert.Equal(0, Count(t, no, 2))
+            Assert.Equal(0, SubRows(t, no, 2))
         Next
-        Assert.Equal((1, 1), (Count("actmain1", no, 1), Count("actmain2", no, 1)))
+        Assert.Equal((1, 1), (SubRows("actmain1", no, 1), SubRows("actmain2", no, 1)))
         Assert.Equal("1", b.Fields("UCActMain1$DDLAcmNo1"))
         b.Click("BtnDelete")
-        Assert.Equal((0, 0, 0), (Count("actmain1", no, 1), Count("actmain2", no, 1), Count("actvisa2", no, 1)))
+        Assert.Equal((0, 0, 0), (SubRows("actmain1", no, 1), SubRows("actmain2", no, 1), SubRows("actvisa2", no, 1)))
     End Sub
 
     <Fact>
@@ -264,7 +267,7 @@ Public Class FrmCaseSubApplyTests
         Dim b = Browser.SignIn(1).OpenMenu(Entry)
         AddReSign(b, -150, Sub(x) x.Check("CBAutoBid"))
         Assert.Equal({"動支編號 " & WordNum(no) & " 承辦單位的動支金額合計(-50)不可小於 0。"}, b.Alerts())
-        Assert.Equal((0, 0, 0), (Count("actmain1", no, 1), Count("actvisa1", no, 1), Count("actmain2", no, 1)))
+        Assert.Equal((0, 0, 0), (SubRows("actmain1", no, 1), SubRows("actvisa1", no, 1), SubRows("actmain2", no, 1)))
         Assert.False(Disabled(b, "BtnSave"))
         b.Fields("UCActVisa1$TBAcvMoney") = "-100" : b.Click("UCActVisa1$BtnAddVisa")
         b.Click("BtnSave")
@@ -277,6 +280,6 @@ Public Class FrmCaseSubApplyTests
         Assert.Null(b.Doc.GetElementbyId("UCActMain1_DDLAcmNo1").SelectSingleNode("option"))
         b.Click("BtnDelete")
         Assert.Equal({"請先選擇再簽次號。"}, b.Alerts())
-        Assert.Equal((1, 1), (Count("actmain2", bare, 0), Count("actpay", bare, 0)))
+        Assert.Equal((1, 1), (SubRows("actmain2", bare, 0), SubRows("actpay", bare, 0)))
     End Sub
 End Class
