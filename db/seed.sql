@@ -109,3 +109,22 @@ GO
 INSERT INTO actPayDtlExtraTrl (acmYear, acpExtNo, apdNo, apdName, apdMoney)
  SELECT YEAR(GETDATE()) - 1911, 'S001', 1, N'李主任', 800
 GO
+-- The other (代支) payment page (FrmCysalinOther): its kinds Travel and TOther (Extra, STrl and ProdEx are above), its menu
+-- entries (one per kind for clerks; kind TOther also for the unit supervisor mod=5, the secretary mod=3 and the accounting
+-- office mod=2) and its attachment kind.
+INSERT INTO actKind (kidNum, kidName) VALUES ('Travel', N'差旅費'), ('TOther', N'其他代支')
+GO
+INSERT INTO sysMenu (PK_MnuNo, mnuName, mnuAlias, mnuUrl, mnuMode) VALUES
+ (40, N'其他代支', N'代支', 'FrmCysalinOther.aspx', 'mod=1&AcmKidNum=TOther&AllowAdd=1&LoadSortDepFlag=0&EnableMarkDate=1&EnableWorkUserName=1&chkPower=1&ShowPassFlag=1'),
+ (41, N'其他代支單位主管審核', N'代支', 'FrmCysalinOther.aspx', 'mod=5&AcmKidNum=TOther&AllowAdd=1&LoadSortDepFlag=1&EnableMarkDate=1'),
+ (42, N'其他代支秘書室確認', N'代支', 'FrmCysalinOther.aspx', 'mod=3&AcmKidNum=TOther&AllowAdd=0&ShowNotUnitPass=0'),
+ (43, N'其他代支會計室審核', N'代支', 'FrmCysalinOther.aspx', 'mod=2&AcmKidNum=TOther&AllowAdd=1&ShowNotUnitPass=0&EnableMarkDate=1&ShowPassFlag=1'),
+ (44, N'值班費代支', N'代支', 'FrmCysalinOther.aspx', 'mod=1&AcmKidNum=Extra&AllowAdd=1&EnableMarkDate=1'),
+ (45, N'差旅費代支', N'代支', 'FrmCysalinOther.aspx', 'mod=1&AcmKidNum=Travel&AllowAdd=1&EnableMarkDate=1'),
+ (46, N'短差費代支', N'代支', 'FrmCysalinOther.aspx', 'mod=1&AcmKidNum=STrl&AllowAdd=1&EnableMarkDate=1'),
+ (47, N'採購代支', N'代支', 'FrmCysalinOther.aspx', 'mod=1&AcmKidNum=ProdEx&AllowAdd=1&EnableMarkDate=1')
+GO
+INSERT INTO attKind (atkCode, atkName, atkMenuName) VALUES ('A3', N'代支憑證', N'代支')
+GO
+INSERT INTO attItem (atkCode, atiNo, atiName) VALUES ('A3', 1, N'發票'), ('A3', 2, N'收據'), ('A3', 3, N'代支清單')
+GO

@@ -13,15 +13,19 @@ Namespace BL.ActBudgetCheck.Biz
 
     Public Class EnumFun
         ''' <summary>
-        ''' How CheckOverBudget measures a line: ByMonth and PayMonthBudget up to the line's month
-        ''' (what has been used up to it against the amounts of months 1 to it), ByYear and
-        ''' PayTotalBudget over the whole year.
+        ''' How CheckOverBudget measures a line: ByMonth, PayMonthBudget, AccPass and OverBudgetMonth
+        ''' up to the line's month (what has been used up to it against the amounts of months 1 to
+        ''' it), ByYear, PayTotalBudget, Normal and OverBudget over the whole year.
         ''' </summary>
         Public Enum ActBudgetCheckType
             ByMonth
             ByYear
             PayMonthBudget
             PayTotalBudget
+            AccPass
+            Normal
+            OverBudgetMonth
+            OverBudget
         End Enum
     End Class
 
@@ -59,13 +63,14 @@ Namespace BL.ActBudgetCheck.Biz
         ''' <summary>
         ''' Checks the budget lines of dt (columns as GetActPayVisaDT gives them) within the caller's
         ''' transaction and throws with the message when one has used more than it has (see the note
-        ''' above): by month (ByMonth, PayMonthBudget) up to each month from the row's month to
-        ''' December, as spending in a month counts towards every later one; by year (ByYear,
-        ''' PayTotalBudget) over the whole year. Returns True.
+        ''' above): by month (ByMonth, PayMonthBudget, AccPass, OverBudgetMonth) up to each month
+        ''' from the row's month to December, as spending in a month counts towards every later one;
+        ''' by year (the other kinds) over the whole year. Returns True.
         ''' </summary>
         Public Shared Function CheckOverBudget(ByVal dt As DataTable, ByVal intType As EnumFun.ActBudgetCheckType, ByVal cn As SqlConnection, _
                                                Optional ByVal objP4 As Object = Nothing, Optional ByVal tr As SqlTransaction = Nothing) As Boolean
-            Dim bolByMonth As Boolean = intType = EnumFun.ActBudgetCheckType.ByMonth OrElse intType = EnumFun.ActBudgetCheckType.PayMonthBudget
+            Dim bolByMonth As Boolean = intType = EnumFun.ActBudgetCheckType.ByMonth OrElse intType = EnumFun.ActBudgetCheckType.PayMonthBudget OrElse _
+                intType = EnumFun.ActBudgetCheckType.AccPass OrElse intType = EnumFun.ActBudgetCheckType.OverBudgetMonth
             Dim lstMsg As New List(Of String)
             For Each dr As DataRow In dt.Rows
                 ' The line's amounts (B) and what it has used (U) by month.
