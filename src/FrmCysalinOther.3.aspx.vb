@@ -204,7 +204,7 @@ Partial Public Class FrmCysalinOther
             If DataGrid1.Items.Count > 0 Then
                 CheckGrid1IndexValide()
                 DataGrid1.Items(DataGrid1.SelectedIndex).Cells(0).Text = "V"
-                GetCurrentData(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(1).Text, DataGrid1.Items(DataGrid1.SelectedIndex).Cells(2).Text, Nothing, Nothing)
+                GetCurrentData(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(2).Text, DataGrid1.Items(DataGrid1.SelectedIndex).Cells(4).Text, Nothing, Nothing)
             Else
 
             End If

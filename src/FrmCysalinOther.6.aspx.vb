@@ -374,7 +374,7 @@ Partial Public Class FrmCysalinOther
             If objCtrl8 IsNot Nothing Then objCtrl8.DeleteData(, FTrans)
             If objCtrl9 IsNot Nothing Then objCtrl9.DeleteData(, FTrans)
 
-            If strUnitKey <> Nothing Then UpdateOtherUnitData(intDefYear, objCtrl1.GetAcmNo, intDefYear, "1", strUnitKey, , , , , , FTrans)
+            If strUnitKey <> Nothing Then UpdateOtherUnitData(intDefYear, objCtrl1.GetAcmNo, intDefYear, "1", strUnitKey, , , False, , , FTrans)
 
             '改變主檔資料
             UpdateMyFinalFlag(intDefYear, objCtrl1.GetAcmWordNum, IIf(CBAccPassFlag.Checked, "1", "0"), objCtrl1.GetPassDate, Nothing, "12", cmdSQL, cnSQL, FTrans)

@@ -1,7 +1,8 @@
 ' Stand-in for another subsystem's page that hands duty pay (Extra) or short travel (STrl) records
-' over to the payment page FrmCaseOther, which is not part of this program: it lists the year's
-' records none of whose detail rows is paid yet, puts "unitYear=..&unitkey='k1','k2'&unitmoney=.."
-' for the ticked ones into Session under a name and opens the kind's menu entry with sName=<name>.
+' over to the payment page FrmCaseOther (or, with ?page=FrmCysalinOther, the other payment page),
+' which is not part of this program: it lists the year's records none of whose detail rows is paid
+' yet, puts "unitYear=..&unitkey='k1','k2'&unitmoney=.." for the ticked ones into Session under a
+' name and opens that page's menu entry of the kind with sName=<name>.
 Imports System.Data
 Imports System.Web.UI.WebControls
 Imports ToolsFun
@@ -50,9 +51,10 @@ Namespace HandOver
             Dim dblMoney As Double = Val(MsDbFun.Scalar(Nothing, "SELECT SUM(acpExtMoney) FROM " & Tables()(0) & " WHERE acmYear=@p0 AND acpExtNo IN (" & _
                                                          String.Join(", ", lstPars) & ")", lstVals.ToArray()) & "")
             Session("OtherUnitData") = "unitYear=" & intYear & "&unitkey='" & String.Join("','", lstKeys) & "'&unitmoney=" & dblMoney
-            Dim objMenu As Object = MsDbFun.Scalar(Nothing, "SELECT MIN(PK_MnuNo) FROM sysMenu WHERE mnuUrl='FrmCaseOther.aspx' AND mnuMode LIKE @p0", _
-                                                   "%AcmKidNum=" & DDLKind.SelectedValue & "&%")
-            Response.Redirect("~/src/FrmCaseOther.aspx?MenuID=" & objMenu & "&sName=OtherUnitData")
+            Dim strPage As String = If(Request.QueryString("page") = "FrmCysalinOther", "FrmCysalinOther", "FrmCaseOther")
+            Dim objMenu As Object = MsDbFun.Scalar(Nothing, "SELECT MIN(PK_MnuNo) FROM sysMenu WHERE mnuUrl=@p1 AND mnuMode LIKE @p0", _
+                                                   "%AcmKidNum=" & DDLKind.SelectedValue & "&%", strPage & ".aspx")
+            Response.Redirect("~/src/" & strPage & ".aspx?MenuID=" & objMenu & "&sName=OtherUnitData")
         End Sub
     End Class
 End Namespace

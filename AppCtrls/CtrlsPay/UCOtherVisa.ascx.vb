@@ -1,0 +1,25 @@
+Imports System.Web.UI.WebControls
+Imports ToolsFun
+
+Namespace AppCtrls
+    ''' <summary>
+    ''' The payment (actPay) and budget lines (actPayVisa) of an other (代支) payment case on
+    ''' FrmCysalinOther: the same form, members and events as UCActPayVisa, the page choosing the
+    ''' budget unit by code (SetBgtDep(name) = code).
+    ''' </summary>
+    Public Class UCOtherVisa
+        Inherits UCActPayVisa
+
+        Public Sub New()
+            ID = "UCOtherVisa"
+        End Sub
+
+        ''' <summary>Chooses the budget unit by code, listing it under the name when it is not listed.</summary>
+        Public Overloads WriteOnly Property SetBgtDep(ByVal strDepName As String) As String
+            Set(ByVal value As String)
+                If DDLBgtDep.Items.FindByValue(value) Is Nothing Then DDLBgtDep.Items.Add(New ListItem(strDepName, value))
+                DDLBgtDep.SelectedIndex = WebDDListFun.FindIdx(DDLBgtDep.Items, value)
+            End Set
+        End Property
+    End Class
+End Namespace
