@@ -4,46 +4,12 @@ Imports Xunit
 
 ''' <summary>FrmCaseOther (報支): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
 Public Class FrmCaseOtherTests
+    Inherits PayPageTests
     Private Const Clerk = "其他報支", Supervisor = "其他報支單位主管審核", Accounting = "其他報支會計室審核", Own = "其他報支(本人)"
 
-    ''' <summary>The acmNo of the case the main sub-form shows.</summary>
-    Private Shared Function Current(b As Browser) As String
-        Return b.Doc.GetElementbyId("UCActMain_TBAcmWordNum").GetAttributeValue("title", "")
-    End Function
-
-    Private Shared Sub AddLine(b As Browser, money As Integer, Optional plan As String = "P01", Optional outlay As String = "1:2051")
-        b.Fields("UCActPayVisa$DDLPlan") = plan : b.Fields("UCActPayVisa$DDLOul") = outlay : b.Fields("UCActPayVisa$TBAcvMoney") = money.ToString()
-        b.Click("UCActPayVisa$BtnAddVisa")
+    Public Sub New()
+        MyBase.New("UCActMain", "UCActPayVisa", "Other")
     End Sub
-
-    ''' <summary>Adds a case on the open page: one payment line of the money, then Save; its acmNo (0 when it was not saved).</summary>
-    Private Shared Function AddCase(b As Browser, subject As String, money As Integer, Optional more As Action(Of Browser) = Nothing,
-                                    Optional plan As String = "P01", Optional outlay As String = "1:2051") As Integer
-        b.Click("BtnAdd")
-        AddLine(b, money, plan, outlay)
-        b.Fields("UCActMain$TBAcmMemo") = subject : b.Fields("UCActMain$TBAcmMoney") = money.ToString()
-        more?.Invoke(b)
-        b.Click("BtnSave")
-        Dim r = Browser.Rows("SELECT acmno FROM actmain WHERE acmsubmemo=@p0", subject)
-        Return If(r.Count = 0, 0, CInt(r.Single()("acmno")))
-    End Function
-
-    ''' <summary>A case of the kind written straight into the database, with its payment of one line.</summary>
-    Private Shared Function InsertCase(unit As String, month As Integer, money As Integer, Optional unitPass As String = "0", Optional kind As String = "Other",
-                                       Optional lineUnit As String = Nothing, Optional empNo As String = "x") As Integer
-        Dim no = CInt(Row("INSERT INTO actmain (acmyear, acmno, acmkidnum, acmmonth, acmwordnum, acmmarkdate, acmworkunitno, acmempno, acmmoney, acmsubmemo, acmunitpassflag)" &
-                          " SELECT @p0, n, @p5, @p2, @p0::text || lpad(n::text, 5, '0'), make_date(@p0 + 1911, @p2, 1), @p1, @p6, @p3, 'm' || n, @p4" &
-                          " FROM (SELECT COALESCE(MAX(acmno), 0) + 1 AS n FROM actmain WHERE acmyear=@p0) s RETURNING acmno", Year, unit, month, money, unitPass, kind, empNo)("acmno"))
-        Browser.Rows("INSERT INTO actpay (acmyear, acmno, acppayyear, acppayno, acmno1, acpmoney) VALUES (@p0, @p1, @p0, 1, 0, @p2);" &
-                     " INSERT INTO actpayvisa (acmyear, acmno, acppayyear, acppayno, acvno, acvbgtdepcode, acvplancode, codcodever, ouloutlaycode, acvmemo, acvmoney, acmnoprv)" &
-                     " VALUES (@p0, @p1, @p0, 1, 1, @p3, 'P01', 1, '2051', 'line' || @p1, @p2, @p1)", Year, no, money, If(lineUnit, unit))
-        Return no
-    End Function
-
-    Private Shared Function Find(b As Browser, no As Integer) As Browser
-        b.Fields("TBSearchSql") = CStr(CaseRow(no)("acmwordnum"))
-        Return b.PostBack("TBSearchSql")
-    End Function
 
     ' ---- the jobs ----
 

@@ -59,3 +59,55 @@ Friend Module Pages
         Return CInt(Row("SELECT count(*) AS n FROM " & table & " WHERE acmyear=@p0 AND acmno=@p1", Year, no)("n"))
     End Function
 End Module
+
+''' <summary>
+''' The payment pages' test classes (FrmCaseOther, FrmCysalinOther): their pages differ only in the IDs of the case's
+''' main sub-form and of its payment lines, and in the kind of their main menu entry.
+''' </summary>
+Public MustInherit Class PayPageTests
+    Private ReadOnly strMain, strVisa, strKind As String
+
+    Protected Sub New(main As String, visa As String, kind As String)
+        strMain = main : strVisa = visa : strKind = kind
+    End Sub
+
+    ''' <summary>The acmNo of the case the main sub-form shows.</summary>
+    Protected Function Current(b As Browser) As String
+        Return b.Doc.GetElementbyId(strMain & "_TBAcmWordNum").GetAttributeValue("title", "")
+    End Function
+
+    Protected Sub AddLine(b As Browser, money As Integer, Optional plan As String = "P01", Optional outlay As String = "1:2051")
+        b.Fields(strVisa & "$DDLPlan") = plan : b.Fields(strVisa & "$DDLOul") = outlay : b.Fields(strVisa & "$TBAcvMoney") = money.ToString()
+        b.Click(strVisa & "$BtnAddVisa")
+    End Sub
+
+    ''' <summary>Adds a case on the open page: one payment line of the money, then Save; its acmNo (0 when it was not saved).</summary>
+    Protected Function AddCase(b As Browser, subject As String, money As Integer, Optional more As Action(Of Browser) = Nothing,
+                               Optional plan As String = "P01", Optional outlay As String = "1:2051") As Integer
+        b.Click("BtnAdd")
+        AddLine(b, money, plan, outlay)
+        b.Fields(strMain & "$TBAcmMemo") = subject : b.Fields(strMain & "$TBAcmMoney") = money.ToString()
+        more?.Invoke(b)
+        b.Click("BtnSave")
+        Dim r = Browser.Rows("SELECT acmno FROM actmain WHERE acmsubmemo=@p0", subject)
+        Return If(r.Count = 0, 0, CInt(r.Single()("acmno")))
+    End Function
+
+    ''' <summary>A case of the kind (by default the main menu entry's) written straight into the database, with its payment of one line.</summary>
+    Protected Function InsertCase(unit As String, month As Integer, money As Integer, Optional unitPass As String = "0", Optional kind As String = Nothing,
+                                  Optional lineUnit As String = Nothing, Optional empNo As String = "x") As Integer
+        Dim no = CInt(Row("INSERT INTO actmain (acmyear, acmno, acmkidnum, acmmonth, acmwordnum, acmmarkdate, acmworkunitno, acmempno, acmmoney, acmsubmemo, acmunitpassflag)" &
+                          " SELECT @p0, n, @p5, @p2, @p0::text || lpad(n::text, 5, '0'), make_date(@p0 + 1911, @p2, 1), @p1, @p6, @p3, 'm' || n, @p4" &
+                          " FROM (SELECT COALESCE(MAX(acmno), 0) + 1 AS n FROM actmain WHERE acmyear=@p0) s RETURNING acmno", Year, unit, month, money, unitPass, If(kind, strKind), empNo)("acmno"))
+        Browser.Rows("INSERT INTO actpay (acmyear, acmno, acppayyear, acppayno, acmno1, acpmoney) VALUES (@p0, @p1, @p0, 1, 0, @p2);" &
+                     " INSERT INTO actpayvisa (acmyear, acmno, acppayyear, acppayno, acvno, acvbgtdepcode, acvplancode, codcodever, ouloutlaycode, acvmemo, acvmoney, acmnoprv)" &
+                     " VALUES (@p0, @p1, @p0, 1, 1, @p3, 'P01', 1, '2051', 'line' || @p1, @p2, @p1)", Year, no, money, If(lineUnit, unit))
+        Return no
+    End Function
+
+    ''' <summary>Jumps to the case through the page's 尋找動支編號 box.</summary>
+    Protected Shared Function Find(b As Browser, no As Integer) As Browser
+        b.Fields("TBSearchSql") = CStr(CaseRow(no)("acmwordnum"))
+        Return b.PostBack("TBSearchSql")
+    End Function
+End Class
