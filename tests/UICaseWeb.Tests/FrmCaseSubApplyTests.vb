@@ -191,7 +191,7 @@ Public Class FrmCaseSubApplyTests
         b.Click("BtnEdit")
         b.Fields("UCActMain1$TBMemo") = "不存"
         b.Click("BtnCancel")
-        Assert.Equal("改過", b.Doc.GetElementbyId("UCActMain1_TBMemo").GetAttributeValue("value", ""))
+        Assert.Equal("改過", Value(b, "UCActMain1_TBMemo"))
         Assert.Equal("改過", Vals(ReSign(no, 2), "acmmemo"))
         b.Click("BtnDelete")
         Assert.Empty(b.Alerts())
