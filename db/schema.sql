@@ -186,3 +186,13 @@ GO
 -- A payment's lines carry the re-sign they pay (0 = the case itself).
 ALTER TABLE actPayVisa ADD acmNo1 int NOT NULL DEFAULT 0
 GO
+-- A bid award's line (FrmCaseBid) covers one line of its case (actVisa) or re-sign (actVisa1), acvNo: acvBgtMoney is the
+-- approved money it covers (NULL: as much as it awards, as the automatic bid), acvMoney the awarded money.
+ALTER TABLE actVisa2 ADD acvBgtMoney money NULL
+GO
+-- Budget given back: the leftover (approved less awarded) of each line of a closed bid award (acmNo, acmNo1, acmNo2, acvNo),
+-- on the line's budget line in the case's (or re-sign's) accounting month. The budget check counts it as budget.
+CREATE TABLE gbgtBudget (bgtYear int NOT NULL, acmNo int NOT NULL, acmNo1 int NOT NULL, acmNo2 int NOT NULL, acvNo int NOT NULL,
+  bgtDepCode varchar(10) NULL, plnCode varchar(20) NULL, codCodeVer int NULL, oulOutlayCode varchar(10) NULL, bgtMonth int NOT NULL,
+  gbgMoney money NOT NULL, PRIMARY KEY (bgtYear, acmNo, acmNo1, acmNo2, acvNo))
+GO

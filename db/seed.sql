@@ -136,3 +136,9 @@ INSERT INTO sysMenu (PK_MnuNo, mnuName, mnuAlias, mnuUrl, mnuMode) VALUES
  (32, N'再簽主管審核', N'簽案', 'FrmCaseSubApply.aspx', 'mod=3&AcmKidNum=Prod&HisListFlag=0'),
  (33, N'再簽會計室審核', N'簽案', 'FrmCaseSubApply.aspx', 'mod=2&AcmKidNum=Prod&HisListFlag=0&ShowNotUnitPass=0')
 GO
+-- The bid award page's menu entries (FrmCaseBid) over the case page's cases: clerks (with the funding units' power
+-- check) and the accounting office (mod=2), which closes awards.
+INSERT INTO sysMenu (PK_MnuNo, mnuName, mnuAlias, mnuUrl, mnuMode) VALUES
+ (60, N'決標登錄', N'決標', 'FrmCaseBid.aspx', 'mod=1&AcmKidNum=Case&LoadSortDepFlag=0&chkPower=1'),
+ (61, N'決標會計室結案', N'決標', 'FrmCaseBid.aspx', 'mod=2&AcmKidNum=Case')
+GO

@@ -73,8 +73,8 @@ Namespace DB.BaseSql.DAT
         ''' intAcmNo -1, strAcmWordNum Nothing, months 0 (an end month 0 has no upper bound), units
         ''' Nothing. strWhereTxt is appended to the conditions as it is, strOrderTxt is the order.
         ''' intStage is the stage level: 0 the case itself (actMain); 1 the cases with their re-signs
-        ''' (actMain1), newest first, the re-signs' work unit as MA.assWorkUnitNo; the bid (2) stage
-        ''' selects its own tables.
+        ''' (actMain1), newest first, the re-signs' work unit as MA.assWorkUnitNo; 2 one row per case
+        ''' (acmNo1 0) and per re-sign with its bid awards, newest case first (see its SQL).
         ''' </summary>
         Public Function GetAllActMainDT(ByVal intYear As Integer, Optional ByVal strKidNum As String = Nothing, Optional ByVal objP3 As Object = Nothing, _
                                         Optional ByVal intAcmNo As Integer = -1, Optional ByVal strAcmWordNum As String = Nothing, _
@@ -115,6 +115,21 @@ Namespace DB.BaseSql.DAT
                         If(strField & "" = "", "", ", " & strField) & _
                         " FROM actMain M LEFT JOIN codDepartName D ON D.dptCode=M.acmWorkUnitNo LEFT JOIN (SELECT acmYear, acmNo, MAX(acmWorkUnitNo) AS assWorkUnitNo," & _
                         " COUNT(*) AS ReSignCnt FROM actMain1 GROUP BY acmYear, acmNo) MA ON MA.acmYear=M.acmYear AND MA.acmNo=M.acmNo"
+                Case 2
+                    ' One row per case (acmNo1 0) and per re-sign (actMain1): M carries the re-sign's month, date, money, memo and
+                    ' units over the case's; with its bid awards (actMain2): their count, money, closed ones (CkLevel) and a closed text.
+                    strSql = "SELECT M.acmYear, M.acmNo, M.acmNo1, M.acmKidNum, M.acmMonth, M.acmWordNum, M.acmWordNumSubNo, M.acmMarkDate, M.acmMoney," & _
+                        " M.acmMemo, D.dptName AS DepName, M.acmWorkUnitNo, M.acmBgtUnitNo, M.acmWorkUserNo, M.acmCateGrpFlag, ISNULL(B.BidCnt,0) AS BidCnt," & _
+                        " B.BidMoney, ISNULL(B.PassCnt,0) AS CkLevel, CASE WHEN B.BidCnt IS NULL THEN N'' WHEN B.PassCnt=B.BidCnt THEN N'已結案' ELSE N'未結案' END AS PassText" & _
+                        If(strField & "" = "", "", ", " & strField) & _
+                        " FROM (SELECT A.acmYear, A.acmNo, S.acmNo1, A.acmKidNum, ISNULL(R.acmMonth, A.acmMonth) AS acmMonth, A.acmWordNum, A.acmWordNumSubNo," & _
+                        " CONVERT(varchar, ISNULL(R.acmMarkDate, A.acmMarkDate), 111) AS acmMarkDate, ISNULL(R.acmMoney, A.acmMoney) AS acmMoney," & _
+                        " ISNULL(R.acmMemo, A.acmMemo) AS acmMemo, ISNULL(R.acmWorkUnitNo, A.acmWorkUnitNo) AS acmWorkUnitNo, ISNULL(R.acmBgtUnitNo, A.acmBgtUnitNo) AS acmBgtUnitNo," & _
+                        " ISNULL(R.acmWorkUserNo, A.acmWorkUserNo) AS acmWorkUserNo, ISNULL(A.acmCateGrpFlag,'0') AS acmCateGrpFlag FROM actMain A" & _
+                        " JOIN (SELECT acmYear, acmNo, 0 AS acmNo1 FROM actMain UNION ALL SELECT acmYear, acmNo, acmNo1 FROM actMain1) S ON S.acmYear=A.acmYear AND S.acmNo=A.acmNo" & _
+                        " LEFT JOIN actMain1 R ON R.acmYear=S.acmYear AND R.acmNo=S.acmNo AND R.acmNo1=S.acmNo1) M LEFT JOIN codDepartName D ON D.dptCode=M.acmWorkUnitNo" & _
+                        " LEFT JOIN (SELECT acmYear, acmNo, acmNo1, COUNT(*) AS BidCnt, SUM(acmMoney) AS BidMoney, SUM(CASE WHEN acmPassFlag='1' THEN 1 ELSE 0 END) AS PassCnt" & _
+                        " FROM actMain2 GROUP BY acmYear, acmNo, acmNo1) B ON B.acmYear=M.acmYear AND B.acmNo=M.acmNo AND B.acmNo1=M.acmNo1"
             End Select
             Dim lstVals As New ArrayList From {intYear}
             strSql &= " WHERE M.acmYear=@p0"
@@ -125,7 +140,7 @@ Namespace DB.BaseSql.DAT
             If intEMonth > 0 Then strSql &= " AND M.acmMonth<=@p" & lstVals.Add(intEMonth)
             If strWorkUnitNo & "" <> "" Then strSql &= " AND M.acmWorkUnitNo=@p" & lstVals.Add(strWorkUnitNo)
             If strBgtUnitNo & "" <> "" Then strSql &= " AND ISNULL(M.acmBgtUnitNo, M.acmWorkUnitNo)=@p" & lstVals.Add(strBgtUnitNo)
-            strSql &= " " & strWhereTxt & " ORDER BY " & If(strOrderTxt & "" = "", If(intStage = 1, "M.acmNo DESC", "M.acmNo"), strOrderTxt)
+            strSql &= " " & strWhereTxt & " ORDER BY " & If(strOrderTxt & "" = "", Choose(intStage + 1, "M.acmNo", "M.acmNo DESC", "M.acmNo DESC, M.acmNo1"), strOrderTxt)
             Return MsDbFun.Query(Nothing, strSql, lstVals.ToArray())
         End Function
 
