@@ -759,7 +759,7 @@ Public Class FrmCaseBid
             '自-動顯示金,值歸到預算,檢查
             If AutoBidLeftToBudget = "1" Then
                 Dim tmpAct1No As Integer = 0
-                Dim tmpLbdgAct1No As System.Web.UI.WebControls.Label = CType(DataGrid1.Items(DataGrid1.SelectedIndex).FindControl(""), System.Web.UI.WebControls.Label)
+                Dim tmpLbdgAct1No As System.Web.UI.WebControls.Label = CType(DataGrid1.Items(DataGrid1.SelectedIndex).FindControl("LBdgAcmNo1"), System.Web.UI.WebControls.Label)
                 If tmpLbdgAct1No IsNot Nothing Then tmpAct1No = Val(tmpLbdgAct1No.Text)
                 Dim sortedlistOld As SortedList = DB.ActFun.DAT.AutoBidAdjToBgt.GetOldAutoBidToBgtData(intDefYear, TBAcmWordNum.ToolTip, tmpAct1No, 0, Nothing, Retcn, Retcm, RetTrans)
                 Call DB.ActFun.DAT.AutoBidAdjToBgt.DeletegbgtBudget(intDefYear, TBAcmWordNum.ToolTip, tmpAct1No, objCtrl1.GetAcmNo2Val, Retcn, Retcm, RetTrans)
