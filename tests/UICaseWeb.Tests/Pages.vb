@@ -17,12 +17,12 @@ Friend Module Pages
         Return Regex.Match(HtmlEntity.DeEntitize(a.GetAttributeValue("href", "")), "__doPostBack\('([^']*)'").Groups(1).Value
     End Function
 
-    ''' <summary>The grid's case rows (9 visible cells, acmNo in the third) as cell texts; a row's select link gives its postback target instead.</summary>
-    Friend Function Grid(b As Browser) As List(Of String())
+    ''' <summary>The grid's case rows (9 visible cells unless told, acmNo in the third) as cell texts; a row's select link gives its postback target instead.</summary>
+    Friend Function Grid(b As Browser, Optional visible As Integer = 9) As List(Of String())
         Dim rows As New List(Of String())
         For Each tr In b.Doc.GetElementbyId("DataGrid1").SelectNodes("tr")
             Dim cells = tr.SelectNodes("td")
-            If cells Is Nothing OrElse cells.Count <> 9 OrElse Not Integer.TryParse(cells(2).InnerText, Nothing) Then Continue For
+            If cells Is Nothing OrElse cells.Count <> visible OrElse Not Integer.TryParse(cells(2).InnerText, Nothing) Then Continue For
             rows.Add(cells.Select(Function(c) If(c.SelectSingleNode("a") Is Nothing, HtmlEntity.DeEntitize(c.InnerText).Trim(), PostTarget(c.SelectSingleNode("a")))).ToArray())
         Next
         Return rows
