@@ -232,7 +232,7 @@ Public Class FrmCaseBidTests
     <Fact>
     Public Sub AReSignsAwardCoversTheReSignsMoneyAndDeletingItTakesOutItsOwnLeftoverOnly()
         Dim plan = Tag()
-        Browser.Rows("INSERT INTO bgtbudget (bgtyear, bgtdepcode, plncode, codcodever, ouloutlaycode, bgtmonth, bgtmoney) VALUES (@p0, '03', @p1, 1, '2051', 1, 1000)", Year, plan)
+        Browser.Rows("INSERT INTO bgtbudget (bgtyear, bgtdepcode, plncode, codcodever, ouloutlaycode, bgtmonth, bgtmoney) VALUES (@p0, '03', @p1, 1, '2051', 1, 1200)", Year, plan)
         Dim no = InsertCase(1000, lines:={("03", plan, "2051", 1000)})
         InsertReSign(no, 1, 200)
         Dim b = Find(Browser.SignIn(5).OpenMenu(Accounting), WordNum(no))

@@ -5,9 +5,10 @@ Imports ToolsFun
 ' A budget line is a row group of bgtBudget: year, unit, plan, code version + outlay, with one
 ' amount per month, plus the leftovers of closed bid awards given back to it (gbgtBudget). What
 ' the line has used up to a month: the budget-visa lines (actVisa) of the cases of the year
-' whose accounting month (actMain.acmMonth) is that month or earlier, plus the
-' payment lines (actPayVisa) of such cases that draw on no case's budget-visa lines (neither their
-' own case's nor the prior case acmNoPrv names), so that a payment under a case is not counted twice.
+' whose accounting month (actMain.acmMonth) is that month or earlier, the lines their re-signs
+' add (actVisa1, by the re-sign's month actMain1.acmMonth), plus the payment lines (actPayVisa)
+' of such cases that draw on no case's budget-visa lines (neither their own case's nor the prior
+' case acmNoPrv names), so that a payment under a case is not counted twice.
 ' What it has left up to a month: its amounts of months 1 to that month less what it has used up
 ' to that month. By year the month is 12.
 Namespace BL.ActBudgetCheck.Biz
@@ -79,6 +80,8 @@ Namespace BL.ActBudgetCheck.Biz
                     " AND plnCode=@p2 AND codCodeVer=@p3 AND oulOutlayCode=@p4" & _
                     " UNION ALL SELECT 'B', bgtMonth, gbgMoney FROM gbgtBudget WHERE bgtYear=@p0 AND bgtDepCode=@p1 AND plnCode=@p2 AND codCodeVer=@p3 AND oulOutlayCode=@p4" & _
                     " UNION ALL SELECT 'U', ISNULL(M.acmMonth, 12), V.acvMoney FROM actVisa V JOIN actMain M ON M.acmYear=V.acmYear AND M.acmNo=V.acmNo" & _
+                    " WHERE V.acmYear=@p0 AND V.acvBgtDepCode=@p1 AND V.acvPlanCode=@p2 AND V.codCodeVer=@p3 AND V.oulOutlayCode=@p4" & _
+                    " UNION ALL SELECT 'U', ISNULL(M.acmMonth, 12), V.acvMoney FROM actVisa1 V JOIN actMain1 M ON M.acmYear=V.acmYear AND M.acmNo=V.acmNo AND M.acmNo1=V.acmNo1" & _
                     " WHERE V.acmYear=@p0 AND V.acvBgtDepCode=@p1 AND V.acvPlanCode=@p2 AND V.codCodeVer=@p3 AND V.oulOutlayCode=@p4" & _
                     " UNION ALL SELECT 'U', ISNULL(M.acmMonth, 12), V.acvMoney FROM actPayVisa V JOIN actMain M ON M.acmYear=V.acmYear AND M.acmNo=V.acmNo" & _
                     " WHERE V.acmYear=@p0 AND V.acvBgtDepCode=@p1 AND V.acvPlanCode=@p2 AND V.codCodeVer=@p3 AND V.oulOutlayCode=@p4" & _
