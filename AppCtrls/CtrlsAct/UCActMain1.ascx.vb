@@ -17,7 +17,7 @@ Namespace AppCtrls
     ''' number under the case. It saves and deletes its row within the transaction the page hands it.
     ''' </summary>
     Public Class UCActMain1
-        Inherits System.Web.UI.UserControl
+        Inherits UCSubForm
 
         Protected WithEvents DDLAcmNo1 As DropDownList
         Protected WithEvents TBMarkDate As TextBox
@@ -46,28 +46,11 @@ Namespace AppCtrls
         Public strCtrlDefSortWorkDepCode, strCtrlDefSortBgtDepCode, strCtrlEnableWorkUserName, strCtrlEnableMarkDate As String
         Public strDocFlag, strSeparateFlag, strAllowanceFlag, strCtrlAcmEtcPayment, strAutoBidFlag, strAutoPrePayFlag As String
         Public bolDDLAcmNo1Flag As Boolean
-        Private strWorkStatus As String = ""
-        Private intDefYear, intDefMonth, intDefAcmNo As Integer
 
         Public Sub New()
             ID = "UCActMain1"
         End Sub
 
-        Public WriteOnly Property SetWorkStatus As String
-            Set(ByVal value As String)
-                strWorkStatus = value & ""
-            End Set
-        End Property
-        Public WriteOnly Property SetDefYear As Integer
-            Set(ByVal value As Integer)
-                intDefYear = value
-            End Set
-        End Property
-        Public WriteOnly Property SetDefMonth As Integer
-            Set(ByVal value As Integer)
-                intDefMonth = value
-            End Set
-        End Property
         ''' <summary>The case (acmNo) whose re-signs are shown.</summary>
         Public WriteOnly Property SetDefAcmNoPrv As Integer
             Set(ByVal value As Integer)
@@ -97,11 +80,7 @@ Namespace AppCtrls
             End Get
         End Property
 
-        Private Function IsEditing() As Boolean
-            Return strWorkStatus = "add" OrElse strWorkStatus = "edit"
-        End Function
-
-        Private Sub SetEnabled(ByVal bolEnabled As Boolean)
+        Protected Overrides Sub SetEnabled(ByVal bolEnabled As Boolean)
             TBMarkDate.Enabled = bolEnabled AndAlso strCtrlEnableMarkDate & "" = "1"
             TBWorkUser.Enabled = bolEnabled AndAlso strCtrlEnableWorkUserName & "" = "1"
             DDLWorkDep.Enabled = bolEnabled : TBMemo.Enabled = bolEnabled
@@ -135,18 +114,6 @@ Namespace AppCtrls
             TBWorkUser.Text = strSetWorkUserName & ""
             TBMemo.Text = HttpUtility.HtmlDecode(strSetAcmMemo & "").Trim()
             TBMoney.Text = "0"
-            SetEnabled(True)
-        End Sub
-
-        Public Sub EditData()
-            SetEnabled(True)
-        End Sub
-
-        Public Sub CancelData()
-            SetEnabled(False)
-        End Sub
-
-        Public Sub BtnAddStatus()
             SetEnabled(True)
         End Sub
 

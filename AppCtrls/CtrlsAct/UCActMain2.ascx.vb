@@ -17,7 +17,7 @@ Namespace AppCtrls
     ''' The events are Shared (the page attaches them through the class name), heard by the request's page only.
     ''' </summary>
     Public Class UCActMain2
-        Inherits System.Web.UI.UserControl
+        Inherits UCSubForm
 
         Protected WithEvents DDLAcmNo2 As DropDownList
         Protected WithEvents TBMarkDate As TextBox
@@ -81,28 +81,11 @@ Namespace AppCtrls
         Public strAccPassFlag, strDefUserLevel, strSetAcmMemo As String
         Public intCtrlAcmNo1 As Integer
         Public bolDDLAcmNo2Flag As Boolean
-        Private strWorkStatus As String = ""
-        Private intDefYear, intDefMonth, intDefAcmNo As Integer
 
         Public Sub New()
             ID = "UCActMain2"
         End Sub
 
-        Public WriteOnly Property SetWorkStatus As String
-            Set(ByVal value As String)
-                strWorkStatus = value & ""
-            End Set
-        End Property
-        Public WriteOnly Property SetDefYear As Integer
-            Set(ByVal value As Integer)
-                intDefYear = value
-            End Set
-        End Property
-        Public WriteOnly Property SetDefMonth As Integer
-            Set(ByVal value As Integer)
-                intDefMonth = value
-            End Set
-        End Property
         ''' <summary>The case (acmNo) whose awards are shown.</summary>
         Public WriteOnly Property SetDefAcmNoPrv As Integer
             Set(ByVal value As Integer)
@@ -132,11 +115,7 @@ Namespace AppCtrls
             End Set
         End Property
 
-        Private Function IsEditing() As Boolean
-            Return strWorkStatus = "add" OrElse strWorkStatus = "edit"
-        End Function
-
-        Private Sub SetEnabled(ByVal bolEnabled As Boolean)
+        Protected Overrides Sub SetEnabled(ByVal bolEnabled As Boolean)
             TBMarkDate.Enabled = bolEnabled : TBMemo.Enabled = bolEnabled
             DDLAcmNo2.Enabled = Not bolEnabled
         End Sub
@@ -155,18 +134,6 @@ Namespace AppCtrls
             TBMarkDate.Text = BaseBiz.WDateToCDate(Date.Today.ToString("yyyy/MM/dd", CultureInfo.InvariantCulture))
             TBMemo.Text = HttpUtility.HtmlDecode(strSetAcmMemo & "").Trim()
             TBMoney.Text = "0"
-            SetEnabled(True)
-        End Sub
-
-        Public Sub EditData()
-            SetEnabled(True)
-        End Sub
-
-        Public Sub CancelData()
-            SetEnabled(False)
-        End Sub
-
-        Public Sub BtnAddStatus()
             SetEnabled(True)
         End Sub
 

@@ -1,7 +1,5 @@
 Imports System.Data
 Imports System.Data.SqlClient
-Imports System.Web.UI.WebControls
-Imports DB.BasicData.DAT
 Imports ToolsFun
 
 Namespace AppCtrls
@@ -13,56 +11,20 @@ Namespace AppCtrls
     ''' deletes its rows within the transaction the page hands it.
     ''' </summary>
     Public Class UCActVisa
-        Inherits System.Web.UI.UserControl
-
-        Protected WithEvents LBWordNum As Label
-        Protected WithEvents DDLBgtDep As DropDownList
-        Protected WithEvents DGVisa As DataGrid
-        Protected WithEvents DDLPlan As DropDownList
-        Protected WithEvents DDLOul As DropDownList
-        Protected WithEvents TBAcvMemo As TextBox
-        Protected WithEvents TBAcvMoney As TextBox
-        Protected WithEvents BtnAddVisa As Button
+        Inherits UCVisaLines
 
         Public Event GetAcmMarkDate(ByRef strAcmMarkDate As String)
         Public Event GetSuppliemtAcmNo(ByRef intAcmNo As Integer)
         Public Event GetTopWordNum(ByRef strTopWordNum As String)
         Public Event GetAcmWordNum()
 
-        ''' <summary>The word number shown, set by the page when the control raises GetAcmWordNum.</summary>
-        Public intCtrlAcmWordNum As String = ""
-        Public strCtrlAcmKidNum As String
-        Public strCtrlModFlag As String
         ''' <summary>The budget unit a new case starts with.</summary>
         Public strCtrlBgtDepNo As String = ""
         Public bolCtrlShowNextYearFlag As Boolean
-        Private strWorkStatus As String = ""
-        Private intDefYear, intDefMonth, intDefAcmNo As Integer
 
         Public Sub New()
             ID = "UCActVisa"
         End Sub
-
-        Public WriteOnly Property SetWorkStatus As String
-            Set(ByVal value As String)
-                strWorkStatus = value & ""
-            End Set
-        End Property
-        Public WriteOnly Property SetDefYear As Integer
-            Set(ByVal value As Integer)
-                intDefYear = value
-            End Set
-        End Property
-        Public WriteOnly Property SetDefMonth As Integer
-            Set(ByVal value As Integer)
-                intDefMonth = value
-            End Set
-        End Property
-        Public WriteOnly Property SetDefAcmNo As Integer
-            Set(ByVal value As Integer)
-                intDefAcmNo = value
-            End Set
-        End Property
 
         ''' <summary>The case's budget unit.</summary>
         Public ReadOnly Property GetBgtDep As String
@@ -74,8 +36,7 @@ Namespace AppCtrls
         ''' <summary>Chooses the budget unit by code, listing it under the name when it is not listed.</summary>
         Public WriteOnly Property SetBgtDep(ByVal strDepName As String) As String
             Set(ByVal value As String)
-                If DDLBgtDep.Items.FindByValue(value) Is Nothing Then DDLBgtDep.Items.Add(New ListItem(strDepName, value))
-                DDLBgtDep.SelectedIndex = WebDDListFun.FindIdx(DDLBgtDep.Items, value)
+                SetBgtDepCode(value, strDepName)
             End Set
         End Property
 
@@ -96,84 +57,20 @@ Namespace AppCtrls
             Lines = Nothing
         End Sub
 
-        Private Property Lines As DataTable
-            Get
-                If ViewState("VisaDT") Is Nothing Then ViewState("VisaDT") = LoadLines()
-                Return CType(ViewState("VisaDT"), DataTable)
-            End Get
-            Set(ByVal value As DataTable)
-                ViewState("VisaDT") = value
-            End Set
-        End Property
-
-        Private Function LoadLines() As DataTable
+        Protected Overrides Function LoadLines() As DataTable
             Return MsDbFun.Query(Nothing, "SELECT V.acvPlanCode, V.codCodeVer, V.oulOutlayCode, O.oulOutlayName AS OulName, V.acvMemo, V.acvMoney, V.acvBgtDepCode" & _
                 " FROM actVisa V LEFT JOIN codOutlay O ON O.codCodeVer=V.codCodeVer AND O.oulOutlayCode=V.oulOutlayCode" & _
                 " WHERE V.acmYear=@p0 AND V.acmNo=@p1 ORDER BY V.acvNo", intDefYear, intDefAcmNo)
         End Function
 
-        Private Function IsEditing() As Boolean
-            Return strWorkStatus = "add" OrElse strWorkStatus = "edit"
-        End Function
-
-        Private Sub SetEnabled(ByVal bolEnabled As Boolean)
-            For Each objCtrl As WebControl In New WebControl() {DDLBgtDep, DDLPlan, DDLOul, TBAcvMemo, TBAcvMoney, BtnAddVisa}
-                objCtrl.Enabled = bolEnabled
-            Next
-            DGVisa.Columns(4).Visible = bolEnabled
-        End Sub
-
-        Private Sub UCActVisa_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
-            If Not IsPostBack Then
-                WebDDListFun.SetItems(DDLBgtDep, BasicDataDT.GetDepDT(, , , Date.Today))
-                WebDDListFun.SetItems(DDLPlan, BasicDataDT.GetPlanDT("", intDefYear))
-                WebDDListFun.SetItems(DDLOul, DB.LSBAct.DAT.BasicData.GetOutlayDT(Nothing, intDefYear))
-            End If
-        End Sub
-
-        Public Sub AddData()
-            Dim dt As DataTable = LoadLines()
-            dt.Clear()
-            Lines = dt
+        Public Overrides Sub AddData()
+            MyBase.AddData()
             SetBgtDep("") = strCtrlBgtDepNo
-            SetEnabled(True)
-        End Sub
-
-        Public Sub EditData()
-            SetEnabled(True)
-        End Sub
-
-        Public Sub CancelData()
-            Lines = Nothing
-        End Sub
-
-        Public Sub BtnAddStatus()
-            SetEnabled(True)
-        End Sub
-
-        Private Sub BtnAddVisa_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnAddVisa.Click
-            Dim strOul() As String = (DDLOul.SelectedValue & ":").Split(":"c)
-            Dim dt As DataTable = Lines
-            dt.Rows.Add(DDLPlan.SelectedValue, Val(strOul(0)), strOul(1), If(DDLOul.SelectedItem Is Nothing, "", DDLOul.SelectedItem.Text), _
-                        TBAcvMemo.Text.Trim(), Val(Replace(TBAcvMoney.Text, ",", "")), GetBgtDep)
-            Lines = dt
-            TBAcvMemo.Text = "" : TBAcvMoney.Text = ""
-        End Sub
-
-        Private Sub DGVisa_DeleteCommand(ByVal source As Object, ByVal e As DataGridCommandEventArgs) Handles DGVisa.DeleteCommand
-            Dim dt As DataTable = Lines
-            dt.Rows.RemoveAt(e.Item.ItemIndex)
-            Lines = dt
         End Sub
 
         Private Sub UCActVisa_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
-            If Not IsEditing() Then
-                Lines = LoadLines()
-                SetBgtDep("") = If(Lines.Rows.Count > 0, Lines.Rows(0)("acvBgtDepCode") & "", strCtrlBgtDepNo & "")
-            End If
-            SetEnabled(IsEditing())
-            DGVisa.DataSource = Lines
-            DGVisa.DataBind()
+            ShowLines()
+            If Not IsEditing() Then SetBgtDep("") = If(Lines.Rows.Count > 0, Lines.Rows(0)("acvBgtDepCode") & "", strCtrlBgtDepNo & "")
             RaiseEvent GetAcmWordNum()
             Dim strTop As String = ""
             RaiseEvent GetTopWordNum(strTop)

@@ -13,14 +13,7 @@ Namespace AppCtrls
     ''' within the page's transaction. The events are Shared (see UCActMain2).
     ''' </summary>
     Public Class UCActVisa2
-        Inherits System.Web.UI.UserControl
-
-        Protected WithEvents LBWordNum As Label
-        Protected WithEvents LBTotal As Label
-        Protected WithEvents DGVisa As DataGrid
-        Protected WithEvents DDLLine As DropDownList
-        Protected WithEvents TBAcvMoney As TextBox
-        Protected WithEvents BtnAddVisa As Button
+        Inherits UCVisaLines
 
         ' The approved lines of the case (acmNo1 0) and of its re-signs.
         Private Const ApprovedLines As String = "(SELECT acmYear, acmNo, 0 AS acmNo1, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv" & _
@@ -64,37 +57,14 @@ Namespace AppCtrls
             End RaiseEvent
         End Event
 
-        ''' <summary>The word number shown.</summary>
-        Public intCtrlAcmWordNum As String = ""
-        Public strCtrlAcmKidNum, strCtrlModFlag, strCtrlStageFlag As String
+        Public strCtrlStageFlag As String
         Public bolCtrlShowNextYearFlag As Boolean
-        Private strWorkStatus As String = ""
-        Private intDefYear, intDefMonth, intDefAcmNo, intDefAcmNoPrv, intDefAcmNo1, intDefAcmNo2 As Integer
+        Private intDefAcmNoPrv, intDefAcmNo1, intDefAcmNo2 As Integer
 
         Public Sub New()
             ID = "UCActVisa2"
         End Sub
 
-        Public WriteOnly Property SetWorkStatus As String
-            Set(ByVal value As String)
-                strWorkStatus = value & ""
-            End Set
-        End Property
-        Public WriteOnly Property SetDefYear As Integer
-            Set(ByVal value As Integer)
-                intDefYear = value
-            End Set
-        End Property
-        Public WriteOnly Property SetDefMonth As Integer
-            Set(ByVal value As Integer)
-                intDefMonth = value
-            End Set
-        End Property
-        Public WriteOnly Property SetDefAcmNo As Integer
-            Set(ByVal value As Integer)
-                intDefAcmNo = value
-            End Set
-        End Property
         ''' <summary>The case the award hangs under (the lines keep their approved line's acmNoPrv).</summary>
         Public WriteOnly Property SetDefAcmNoPrv As Integer
             Set(ByVal value As Integer)
@@ -116,11 +86,7 @@ Namespace AppCtrls
         ''' <summary>The lines' total awarded amount.</summary>
         Public ReadOnly Property GetAllActVisaMoney As Double
             Get
-                Dim dblSum As Double = 0
-                For Each dr As DataRow In Lines.Rows
-                    dblSum += Val(dr("acvMoney") & "")
-                Next
-                Return dblSum
+                Return TotalMoney()
             End Get
         End Property
 
@@ -133,20 +99,10 @@ Namespace AppCtrls
 
         ''' <summary>Keeps the lines entered (after a save that failed), so the user goes on with them.</summary>
         Public Sub SaveList1Data()
-            ViewState("Visa2DT") = Lines
+            Lines = Lines
         End Sub
 
-        Private Property Lines As DataTable
-            Get
-                If ViewState("Visa2DT") Is Nothing Then ViewState("Visa2DT") = LoadLines()
-                Return CType(ViewState("Visa2DT"), DataTable)
-            End Get
-            Set(ByVal value As DataTable)
-                ViewState("Visa2DT") = value
-            End Set
-        End Property
-
-        Private Function LoadLines() As DataTable
+        Protected Overrides Function LoadLines() As DataTable
             Return MsDbFun.Query(Nothing, "SELECT V.acvNo, V.acvPlanCode, O.oulOutlayName AS OulName, V.acvMemo, ISNULL(V.acvBgtMoney, V.acvMoney) AS acvBgtMoney, V.acvMoney" & _
                 " FROM actVisa2 V LEFT JOIN codOutlay O ON O.codCodeVer=V.codCodeVer AND O.oulOutlayCode=V.oulOutlayCode" & _
                 " WHERE V.acmYear=@p0 AND V.acmNo=@p1 AND V.acmNo1=@p2 AND V.acmNo2=@p3 ORDER BY V.acvNo", intDefYear, intDefAcmNo, intDefAcmNo1, intDefAcmNo2)
@@ -168,62 +124,22 @@ Namespace AppCtrls
             Next
         End Sub
 
-        Private Function IsEditing() As Boolean
-            Return strWorkStatus = "add" OrElse strWorkStatus = "edit"
-        End Function
-
-        Private Sub SetEnabled(ByVal bolEnabled As Boolean)
-            For Each objCtrl As WebControl In New WebControl() {DDLLine, TBAcvMoney, BtnAddVisa}
-                objCtrl.Enabled = bolEnabled
-            Next
-            DGVisa.Columns(6).Visible = bolEnabled
-        End Sub
-
-        Public Sub AddData()
-            Dim dt As DataTable = LoadLines()
-            dt.Clear()
-            Lines = dt
+        Public Overrides Sub EditData()
             FillLeftLines()
-            SetEnabled(True)
+            MyBase.EditData()
         End Sub
 
-        Public Sub EditData()
-            FillLeftLines()
-            SetEnabled(True)
-        End Sub
-
-        Public Sub CancelData()
-            Lines = Nothing
-        End Sub
-
-        ' Awards the amount on the chosen line, covering its money left; a line chosen again takes the new amount.
-        Private Sub BtnAddVisa_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnAddVisa.Click
+        ' The amount awarded on the chosen line, covering its money left.
+        Protected Overrides Function NewLine() As Object()
             Dim drLeft() As DataRow = LeftLines(Nothing, intDefAcmNo2).Select("acvNo=" & CInt(Val(DDLLine.SelectedValue)))
-            If drLeft.Length = 0 Then Return
-            Dim dt As DataTable = Lines
-            For Each dr As DataRow In dt.Select("acvNo=" & drLeft(0)("acvNo"))
-                dt.Rows.Remove(dr)
-            Next
-            dt.Rows.Add(drLeft(0)("acvNo"), drLeft(0)("acvPlanCode"), drLeft(0)("OulName"), drLeft(0)("acvMemo"), drLeft(0)("LeftMoney"), Val(Replace(TBAcvMoney.Text, ",", "")))
-            dt.DefaultView.Sort = "acvNo"
-            Lines = dt.DefaultView.ToTable()
-            TBAcvMoney.Text = ""
-        End Sub
-
-        Private Sub DGVisa_DeleteCommand(ByVal source As Object, ByVal e As DataGridCommandEventArgs) Handles DGVisa.DeleteCommand
-            Dim dt As DataTable = Lines
-            dt.Rows.RemoveAt(e.Item.ItemIndex)
-            Lines = dt
-        End Sub
+            If drLeft.Length = 0 Then Return Nothing
+            Return {drLeft(0)("acvNo"), drLeft(0)("acvPlanCode"), drLeft(0)("OulName"), drLeft(0)("acvMemo"), drLeft(0)("LeftMoney"), Val(Replace(TBAcvMoney.Text, ",", ""))}
+        End Function
 
         Private Sub UCActVisa2_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
             RaiseEvent GetCurrentAcmNo2Val()
-            If Not IsEditing() Then Lines = LoadLines()
-            SetEnabled(IsEditing())
-            DGVisa.DataSource = Lines
-            DGVisa.DataBind()
+            ShowLines()
             LBWordNum.Text = intCtrlAcmWordNum & If(intDefAcmNo1 > 0, "-" & intDefAcmNo1, "")
-            LBTotal.Text = Format(GetAllActVisaMoney, "#,0")
             If Not IsEditing() Then RaiseEvent SetBtnStatusByVisaMoneyLeft(Not bolAllowAddFlag, False, False)
         End Sub
 

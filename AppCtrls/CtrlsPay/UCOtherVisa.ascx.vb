@@ -1,6 +1,3 @@
-Imports System.Web.UI.WebControls
-Imports ToolsFun
-
 Namespace AppCtrls
     ''' <summary>
     ''' The payment (actPay) and budget lines (actPayVisa) of an other (代支) payment case on
@@ -17,8 +14,7 @@ Namespace AppCtrls
         ''' <summary>Chooses the budget unit by code, listing it under the name when it is not listed.</summary>
         Public Overloads WriteOnly Property SetBgtDep(ByVal strDepName As String) As String
             Set(ByVal value As String)
-                If DDLBgtDep.Items.FindByValue(value) Is Nothing Then DDLBgtDep.Items.Add(New ListItem(strDepName, value))
-                DDLBgtDep.SelectedIndex = WebDDListFun.FindIdx(DDLBgtDep.Items, value)
+                SetBgtDepCode(value, strDepName)
             End Set
         End Property
     End Class

@@ -12,7 +12,7 @@ Namespace AppCtrls
     ''' from the page through GetCBStatus when saving, shown on the page through SetQuotFlag).
     ''' </summary>
     Public Class UCActMainProd
-        Inherits System.Web.UI.UserControl
+        Inherits UCSubForm
 
         Protected WithEvents TBBgtMoney As TextBox
         Protected WithEvents TBQuotDate As TextBox
@@ -28,28 +28,11 @@ Namespace AppCtrls
         Public strAcmProdFac3 As String = ""
         Public strAcmProdFac As String = ""
         Public strCtrlModFlag As String
-        Private strWorkStatus As String = ""
-        Private intDefYear, intDefAcmNo As Integer
 
         Public Sub New()
             ID = "UCActMainProd"
         End Sub
 
-        Public WriteOnly Property SetWorkStatus As String
-            Set(ByVal value As String)
-                strWorkStatus = value & ""
-            End Set
-        End Property
-        Public WriteOnly Property SetDefYear As Integer
-            Set(ByVal value As Integer)
-                intDefYear = value
-            End Set
-        End Property
-        Public WriteOnly Property SetDefAcmNo As Integer
-            Set(ByVal value As Integer)
-                intDefAcmNo = value
-            End Set
-        End Property
 
         ''' <summary>The quotation date as typed (ROC).</summary>
         Public ReadOnly Property GetAcmQuotDate As String
@@ -58,28 +41,12 @@ Namespace AppCtrls
             End Get
         End Property
 
-        Private Function IsEditing() As Boolean
-            Return strWorkStatus = "add" OrElse strWorkStatus = "edit"
-        End Function
-
-        Private Sub SetEnabled(ByVal bolEnabled As Boolean)
+        Protected Overrides Sub SetEnabled(ByVal bolEnabled As Boolean)
             TBBgtMoney.Enabled = bolEnabled : TBQuotDate.Enabled = bolEnabled : TBQuotMoney.Enabled = bolEnabled
         End Sub
 
         Public Sub AddData()
             TBBgtMoney.Text = "" : TBQuotDate.Text = "" : TBQuotMoney.Text = "" : LBFac.Text = ""
-            SetEnabled(True)
-        End Sub
-
-        Public Sub EditData()
-            SetEnabled(True)
-        End Sub
-
-        Public Sub CancelData()
-            SetEnabled(False)
-        End Sub
-
-        Public Sub BtnAddStatus()
             SetEnabled(True)
         End Sub
 

@@ -10,7 +10,7 @@ Namespace AppCtrls
     ''' It saves and deletes its rows within the transaction the page hands it.
     ''' </summary>
     Public Class UCProdApply
-        Inherits System.Web.UI.UserControl
+        Inherits UCSubForm
 
         Protected WithEvents DGProd As DataGrid
         Protected WithEvents TBName As TextBox
@@ -23,34 +23,13 @@ Namespace AppCtrls
         Protected WithEvents TBFac3 As TextBox
         Protected WithEvents TBFac As TextBox
 
-        Private strWorkStatus As String = ""
-        Private intDefYear, intDefMonth, intDefAcmNo, intDefPayYear As Integer
+        Private intDefPayYear As Integer
         Private strDefPayNo As String
 
         Public Sub New()
             ID = "UCProdApply"
         End Sub
 
-        Public WriteOnly Property SetWorkStatus As String
-            Set(ByVal value As String)
-                strWorkStatus = value & ""
-            End Set
-        End Property
-        Public WriteOnly Property SetDefYear As Integer
-            Set(ByVal value As Integer)
-                intDefYear = value
-            End Set
-        End Property
-        Public WriteOnly Property SetDefMonth As Integer
-            Set(ByVal value As Integer)
-                intDefMonth = value
-            End Set
-        End Property
-        Public WriteOnly Property SetDefAcmNo As Integer
-            Set(ByVal value As Integer)
-                intDefAcmNo = value
-            End Set
-        End Property
         Public WriteOnly Property SetDefPayYear As Integer
             Set(ByVal value As Integer)
                 intDefPayYear = value
@@ -109,11 +88,7 @@ Namespace AppCtrls
             Return MsDbFun.Query(Nothing, "SELECT apdName, apdQty, apdPrice, apdMoney FROM actMainProdDtl WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2 ORDER BY apdNo", intDefYear, intDefAcmNo, intDefAcmNo1)
         End Function
 
-        Private Function IsEditing() As Boolean
-            Return strWorkStatus = "add" OrElse strWorkStatus = "edit"
-        End Function
-
-        Private Sub SetEnabled(ByVal bolEnabled As Boolean)
+        Protected Overrides Sub SetEnabled(ByVal bolEnabled As Boolean)
             For Each objCtrl As WebControl In New WebControl() {TBName, TBQty, TBPrice, BtnAddItem, TBFac1, TBFac2, TBFac3, TBFac}
                 objCtrl.Enabled = bolEnabled
             Next
@@ -128,16 +103,8 @@ Namespace AppCtrls
             SetEnabled(True)
         End Sub
 
-        Public Sub EditData()
-            SetEnabled(True)
-        End Sub
-
-        Public Sub CancelData()
+        Public Overrides Sub CancelData()
             Lines = Nothing
-        End Sub
-
-        Public Sub BtnAddStatus()
-            SetEnabled(True)
         End Sub
 
         Private Sub BtnAddItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnAddItem.Click
