@@ -1,7 +1,5 @@
 Imports System.Data
 Imports System.Data.SqlClient
-Imports System.Globalization
-Imports System.Web
 Imports System.Web.UI.WebControls
 Imports DB.Base.BIZ
 Imports DB.BasicData.DAT
@@ -17,14 +15,11 @@ Namespace AppCtrls
     ''' number under the case. It saves and deletes its row within the transaction the page hands it.
     ''' </summary>
     Public Class UCActMain1
-        Inherits UCSubForm
+        Inherits UCSubMain
 
         Protected WithEvents DDLAcmNo1 As DropDownList
-        Protected WithEvents TBMarkDate As TextBox
         Protected WithEvents DDLWorkDep As DropDownList
         Protected WithEvents TBWorkUser As TextBox
-        Protected WithEvents TBMoney As TextBox
-        Protected WithEvents TBMemo As TextBox
 
         Public Event DDLAcmNo1_ChangeEven(ByVal bolFlag As Boolean)
         Public Event CallSearchFun(ByVal intAcmNo1 As Integer)
@@ -51,28 +46,11 @@ Namespace AppCtrls
             ID = "UCActMain1"
         End Sub
 
-        ''' <summary>The case (acmNo) whose re-signs are shown.</summary>
-        Public WriteOnly Property SetDefAcmNoPrv As Integer
-            Set(ByVal value As Integer)
-                intDefAcmNo = value
-            End Set
-        End Property
-
         ''' <summary>The re-sign chosen (or being added); 0 when the case has none.</summary>
         Public ReadOnly Property GetAcmNo1Val As Integer
             Get
                 Return CInt(Val(ViewState("AcmNo1") & ""))
             End Get
-        End Property
-        Public ReadOnly Property GetAcmMoney As Double
-            Get
-                Return Val(Replace(TBMoney.Text, ",", ""))
-            End Get
-        End Property
-        Public WriteOnly Property setAcmMoney As Double
-            Set(ByVal value As Double)
-                TBMoney.Text = Format(value, "#,0")
-            End Set
         End Property
         Public ReadOnly Property GetAcmWorkUnitNo As String
             Get
@@ -105,15 +83,11 @@ Namespace AppCtrls
         Public Sub AddData()
             ViewState("AcmNo") = intDefAcmNo
             ViewState("AcmNo1") = CInt(MsDbFun.Scalar(Nothing, "SELECT ISNULL(MAX(acmNo1),0)+1 FROM actMain1 WHERE acmYear=@p0 AND acmNo=@p1", intDefYear, intDefAcmNo))
-            DDLAcmNo1.Items.Clear()
-            DDLAcmNo1.Items.Add(GetAcmNo1Val.ToString())
-            TBMarkDate.Text = BaseBiz.WDateToCDate(Date.Today.ToString("yyyy/MM/dd", CultureInfo.InvariantCulture))
+            NewRow(DDLAcmNo1, GetAcmNo1Val, strSetAcmMemo)
             Dim strDepNo As String = strCtrlDefSortWorkDepCode & ""
             If strDepNo = "" Then strDepNo = MsDbFun.Scalar(Nothing, "SELECT acmWorkUnitNo FROM actMain WHERE acmYear=@p0 AND acmNo=@p1", intDefYear, intDefAcmNo) & ""
             SetWorkDep(strDepNo)
             TBWorkUser.Text = strSetWorkUserName & ""
-            TBMemo.Text = HttpUtility.HtmlDecode(strSetAcmMemo & "").Trim()
-            TBMoney.Text = "0"
             SetEnabled(True)
         End Sub
 
@@ -134,20 +108,11 @@ Namespace AppCtrls
             ElseIf bolDDLAcmNo1Flag OrElse Val(ViewState("AcmNo") & "") = intDefAcmNo Then
                 intAcmNo1 = GetAcmNo1Val
             End If
-            If dt.Select("acmNo1=" & intAcmNo1).Length = 0 Then intAcmNo1 = If(dt.Rows.Count > 0, CInt(dt.Rows(dt.Rows.Count - 1)("acmNo1")), 0)
+            Dim dr As DataRow = ShowRow(DDLAcmNo1, dt, "acmNo1", intAcmNo1)
             ViewState("AcmNo") = intDefAcmNo
             ViewState("AcmNo1") = intAcmNo1
-            DDLAcmNo1.Items.Clear()
-            For Each drNo As DataRow In dt.Rows
-                DDLAcmNo1.Items.Add(drNo("acmNo1").ToString())
-            Next
-            DDLAcmNo1.SelectedIndex = WebDDListFun.FindIdx(DDLAcmNo1.Items, intAcmNo1.ToString())
-            Dim dr As DataRow = If(intAcmNo1 > 0, dt.Select("acmNo1=" & intAcmNo1)(0), dt.NewRow())
-            TBMarkDate.Text = BaseBiz.WDateToCDate(dr("MarkDate") & "")
             SetWorkDep(dr("acmWorkUnitNo") & "")
             TBWorkUser.Text = dr("acmWorkUserNo") & ""
-            TBMoney.Text = If(IsDBNull(dr("acmMoney")), "", Format(dr("acmMoney"), "#,0"))
-            TBMemo.Text = dr("acmMemo") & ""
             RaiseEvent SetVisaTypeVal(dr("acmDocFlag") & "" = "1", dr("acmSeparateFlag") & "" = "1", dr("acmAllowanceFlag") & "" = "1", _
                                       dr("acmEtcPayment") & "" = "1", dr("acmAutoBidFlag") & "" = "1", dr("acmAutoPrePayFlag") & "" = "1")
             RaiseEvent SetAcmUnitPassVal(dr("acmUnitPassFlag") & "", dr("acmUnitPassUser") & "", dr("UnitPassDate") & "", "", 0)

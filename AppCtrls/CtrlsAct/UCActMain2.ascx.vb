@@ -1,9 +1,6 @@
 Imports System.Data
 Imports System.Data.SqlClient
-Imports System.Globalization
-Imports System.Web
 Imports System.Web.UI.WebControls
-Imports DB.Base.BIZ
 Imports ToolsFun
 
 Namespace AppCtrls
@@ -17,12 +14,9 @@ Namespace AppCtrls
     ''' The events are Shared (the page attaches them through the class name), heard by the request's page only.
     ''' </summary>
     Public Class UCActMain2
-        Inherits UCSubForm
+        Inherits UCSubMain
 
         Protected WithEvents DDLAcmNo2 As DropDownList
-        Protected WithEvents TBMarkDate As TextBox
-        Protected WithEvents TBMoney As TextBox
-        Protected WithEvents TBMemo As TextBox
 
         Public Shared Custom Event DDLAcmNo2_ChangeEven As Action(Of Boolean)
             AddHandler(ByVal value As Action(Of Boolean))
@@ -86,13 +80,6 @@ Namespace AppCtrls
             ID = "UCActMain2"
         End Sub
 
-        ''' <summary>The case (acmNo) whose awards are shown.</summary>
-        Public WriteOnly Property SetDefAcmNoPrv As Integer
-            Set(ByVal value As Integer)
-                intDefAcmNo = value
-            End Set
-        End Property
-
         ''' <summary>The award chosen (or being added); 0 when there is none.</summary>
         Public ReadOnly Property GetAcmNo2Val As Integer
             Get
@@ -103,16 +90,6 @@ Namespace AppCtrls
             Get
                 Return TBMarkDate.Text
             End Get
-        End Property
-        Public ReadOnly Property GetAcmMoney As Double
-            Get
-                Return Val(Replace(TBMoney.Text, ",", ""))
-            End Get
-        End Property
-        Public WriteOnly Property setAcmMoney As Double
-            Set(ByVal value As Double)
-                TBMoney.Text = Format(value, "#,0")
-            End Set
         End Property
 
         Protected Overrides Sub SetEnabled(ByVal bolEnabled As Boolean)
@@ -129,11 +106,7 @@ Namespace AppCtrls
             ViewState("AcmNo") = intDefAcmNo : ViewState("AcmNo1") = intCtrlAcmNo1
             ViewState("AcmNo2") = CInt(MsDbFun.Scalar(Nothing, "SELECT ISNULL(MAX(acmNo2),0)+1 FROM actMain2 WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2", _
                                                       intDefYear, intDefAcmNo, intCtrlAcmNo1))
-            DDLAcmNo2.Items.Clear()
-            DDLAcmNo2.Items.Add(GetAcmNo2Val.ToString())
-            TBMarkDate.Text = BaseBiz.WDateToCDate(Date.Today.ToString("yyyy/MM/dd", CultureInfo.InvariantCulture))
-            TBMemo.Text = HttpUtility.HtmlDecode(strSetAcmMemo & "").Trim()
-            TBMoney.Text = "0"
+            NewRow(DDLAcmNo2, GetAcmNo2Val, strSetAcmMemo)
             SetEnabled(True)
         End Sub
 
@@ -145,17 +118,8 @@ Namespace AppCtrls
                 " WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2 ORDER BY acmNo2", intDefYear, intDefAcmNo, intCtrlAcmNo1)
             Dim intAcmNo2 As Integer = -1
             If bolDDLAcmNo2Flag OrElse (Val(ViewState("AcmNo") & "") = intDefAcmNo AndAlso Val(ViewState("AcmNo1") & "") = intCtrlAcmNo1) Then intAcmNo2 = GetAcmNo2Val
-            If dt.Select("acmNo2=" & intAcmNo2).Length = 0 Then intAcmNo2 = If(dt.Rows.Count > 0, CInt(dt.Rows(dt.Rows.Count - 1)("acmNo2")), 0)
+            Dim dr As DataRow = ShowRow(DDLAcmNo2, dt, "acmNo2", intAcmNo2)
             ViewState("AcmNo") = intDefAcmNo : ViewState("AcmNo1") = intCtrlAcmNo1 : ViewState("AcmNo2") = intAcmNo2
-            DDLAcmNo2.Items.Clear()
-            For Each drNo As DataRow In dt.Rows
-                DDLAcmNo2.Items.Add(drNo("acmNo2").ToString())
-            Next
-            DDLAcmNo2.SelectedIndex = WebDDListFun.FindIdx(DDLAcmNo2.Items, intAcmNo2.ToString())
-            Dim dr As DataRow = If(intAcmNo2 > 0, dt.Select("acmNo2=" & intAcmNo2)(0), dt.NewRow())
-            TBMarkDate.Text = BaseBiz.WDateToCDate(dr("MarkDate") & "")
-            TBMoney.Text = If(IsDBNull(dr("acmMoney")), "", Format(dr("acmMoney"), "#,0"))
-            TBMemo.Text = dr("acmMemo") & ""
             RaiseEvent SetVisaTypeVal(False, False, False, False, dr("acmPassFlag") & "" = "1", strCtrlModFlag = "2" AndAlso intAcmNo2 > 0, False)
             RaiseEvent SetBtnStatusByVisaMoneyLeft(False, intAcmNo2 = 0, intAcmNo2 = 0)
         End Sub
