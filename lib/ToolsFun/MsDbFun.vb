@@ -18,57 +18,46 @@ Namespace ToolsFun
             Return New SqlConnection(strConnString)
         End Function
 
-        Private Function NewCmd(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal values() As Object) As SqlCommand
-            Dim cmd As New SqlCommand(strSql)
-            If tr Is Nothing Then
-                cmd.Connection = NewConn()
-                cmd.Connection.Open()
-            Else
-                cmd.Connection = tr.Connection
-                cmd.Transaction = tr
-            End If
-            If values IsNot Nothing Then
-                For i As Integer = 0 To values.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
-                Next
-            End If
-            Return cmd
+        ' Runs fn on a command of the statement with its values bound as @p0, @p1, ...: on the transaction's
+        ' connection, or on a connection of its own that is closed afterwards.
+        Private Function Run(Of T)(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal values() As Object, ByVal fn As Func(Of SqlCommand, T)) As T
+            Using cmd As New SqlCommand(strSql)
+                If tr Is Nothing Then
+                    cmd.Connection = NewConn()
+                    cmd.Connection.Open()
+                Else
+                    cmd.Connection = tr.Connection
+                    cmd.Transaction = tr
+                End If
+                Try
+                    If values IsNot Nothing Then
+                        For i As Integer = 0 To values.Length - 1
+                            cmd.Parameters.AddWithValue("@p" & i, If(values(i), DBNull.Value))
+                        Next
+                    End If
+                    Return fn(cmd)
+                Finally
+                    If tr Is Nothing Then cmd.Connection.Dispose()
+                End Try
+            End Using
         End Function
 
-        Private Sub EndCmd(ByVal cmd As SqlCommand, ByVal tr As SqlTransaction)
-            If tr Is Nothing Then cmd.Connection.Dispose()
-            cmd.Dispose()
-        End Sub
-
         Public Function Query(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal ParamArray values() As Object) As DataTable
-            Dim cmd As SqlCommand = NewCmd(tr, strSql, values)
-            Try
-                Dim dt As New DataTable
-                Using da As New SqlDataAdapter(cmd)
-                    da.Fill(dt)
-                End Using
-                Return dt
-            Finally
-                EndCmd(cmd, tr)
-            End Try
+            Return Run(tr, strSql, values, Function(cmd)
+                                               Dim dt As New DataTable
+                                               Using da As New SqlDataAdapter(cmd)
+                                                   da.Fill(dt)
+                                               End Using
+                                               Return dt
+                                           End Function)
         End Function
 
         Public Function Exec(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal ParamArray values() As Object) As Integer
-            Dim cmd As SqlCommand = NewCmd(tr, strSql, values)
-            Try
-                Return cmd.ExecuteNonQuery()
-            Finally
-                EndCmd(cmd, tr)
-            End Try
+            Return Run(tr, strSql, values, Function(cmd) cmd.ExecuteNonQuery())
         End Function
 
         Public Function Scalar(ByVal tr As SqlTransaction, ByVal strSql As String, ByVal ParamArray values() As Object) As Object
-            Dim cmd As SqlCommand = NewCmd(tr, strSql, values)
-            Try
-                Return cmd.ExecuteScalar()
-            Finally
-                EndCmd(cmd, tr)
-            End Try
+            Return Run(tr, strSql, values, Function(cmd) cmd.ExecuteScalar())
         End Function
 
         ''' <summary>Rows of a finished statement, on a connection of its own (the other arguments are not used).</summary>

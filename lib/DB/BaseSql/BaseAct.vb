@@ -153,13 +153,33 @@ Namespace DB.BaseSql.DAT
             Return String.Join(",", lstNo)
         End Function
 
-        ' " AND acmNo1=.. AND acmNo2=.." for the sub numbers that are 0 or more (-1 leaves one out).
-        Private Function SubNoWhere(ByVal intAcmNo1 As Integer, ByVal intAcmNo2 As Integer, ByVal lstVals As ArrayList) As String
-            Dim strWhere As String = ""
-            If intAcmNo1 >= 0 Then strWhere &= " AND acmNo1=@p" & lstVals.Add(intAcmNo1)
-            If intAcmNo2 >= 0 Then strWhere &= " AND acmNo2=@p" & lstVals.Add(intAcmNo2)
-            Return strWhere
+        ' The columns a budget-visa line (actVisa, actVisa1, actVisa2, actPayVisa) carries besides its keys.
+        Friend Const VisaLineCols As String = "acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv"
+
+        ' " FROM .. WHERE .." of the case's row in strTable (acmNo1 0) or of its re-sign's in strTable & "1", on the values @p0 year, @p1 acmNo, @p2 acmNo1.
+        Friend Function CaseOrReSign(ByVal strTable As String, ByVal intAcmNo1 As Integer) As String
+            If intAcmNo1 > 0 Then Return " FROM " & strTable & "1 WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2"
+            Return " FROM " & strTable & " WHERE acmYear=@p0 AND acmNo=@p1"
         End Function
+
+        ' A sub number as a key value of UpdatePass: Nothing (any) for -1.
+        Friend Function SubNo(ByVal intNo As Integer) As Object
+            Return If(intNo >= 0, CObj(intNo), Nothing)
+        End Function
+
+        ' Sets an approval (the columns strPass & "Flag", "Date", "User", and "Memo" when bolMemo) on the rows of strTable
+        ' whose key columns strKeys have the values objKeys; a key whose value is Nothing takes any.
+        Friend Sub UpdatePass(ByVal tr As SqlTransaction, ByVal strTable As String, ByVal strPass As String, ByVal strFlag As String, ByVal objPassDate As Object, _
+                              ByVal strUser As String, ByVal bolMemo As Boolean, ByVal strMemo As String, ByVal strKeys() As String, ByVal ParamArray objKeys() As Object)
+            Dim lstVals As New ArrayList From {strFlag, DbDate(objPassDate), DbText(strUser)}
+            Dim strSql As String = "UPDATE " & strTable & " SET " & strPass & "Flag=@p0, " & strPass & "Date=@p1, " & strPass & "User=@p2"
+            If bolMemo Then strSql &= ", " & strPass & "Memo=@p" & lstVals.Add(DbText(strMemo))
+            Dim lstWhere As New List(Of String)
+            For i As Integer = 0 To strKeys.Length - 1
+                If objKeys(i) IsNot Nothing Then lstWhere.Add(strKeys(i) & "=@p" & lstVals.Add(objKeys(i)))
+            Next
+            MsDbFun.Exec(tr, strSql & " WHERE " & String.Join(" AND ", lstWhere), lstVals.ToArray())
+        End Sub
 
         ''' <summary>
         ''' Sets the unit supervisor's approval (flag, date, user) on a case of strTable ("actMain",
@@ -171,9 +191,8 @@ Namespace DB.BaseSql.DAT
                                          Optional ByVal strP10 As String = Nothing, Optional ByVal cn As SqlConnection = Nothing, _
                                          Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, _
                                          Optional ByVal objP14 As Object = Nothing)
-            Dim lstVals As New ArrayList From {strFlag, DbDate(objPassDate), DbText(strUser), intYear, intAcmNo}
-            MsDbFun.Exec(tr, "UPDATE " & strTable & " SET acmUnitPassFlag=@p0, acmUnitPassDate=@p1, acmUnitPassUser=@p2 WHERE acmYear=@p3 AND acmNo=@p4" & _
-                         SubNoWhere(intAcmNo1, intAcmNo2, lstVals), lstVals.ToArray())
+            UpdatePass(tr, strTable, "acmUnitPass", strFlag, objPassDate, strUser, False, Nothing, {"acmYear", "acmNo", "acmNo1", "acmNo2"}, _
+                       intYear, intAcmNo, SubNo(intAcmNo1), SubNo(intAcmNo2))
         End Sub
 
         ''' <summary>Sets the accounting office's approval (flag, date, user, memo) on a case of strTable, as UpdateAcmUnitPassFlag.</summary>
@@ -183,9 +202,8 @@ Namespace DB.BaseSql.DAT
                                      Optional ByVal strMemo As String = Nothing, Optional ByVal cn As SqlConnection = Nothing, _
                                      Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, _
                                      Optional ByVal objP14 As Object = Nothing)
-            Dim lstVals As New ArrayList From {strFlag, DbDate(objPassDate), DbText(strUser), DbText(strMemo), intYear, intAcmNo}
-            MsDbFun.Exec(tr, "UPDATE " & strTable & " SET acmPassFlag=@p0, acmPassDate=@p1, acmPassUser=@p2, acmPassMemo=@p3 WHERE acmYear=@p4 AND acmNo=@p5" & _
-                         SubNoWhere(intAcmNo1, intAcmNo2, lstVals), lstVals.ToArray())
+            UpdatePass(tr, strTable, "acmPass", strFlag, objPassDate, strUser, True, strMemo, {"acmYear", "acmNo", "acmNo1", "acmNo2"}, _
+                       intYear, intAcmNo, SubNo(intAcmNo1), SubNo(intAcmNo2))
         End Sub
 
         ''' <summary>
@@ -198,8 +216,7 @@ Namespace DB.BaseSql.DAT
                                       Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, _
                                       Optional ByVal objP12 As Object = Nothing)
             Dim objAssDate As Object = If(strFlag = "1", If(DbDate(objDate), Date.Now), Nothing)
-            MsDbFun.Exec(tr, "UPDATE actMainProd SET acmProdAssFlag=@p0, acmProdAssUser=@p1, acmProdAssDate=@p2, acmProdAssMemo=@p3" & _
-                         " WHERE acmYear=@p4 AND acmNo=@p5 AND acmNo1=@p6", strFlag, DbText(strUser), objAssDate, DbText(strMemo), intYear, intAcmNo, intAcmNo1)
+            UpdatePass(tr, "actMainProd", "acmProdAss", strFlag, objAssDate, strUser, True, strMemo, {"acmYear", "acmNo", "acmNo1"}, intYear, intAcmNo, intAcmNo1)
         End Sub
 
         ''' <summary>

@@ -13,14 +13,12 @@ Namespace DB.BaseSql.DAT
         Public Sub SaveAutoBidData(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intAcmNo1 As Integer, _
                                    Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, Optional ByVal cn As SqlConnection = Nothing)
             Dim intAcmNo2 As Integer = CInt(MsDbFun.Scalar(tr, "SELECT ISNULL(MAX(acmNo2),0)+1 FROM actMain2 WHERE acmYear=@p0 AND acmNo=@p1 AND acmNo1=@p2", intYear, intAcmNo, intAcmNo1))
-            Dim strSub As String = If(intAcmNo1 > 0, "1", ""), strNo1 As String = If(intAcmNo1 > 0, " AND acmNo1=@p2", "")
             MsDbFun.Exec(tr, "INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmWordNum, acmMarkDate, acmMoney, acmMemo, acmWorkUnitNo, acmBgtUnitNo," & _
                          " acmAutoBidFlag, acmPassFlag, acmPassDate, acmPassUser, acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser)" & _
                          " SELECT acmYear, acmNo, @p2, @p3, acmWordNum, acmMarkDate, acmMoney, acmMemo, acmWorkUnitNo, acmBgtUnitNo, '1', acmPassFlag, acmPassDate," & _
-                         " acmPassUser, acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser FROM actMain" & strSub & " WHERE acmYear=@p0 AND acmNo=@p1" & strNo1 & ";" & _
-                         " INSERT INTO actVisa2 (acmYear, acmNo, acmNo1, acmNo2, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv)" & _
-                         " SELECT acmYear, acmNo, @p2, @p3, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv" & _
-                         " FROM actVisa" & strSub & " WHERE acmYear=@p0 AND acmNo=@p1" & strNo1, intYear, intAcmNo, intAcmNo1, intAcmNo2)
+                         " acmPassUser, acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser" & CaseOrReSign("actMain", intAcmNo1) & ";" & _
+                         " INSERT INTO actVisa2 (acmYear, acmNo, acmNo1, acmNo2, " & VisaLineCols & ")" & _
+                         " SELECT acmYear, acmNo, @p2, @p3, " & VisaLineCols & CaseOrReSign("actVisa", intAcmNo1), intYear, intAcmNo, intAcmNo1, intAcmNo2)
         End Sub
 
         ''' <summary>Deletes the automatic bid award under (acmNo, acmNo1) and its lines.</summary>

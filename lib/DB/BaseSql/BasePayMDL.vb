@@ -13,13 +13,11 @@ Namespace DB.BaseSql.DAT
         Public Sub SaveAutoTempPay(ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal intAcmNo1 As Integer, ByVal intP4 As Integer, _
                                    ByVal intP5 As Integer, ByVal intPayNo As Integer, Optional ByVal cmd As SqlCommand = Nothing, _
                                    Optional ByVal tr As SqlTransaction = Nothing, Optional ByVal cn As SqlConnection = Nothing)
-            Dim strSub As String = If(intAcmNo1 > 0, "1", ""), strNo1 As String = If(intAcmNo1 > 0, " AND acmNo1=@p2", "")
             MsDbFun.Exec(tr, "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpMoney, acpMemo, acpAutoFlag, acpUnitPassFlag," & _
                          " acpUnitPassDate, acpUnitPassUser, acpPassFlag, acpPassDate, acpPassUser) SELECT acmYear, acmNo, acmYear, @p3, @p2, acmMoney, acmMemo, '1'," & _
-                         " acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser, acmPassFlag, acmPassDate, acmPassUser FROM actMain" & strSub & " WHERE acmYear=@p0 AND acmNo=@p1" & strNo1 & ";" & _
-                         " INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv)" & _
-                         " SELECT acmYear, acmNo, acmYear, @p3, @p2, acvNo, acvBgtDepCode, acvPlanCode, codCodeVer, oulOutlayCode, acvMemo, acvMoney, acmNoPrv" & _
-                         " FROM actVisa" & strSub & " WHERE acmYear=@p0 AND acmNo=@p1" & strNo1, intYear, intAcmNo, intAcmNo1, intPayNo)
+                         " acmUnitPassFlag, acmUnitPassDate, acmUnitPassUser, acmPassFlag, acmPassDate, acmPassUser" & CaseOrReSign("actMain", intAcmNo1) & ";" & _
+                         " INSERT INTO actPayVisa (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, " & VisaLineCols & ")" & _
+                         " SELECT acmYear, acmNo, acmYear, @p3, @p2, " & VisaLineCols & CaseOrReSign("actVisa", intAcmNo1), intYear, intAcmNo, intAcmNo1, intPayNo)
         End Sub
 
         ''' <summary>Deletes the automatic temporary payment intPayNo of the case's re-sign intAcmNo1 (0: the case's own) and its lines.</summary>
@@ -30,10 +28,8 @@ Namespace DB.BaseSql.DAT
                          " DELETE FROM actPay WHERE acmYear=@p0 AND acmNo=@p1 AND acpPayYear=@p0 AND acpPayNo=@p2 AND acpAutoFlag='1' AND ISNULL(acmNo1,0)=@p3", intYear, intAcmNo, intPayNo, intAcmNo1)
         End Sub
 
-        ' " AND ISNULL(acmNo1,0)=.." when intAcmNo1 is 0 or more.
-        Private Function AcmNo1Where(ByVal intAcmNo1 As Integer, ByVal lstVals As ArrayList) As String
-            Return If(intAcmNo1 >= 0, " AND ISNULL(acmNo1,0)=@p" & lstVals.Add(intAcmNo1), "")
-        End Function
+        ' A payment's keys in UpdatePass: the case, the pay year and number, the re-sign (0 for none).
+        Private ReadOnly PayKeys() As String = {"acmYear", "acmNo", "acpPayYear", "acpPayNo", "ISNULL(acmNo1,0)"}
 
         ''' <summary>Sets the unit supervisor's approval on a payment (pay year, pay no) of the case; intAcmNo1 -1 takes any.</summary>
         Public Sub UpdateAcpUnitPassFlag(ByVal strTable As String, ByVal intYear As Integer, ByVal intAcmNo As Integer, ByVal strFlag As String, _
@@ -43,9 +39,7 @@ Namespace DB.BaseSql.DAT
                                          Optional ByVal intP12 As Integer = -1, Optional ByVal strP13 As String = Nothing, _
                                          Optional ByVal cn As SqlConnection = Nothing, Optional ByVal cmd As SqlCommand = Nothing, _
                                          Optional ByVal tr As SqlTransaction = Nothing)
-            Dim lstVals As New ArrayList From {strFlag, DbDate(objPassDate), DbText(strUser), intYear, intAcmNo, intPayYear, intPayNo}
-            MsDbFun.Exec(tr, "UPDATE " & strTable & " SET acpUnitPassFlag=@p0, acpUnitPassDate=@p1, acpUnitPassUser=@p2" & _
-                         " WHERE acmYear=@p3 AND acmNo=@p4 AND acpPayYear=@p5 AND acpPayNo=@p6" & AcmNo1Where(intAcmNo1, lstVals), lstVals.ToArray())
+            UpdatePass(tr, strTable, "acpUnitPass", strFlag, objPassDate, strUser, False, Nothing, PayKeys, intYear, intAcmNo, intPayYear, intPayNo, SubNo(intAcmNo1))
         End Sub
 
         ''' <summary>Sets the accounting office's approval (flag, date, user, memo) on a payment of the case; intAcmNo1 -1 takes any.</summary>
@@ -56,9 +50,7 @@ Namespace DB.BaseSql.DAT
                                      Optional ByVal intP13 As Integer = 0, Optional ByVal cn As SqlConnection = Nothing, _
                                      Optional ByVal cmd As SqlCommand = Nothing, Optional ByVal tr As SqlTransaction = Nothing, _
                                      Optional ByVal objP17 As Object = Nothing)
-            Dim lstVals As New ArrayList From {strFlag, DbDate(objPassDate), DbText(strUser), DbText(strMemo), intYear, intAcmNo, intPayYear, intPayNo}
-            MsDbFun.Exec(tr, "UPDATE " & strTable & " SET acpPassFlag=@p0, acpPassDate=@p1, acpPassUser=@p2, acpPassMemo=@p3" & _
-                         " WHERE acmYear=@p4 AND acmNo=@p5 AND acpPayYear=@p6 AND acpPayNo=@p7" & AcmNo1Where(intAcmNo1, lstVals), lstVals.ToArray())
+            UpdatePass(tr, strTable, "acpPass", strFlag, objPassDate, strUser, True, strMemo, PayKeys, intYear, intAcmNo, intPayYear, intPayNo, SubNo(intAcmNo1))
         End Sub
 
         ''' <summary>
