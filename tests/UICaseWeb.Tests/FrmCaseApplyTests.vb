@@ -1,65 +1,9 @@
 Imports System.Text.RegularExpressions
-Imports HtmlAgilityPack
-Imports Jint
 Imports Xunit
 
 ''' <summary>FrmCaseApply (簽案): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
 Public Class FrmCaseApplyTests
-    Private Shared ReadOnly Year As Integer = Date.Today.Year - 1911
     Private Const Clerk = "簽案申請", Supervisor = "簽案單位主管審核", Secretary = "簽案秘書室確認", Accounting = "簽案會計室審核"
-
-    Private Shared Function Tag() As String
-        Return "T" & Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
-    Private Shared Function PostTarget(a As HtmlNode) As String
-        Return Regex.Match(HtmlEntity.DeEntitize(a.GetAttributeValue("href", "")), "__doPostBack\('([^']*)'").Groups(1).Value
-    End Function
-
-    ''' <summary>The grid's case rows as cell texts; a row's select link gives its postback target instead.</summary>
-    Private Shared Function Grid(b As Browser) As List(Of String())
-        Dim rows As New List(Of String())
-        For Each tr In b.Doc.GetElementbyId("DataGrid1").SelectNodes("tr")
-            Dim cells = tr.SelectNodes("td")
-            If cells Is Nothing OrElse cells.Count <> 9 OrElse Not Integer.TryParse(cells(2).InnerText, Nothing) Then Continue For
-            rows.Add(cells.Select(Function(c) If(c.SelectSingleNode("a") Is Nothing, HtmlEntity.DeEntitize(c.InnerText).Trim(), PostTarget(c.SelectSingleNode("a")))).ToArray())
-        Next
-        Return rows
-    End Function
-
-    Private Shared Function GridLink(b As Browser, text As String) As String
-        Return PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) HtmlEntity.DeEntitize(a.InnerText) = text))
-    End Function
-
-    ''' <summary>The acmNo of the case the form shows (TBAcmWordNum's tooltip).</summary>
-    Private Shared Function Current(b As Browser) As String
-        Return b.Doc.GetElementbyId("TBAcmWordNum").GetAttributeValue("title", "")
-    End Function
-
-    Private Shared Function Count(b As Browser) As Integer
-        Return CInt(b.Doc.GetElementbyId("LBRecordCnt").InnerText)
-    End Function
-
-    Private Shared Function Disabled(b As Browser, id As String) As Boolean
-        Return b.Doc.GetElementbyId(id).Attributes.Contains("disabled")
-    End Function
-
-    Private Shared Function Row(sql As String, ParamArray values() As Object) As Dictionary(Of String, Object)
-        Return Browser.Rows(sql, values).Single()
-    End Function
-
-    ''' <summary>The row's values of the columns as text, joined by "|" (amounts without trailing zeros).</summary>
-    Private Shared Function Vals(r As Dictionary(Of String, Object), ParamArray cols() As String) As String
-        Return String.Join("|", cols.Select(Function(c) If(TypeOf r(c) Is Decimal, CDec(r(c)).ToString("0.##"), Convert.ToString(r(c)))))
-    End Function
-
-    Private Shared Function CaseRow(no As Integer) As Dictionary(Of String, Object)
-        Return Row("SELECT * FROM actmain WHERE acmyear=@p0 AND acmno=@p1", Year, no)
-    End Function
-
-    Private Shared Function Rows(table As String, no As Integer) As Integer
-        Return CInt(Row("SELECT count(*) AS n FROM " & table & " WHERE acmyear=@p0 AND acmno=@p1", Year, no)("n"))
-    End Function
 
     ''' <summary>Adds a case on the open page: one product line and one visa line of the money, then Save.</summary>
     Private Shared Function AddCase(b As Browser, subject As String, money As Integer, Optional more As Action(Of Browser) = Nothing, Optional outlay As String = "1:2051") As Integer
@@ -135,27 +79,13 @@ Public Class FrmCaseApplyTests
         Dim subject = Tag()
         Dim no = AddCase(b, subject, 500)
         InsertCase("03", Date.Today.Month, 1)
-        Dim wordNum = CStr(CaseRow(no)("acmwordnum"))
-        b.Fields("TBSearchSql") = wordNum
-        b.PostBack("TBSearchSql")
+        Find(b, no)
         Assert.Equal(no.ToString(), Current(b))
         Assert.Equal("尋找動支編號", b.Fields("TBSearchSql"))
-        b.Fields("TBSearchSql") = Year & "99999"
-        b.PostBack("TBSearchSql")
+        Find(b, Year & "99999")
         Assert.Equal({"找不到 " & Year & "99999 該筆資料。"}, b.Alerts())
         ' The search button opens FrmSearch as its script does; FrmSearch's OK hands the condition back.
-        Dim opened As String = Nothing
-        Dim engine As New Engine()
-        engine.SetValue("fnOpen", New Action(Of String, String, String)(Sub(u, n, f) opened = u))
-        engine.Execute("var window = { open: fnOpen, event: null };")
-        engine.Execute(String.Join(vbLf, b.Doc.DocumentNode.SelectNodes("//head/script").Select(Function(s) s.InnerText)))
-        engine.Execute("fnCallSearchDialog();")
-        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=", opened)
-        Dim dialog = Browser.SignIn(1).Open(New Uri(New Uri(b.Url), opened).PathAndQuery)
-        dialog.Fields("TBMemo") = subject
-        Dim ok = FrmSearchTests.RunOK(dialog)
-        b.Fields("TBFindSql") = ok.FindSql
-        b.PostBack(ok.PostBack)
+        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=", Search(b, Sub(d) d.Fields("TBMemo") = subject).Opened)
         Assert.Equal({no.ToString()}, Grid(b).Select(Function(r) r(2)))
         Assert.Equal(no.ToString(), Current(b))
     End Sub
@@ -245,7 +175,7 @@ Public Class FrmCaseApplyTests
     Public Sub Job7_ApprovalsSetAndClearTheirFlagsAlongTheChain()
         Dim no = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 700)
         Dim b = Browser.SignIn(3).OpenMenu(Supervisor)
-        b.Fields("TBSearchSql") = CStr(CaseRow(no)("acmwordnum")) : b.PostBack("TBSearchSql")
+        Find(b, no)
         b.Check("CBAcmUnitPassFlag") : b.PostBack("CBAcmUnitPassFlag")
         Assert.Equal("1|李主任", Vals(CaseRow(no), "acmunitpassflag", "acmunitpassuser"))
         Assert.Equal(Date.Today, CDate(CaseRow(no)("acmunitpassdate")))
@@ -351,7 +281,7 @@ Public Class FrmCaseApplyTests
         For Each c In {(approved, True), (paid, True), (open, False)}
             Dim r = rowsNow.FindIndex(Function(x) x(2) = c.Item1.ToString())
             If r >= 0 AndAlso rowsNow(r)(0) <> "V" Then b.PostBack(rowsNow(r)(0))
-            If r < 0 Then b.Fields("TBSearchSql") = CStr(CaseRow(c.Item1)("acmwordnum")) : b.PostBack("TBSearchSql")
+            If r < 0 Then Find(b, c.Item1)
             rowsNow = Grid(b)
             Assert.Equal(c.Item1.ToString(), Current(b))
             Assert.Equal((c.Item2, c.Item2), (Disabled(b, "BtnEdit"), Disabled(b, "BtnDelete")))
@@ -360,7 +290,7 @@ Public Class FrmCaseApplyTests
         Browser.Rows("UPDATE coddepartname SET dptlockdate=now() + interval '1 day' WHERE dptcode='03'")
         Try
             b = Browser.SignIn(1).OpenMenu(Clerk)
-            b.Fields("TBSearchSql") = CStr(CaseRow(open)("acmwordnum")) : b.PostBack("TBSearchSql")
+            Find(b, open)
             Assert.Equal(open.ToString(), Current(b))
             Assert.True(Disabled(b, "BtnEdit") AndAlso Disabled(b, "BtnDelete"))
         Finally
@@ -386,7 +316,7 @@ Public Class FrmCaseApplyTests
         ' The unit supervisor cannot approve a case whose visa line has no budget.
         Dim noBudget = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 100, outlay:="1:2003")
         b = Browser.SignIn(3).OpenMenu(Supervisor)
-        b.Fields("TBSearchSql") = CStr(CaseRow(noBudget)("acmwordnum")) : b.PostBack("TBSearchSql")
+        Find(b, noBudget)
         b.Check("CBAcmUnitPassFlag") : b.PostBack("CBAcmUnitPassFlag")
         Assert.Equal({"動支編號 " & CStr(CaseRow(noBudget)("acmwordnum")) & " 第 1 筆簽證的單位、計畫、用途別沒有預算，無法審核。"}, b.Alerts())
         Assert.Equal("0", Vals(CaseRow(noBudget), "acmunitpassflag"))
@@ -394,7 +324,7 @@ Public Class FrmCaseApplyTests
         Dim paid = InsertCase("03", Date.Today.Month, 50, "1", "1")
         Browser.Rows("INSERT INTO actpay (acmyear, acmno, acppayyear, acppayno, acpmoney, acppassflag) VALUES (@p0, @p1, @p0, 1, 50, '1')", Year, paid)
         b = Browser.SignIn(5).OpenMenu(Accounting)
-        b.Fields("TBSearchSql") = CStr(CaseRow(paid)("acmwordnum")) : b.PostBack("TBSearchSql")
+        Find(b, paid)
         b.Check("CBAccPassFlag", False) : b.PostBack("CBAccPassFlag")
         Assert.Equal({"本筆資料已有核銷資料被會計室審核，無法取消審核。"}, b.Alerts())
         Assert.Equal("1", Vals(CaseRow(paid), "acmpassflag"))

@@ -1,13 +1,8 @@
-Imports Jint
 Imports Xunit
 
 ''' <summary>FrmCaseBid (決標): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
 Public Class FrmCaseBidTests
     Private Const Entry = "決標登錄", Accounting = "決標會計室結案"
-
-    Private Shared Function Current(b As Browser) As String
-        Return b.Doc.GetElementbyId("TBAcmWordNum").GetAttributeValue("title", "")
-    End Function
 
     ''' <summary>The list's rows: cell 2 acmNo, 6 awarded money, 9 re-sign number, 10 closed text; cell 0 the select target.</summary>
     Private Shared Function Rows(b As Browser) As List(Of String())
@@ -36,15 +31,6 @@ Public Class FrmCaseBidTests
                      " SELECT acmyear, acmno, @p2, acvno, acvbgtdepcode, acvplancode, codcodever, ouloutlaycode, 'r', @p3, acmno FROM actvisa WHERE acmyear=@p0 AND acmno=@p1 AND acvno=1",
                      Year, no, no1, money)
     End Sub
-
-    Private Shared Function WordNum(no As Integer) As String
-        Return CStr(CaseRow(no)("acmwordnum"))
-    End Function
-
-    Private Shared Function Find(b As Browser, text As String) As Browser
-        b.Fields("TBSearchSql") = text
-        Return b.PostBack("TBSearchSql")
-    End Function
 
     ''' <summary>Adds an award under the chosen row: the amounts on the approved lines (line no, amount), then Save.</summary>
     Private Shared Function AddAward(b As Browser, ParamArray amounts() As (Integer, Integer)) As Browser
@@ -91,7 +77,7 @@ Public Class FrmCaseBidTests
         b.PostBack(top(1)(0))
         Assert.Equal(nos(10).ToString(), Current(b))
         Assert.Equal(WordNum(nos(10)) & "-1", b.Doc.GetElementbyId("UCActVisa2_LBWordNum").InnerText)
-        b.PostBack(PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) a.InnerText = "2")))
+        b.PostBack(GridLink(b, "2"))
         Assert.Equal(nos(1).ToString(), Rows(b)(0)(2))
         b.PostBack(PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) a.InnerText.StartsWith("核定金額"))))
         Assert.Equal("M.acmMoney ASC", b.Fields("TBOrderTxt"))
@@ -124,19 +110,9 @@ Public Class FrmCaseBidTests
         Find(b, WordNum(no) & "-7")
         Assert.Equal({"找不到 " & WordNum(no) & "-7 這筆資料。"}, b.Alerts())
         ' The search button opens FrmSearch on the awards' lines; its OK hands the condition back.
-        Dim opened As String = Nothing
-        Dim engine As New Engine()
-        engine.SetValue("fnOpen", New Action(Of String, String, String)(Sub(u, n, f) opened = u))
-        engine.Execute("var window = { open: fnOpen, event: null };")
-        engine.Execute(String.Join(vbLf, b.Doc.DocumentNode.SelectNodes("//head/script").Select(Function(s) s.InnerText)))
-        engine.Execute("fnCallSearchDialog();")
-        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=2", opened)
-        Dim dialog = Browser.SignIn(1).Open(New Uri(New Uri(b.Url), opened).PathAndQuery)
-        dialog.Fields("TBAcvMemo") = memo
-        Dim ok = FrmSearchTests.RunOK(dialog)
+        Dim ok = Search(b, Sub(d) d.Fields("TBAcvMemo") = memo)
+        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=2", ok.Opened)
         Assert.Contains("actVisa2", ok.FindSql)
-        b.Fields("TBFindSql") = ok.FindSql
-        b.PostBack(ok.PostBack)
         Assert.Equal({no & "|0", no & "|1", no & "|2"}, Rows(b).Select(Function(r) r(2) & "|" & r(9)))
         Assert.Equal(no.ToString(), Current(b))
     End Sub

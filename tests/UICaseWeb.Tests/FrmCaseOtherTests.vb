@@ -1,14 +1,12 @@
-Imports System.Text.RegularExpressions
-Imports Jint
 Imports Xunit
 
-''' <summary>FrmCaseOther (報支): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
+''' <summary>FrmCaseOther (報支): each job through the page as a user runs it, then the rules the jobs rest on; Job4, Job7 and the rules both payment pages share are in PayPageTests.</summary>
 Public Class FrmCaseOtherTests
     Inherits PayPageTests
     Private Const Clerk = "其他報支", Supervisor = "其他報支單位主管審核", Accounting = "其他報支會計室審核", Own = "其他報支(本人)"
 
     Public Sub New()
-        MyBase.New("UCActMain", "UCActPayVisa", "Other")
+        MyBase.New("UCActMain", "UCActPayVisa", "Other", Clerk, "採購報支")
     End Sub
 
     ' ---- the jobs ----
@@ -29,7 +27,7 @@ Public Class FrmCaseOtherTests
         b.Fields("DDLSortMonth") = "0" : b.PostBack("DDLSortMonth")
         Assert.Equal(12, Count(b))
         Assert.Equal(nos.Take(10).Select(Function(n) n.ToString()), Grid(b).Select(Function(r) r(2)))
-        b.PostBack(PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) a.InnerText = "2")))
+        b.PostBack(GridLink(b, "2"))
         Assert.Equal(nos.Skip(10).Select(Function(n) n.ToString()), Grid(b).Select(Function(r) r(2)))
         b.Fields("DDLSortMonth") = "2" : b.PostBack("DDLSortMonth")
         Assert.Equal({0, 3, 6, 9}.Select(Function(i) nos(i).ToString()), Grid(b).Select(Function(r) r(2)))
@@ -66,20 +64,11 @@ Public Class FrmCaseOtherTests
         Assert.DoesNotContain(no.ToString(), Grid(mine).Select(Function(r) r(2)))
         Assert.Equal({"動支編號：" & CStr(CaseRow(no)("acmwordnum")) & " 不是您本人的資料。"}, Find(mine, no).Alerts())
         ' The search button opens FrmSearch on the payments' lines; its OK hands the condition back.
-        Dim opened As String = Nothing
-        Dim engine As New Engine()
-        engine.SetValue("fnOpen", New Action(Of String, String, String)(Sub(u, n, f) opened = u))
-        engine.SetValue("fnField", New Func(Of String, Object)(Function(id) New Dictionary(Of String, Object) From {{"value", b.Fields(id)}}))
-        engine.Execute("var window = { open: fnOpen, event: null }; var document = { getElementById: fnField };")
-        engine.Execute(String.Join(vbLf, b.Doc.DocumentNode.SelectNodes("//head/script").Select(Function(s) s.InnerText)))
-        engine.Execute("fnCallSearchDialog();")
-        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=P", opened)
-        Dim dialog = Browser.SignIn(1).Open(New Uri(New Uri(b.Url), opened).PathAndQuery)
-        dialog.Fields("TBMemo") = subject : dialog.Fields("DDLPlan") = "P01" : dialog.Fields("DDLOul") = "1:2051"
-        Dim ok = FrmSearchTests.RunOK(dialog)
+        Dim ok = Search(b, Sub(d)
+                               d.Fields("TBMemo") = subject : d.Fields("DDLPlan") = "P01" : d.Fields("DDLOul") = "1:2051"
+                           End Sub)
+        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=P", ok.Opened)
         Assert.Contains("actPayVisa", ok.FindSql)
-        b.Fields("TBFindSql") = ok.FindSql
-        b.PostBack(ok.PostBack)
         Assert.Equal({no.ToString()}, Grid(b).Select(Function(r) r(2)))
         Assert.Equal(no.ToString(), Current(b))
     End Sub
@@ -113,37 +102,14 @@ Public Class FrmCaseOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job4_EditCancelAndDeleteAfterTwoConfirmations()
-        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
-        Dim no = AddCase(b, Tag(), 400)
-        b.Click("BtnEdit")
-        Dim subject = Tag()
-        b.Fields("UCActMain$TBAcmMemo") = subject : b.Fields("UCActMain$TBAcmMoney") = "500"
-        AddLine(b, 100)
-        b.Click("BtnSave")
-        Assert.Equal(subject & "|500", Vals(CaseRow(no), "acmsubmemo", "acmmoney"))
-        Assert.Equal((2, "500"), (Rows("actpayvisa", no), Vals(Row("SELECT acpmoney FROM actpay WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acpmoney")))
-        b.Click("BtnEdit")
-        b.Fields("UCActMain$TBAcmMemo") = "不存"
-        b.Click("BtnCancel")
-        Assert.Equal(subject, Value(b, "UCActMain_TBAcmMemo"))
-        Assert.Equal(subject, Vals(CaseRow(no), "acmsubmemo"))
-        Assert.Equal(2, Regex.Matches(b.Doc.GetElementbyId("BtnDelete").GetAttributeValue("onclick", ""), "confirm\(").Count)
-        b.Click("BtnDelete")
-        Assert.All({"actmain", "actpay", "actpayvisa", "actpaystage"}, Sub(t) Assert.Equal(0, Rows(t, no)))
-        Assert.DoesNotContain(no.ToString(), Grid(b).Select(Function(r) r(2)))
-    End Sub
-
-    <Fact>
     Public Sub Job5_UnitAndAccountingPassSetAndClearTheirFlagsAndTheOldAccountingRows()
         Dim no = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 600)
-        Dim pay = Function() Row("SELECT * FROM actpay WHERE acmyear=@p0 AND acmno=@p1", Year, no)
         Dim b = Find(Browser.SignIn(3).OpenMenu(Supervisor), no)
         b.Check("CBAcmUnitPassFlag") : b.PostBack("CBAcmUnitPassFlag")
         Assert.Equal("1|李主任", Vals(CaseRow(no), "acmunitpassflag", "acmunitpassuser"))
-        Assert.Equal("1|李主任", Vals(pay(), "acpunitpassflag", "acpunitpassuser"))
+        Assert.Equal("1|李主任", Vals(Pay(no), "acpunitpassflag", "acpunitpassuser"))
         b.Check("CBAcmUnitPassFlag", False) : b.PostBack("CBAcmUnitPassFlag")
-        Assert.Equal("0|0", Vals(CaseRow(no), "acmunitpassflag") & "|" & Vals(pay(), "acpunitpassflag"))
+        Assert.Equal("0|0", Vals(CaseRow(no), "acmunitpassflag") & "|" & Vals(Pay(no), "acpunitpassflag"))
         b.Check("CBAcmUnitPassFlag") : b.PostBack("CBAcmUnitPassFlag")
         b = Browser.SignIn(5).OpenMenu(Accounting)
         b.Fields("DDLSortDep") = "" : b.PostBack("DDLSortDep")
@@ -152,7 +118,7 @@ Public Class FrmCaseOtherTests
         b.Check("CBAccPassFlag") : b.PostBack("CBAccPassFlag")
         Assert.Equal("1|張會計|核准|1", Vals(CaseRow(no), "acmpassflag", "acmpassuser", "acmpassmemo", "acmfinalflag"))
         Assert.Equal(New Date(Date.Today.Year, 1, 5), CDate(CaseRow(no)("acmpassdate")))
-        Assert.Equal("1|張會計", Vals(pay(), "acppassflag", "acppassuser"))
+        Assert.Equal("1|張會計", Vals(Pay(no), "acppassflag", "acppassuser"))
         Assert.Equal("1", Vals(Row("SELECT apsreadyflag FROM actpaystage WHERE acmyear=@p0 AND acmno=@p1", Year, no), "apsreadyflag"))
         Dim sent = Row("SELECT V.acvmoney, E.accmonth FROM accexchvisa V JOIN accexch E ON E.accyear=V.accyear AND E.accexchno=V.accexchno WHERE V.acmyear=@p0 AND V.acmno=@p1", Year, no)
         Assert.Equal($"600|{Date.Today.Month}", Vals(sent, "acvmoney", "accmonth"))
@@ -168,7 +134,7 @@ Public Class FrmCaseOtherTests
         Browser.Rows("UPDATE accexchvisa SET acccashflag=NULL WHERE acmyear=@p0 AND acmno=@p1", Year, no)
         b.Check("CBAccPassFlag", False) : b.PostBack("CBAccPassFlag")
         Assert.Equal("0||0", Vals(CaseRow(no), "acmpassflag", "acmpassdate", "acmfinalflag"))
-        Assert.Equal("0", Vals(pay(), "acppassflag"))
+        Assert.Equal("0", Vals(Pay(no), "acppassflag"))
         Assert.Equal(0, Rows("accexchvisa", no))
     End Sub
 
@@ -196,38 +162,7 @@ Public Class FrmCaseOtherTests
         Assert.Null(Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx").Doc.DocumentNode.SelectNodes("//input[@type='checkbox']"))
     End Sub
 
-    <Fact>
-    Public Sub Job7_ProdExShowsAndSavesTheProcurementAndProductSubForms()
-        Dim b = Browser.SignIn(1).OpenMenu("採購報支")
-        Assert.Contains("display:black", b.Doc.GetElementbyId("UCProdApply_DGProd").ParentNode.ParentNode.OuterHtml)
-        Dim subject = Tag()
-        Dim no = AddCase(b, subject, 300, Sub(x)
-                                              x.Fields("UCProdApply$TBName") = "紙" : x.Fields("UCProdApply$TBQty") = "3" : x.Fields("UCProdApply$TBPrice") = "100"
-                                              x.Click("UCProdApply$BtnAddItem")
-                                              x.Fields("UCProdApply$TBFac1") = "大成文具行" : x.Fields("UCProdApply$TBFac") = "大成文具行"
-                                              x.Fields("UCActMainProd$TBQuotMoney") = "300"
-                                          End Sub)
-        Assert.Equal("ProdEx", Vals(CaseRow(no), "acmkidnum"))
-        Assert.Equal("紙|300", Vals(Row("SELECT * FROM actmainproddtl WHERE acmyear=@p0 AND acmno=@p1", Year, no), "apdname", "apdmoney"))
-        Assert.Equal("大成文具行|大成文具行|300", Vals(Row("SELECT * FROM actmainprod WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acmprodfac1", "acmprodfac", "acmquotmoney"))
-        Assert.Contains("紙", b.Doc.GetElementbyId("UCProdApply_DGProd").InnerText)
-    End Sub
     ' ---- the rules the jobs rest on ----
-
-    <Fact>
-    Public Sub AfterASearchTheFormAndButtonsFollowTheFoundCase()
-        Dim passed = InsertCase("03", Date.Today.Month, 10, unitPass:="1")
-        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), passed)
-        Assert.True(Disabled(b, "BtnEdit"))
-        Dim subject = Tag()
-        Dim open = InsertCase("03", Date.Today.Month, 20)
-        Browser.Rows("UPDATE actmain SET acmsubmemo=@p2, acmmemo=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, open, subject)
-        b.Fields("TBFindSql") = " And M.acmMemo Like '" & subject & "'"
-        b.PostBack("BtnSearch")
-        Assert.Equal(open.ToString(), Current(b))
-        Assert.DoesNotContain("checked", b.Doc.GetElementbyId("CBAcmUnitPassFlag").OuterHtml)
-        Assert.False(Disabled(b, "BtnEdit"))
-    End Sub
 
     <Fact>
     Public Sub SaveChecksAnswerWithTheirMessagesAndKeepTheNewCase()
@@ -259,21 +194,6 @@ Public Class FrmCaseOtherTests
     End Sub
 
     <Fact>
-    Public Sub ABudgetLineRefusesWhatItHasNotGotUpToEachMonthFromTheCasesMonthOn()
-        Browser.Rows("DELETE FROM actpayvisa WHERE acmyear=@p0 AND acvplancode='P02' AND ouloutlaycode='2054'", Year)
-        Dim m = Date.Today.Month, budget = 3000 * m
-        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
-        Dim over = Tag()
-        Assert.Equal(0, AddCase(b, over, budget + 1, plan:="P02", outlay:="1:2054"))
-        Assert.Equal({$"預算不足，無法存檔：{vbCrLf}{Year}年度 單位 03 計畫 P02 用途別 2054 截至 {m} 月預算 {budget:#,0} 元，已用 {budget + 1:#,0} 元，超出 1 元。"}, b.Alerts())
-        b.Click("BtnCancel")
-        Assert.NotEqual(0, AddCase(b, Tag(), budget, plan:="P02", outlay:="1:2054"))
-        ' One more in January fits January's amount but not what is left up to this month.
-        Assert.Equal(0, AddCase(b, Tag(), 1, Sub(x) x.Fields("UCActMain$TBAcmMarkDate") = $"{Year}/01/02", "P02", "1:2054"))
-        Assert.Contains($"截至 {m} 月", b.Alerts().Single())
-    End Sub
-
-    <Fact>
     Public Sub ChangesNeedPowerOverEveryBudgetUnitOfTheCase()
         Dim no = InsertCase("03", Date.Today.Month, 10, lineUnit:="04", empNo:="A001")
         Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
@@ -297,7 +217,7 @@ Public Class FrmCaseOtherTests
                                             Assert.Equal({"A001", "A002", "A010"}, x.Options("UCActMain_DDLStaff").Select(Function(o) o.Value))
                                         End Sub)
         Assert.Equal("1|張會計|1|張會計-(代)", Vals(CaseRow(no), "acmpassflag", "acmpassuser", "acmunitpassflag", "acmunitpassuser"))
-        Assert.Equal("1|張會計", Vals(Row("SELECT * FROM actpay WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acppassflag", "acppassuser"))
+        Assert.Equal("1|張會計", Vals(Pay(no), "acppassflag", "acppassuser"))
         Assert.Equal(1, Rows("accexchvisa", no))
         b.Check("CBAccPassFlag", False) : b.PostBack("CBAccPassFlag")
         Assert.Equal("0|0", Vals(CaseRow(no), "acmpassflag", "acmunitpassflag"))

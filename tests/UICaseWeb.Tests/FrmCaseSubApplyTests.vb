@@ -1,14 +1,8 @@
-Imports Jint
 Imports Xunit
 
 ''' <summary>FrmCaseSubApply (再簽): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
 Public Class FrmCaseSubApplyTests
     Private Const Entry = "再簽申請", UnitAcc = "再簽單位會計審核", Supervisor = "再簽主管審核", Accounting = "再簽會計室審核"
-
-    ''' <summary>The acmNo of the case the form shows (TBAcmWordNum's tooltip).</summary>
-    Private Shared Function Current(b As Browser) As String
-        Return b.Doc.GetElementbyId("TBAcmWordNum").GetAttributeValue("title", "")
-    End Function
 
     Private Shared Function Nos(b As Browser) As List(Of String)
         Return Grid(b).Select(Function(r) r(2)).ToList()
@@ -41,15 +35,6 @@ Public Class FrmCaseSubApplyTests
                      " VALUES (@p0, @p1, @p2, 1, '03', 'P02', 1, '3030', @p5, @p3, @p1)", Year, no, no1, money, unitPass, memo)
     End Sub
 
-    Private Shared Function WordNum(no As Integer) As String
-        Return CStr(Row("SELECT acmwordnum FROM actmain WHERE acmyear=@p0 AND acmno=@p1", Year, no)("acmwordnum"))
-    End Function
-
-    Private Shared Function Find(b As Browser, text As String) As Browser
-        b.Fields("TBSearchSql") = text
-        Return b.PostBack("TBSearchSql")
-    End Function
-
     ''' <summary>Adds a re-sign under the case the page shows: the money on the case's line 1, then Save. Its acmNo1.</summary>
     Private Shared Function AddReSign(b As Browser, money As Integer, Optional more As Action(Of Browser) = Nothing) As Integer
         b.Click("BtnAdd")
@@ -74,7 +59,7 @@ Public Class FrmCaseSubApplyTests
         Assert.Equal(CInt(Row(own, Year, Date.Today.Month)("n")), Count(b))
         Assert.Equal(mine.AsEnumerable().Reverse().Take(10).Select(Function(n) n.ToString()), Nos(b))
         Assert.Equal(mine(10).ToString(), Current(b))
-        b.PostBack(PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) a.InnerText = "2")))
+        b.PostBack(GridLink(b, "2"))
         Assert.Equal(mine(0).ToString(), Nos(b)(0))
         Assert.DoesNotContain(other.ToString(), Nos(b))
         b.Fields("DDLSortMonth") = "1" : b.PostBack("DDLSortMonth")
@@ -120,19 +105,9 @@ Public Class FrmCaseSubApplyTests
         Find(b, WordNum(no) & "-7")
         Assert.Equal({"找不到 " & WordNum(no) & "-7 該筆資料。"}, b.Alerts())
         ' The search button opens FrmSearch on the re-signs' lines; its OK hands the condition back.
-        Dim opened As String = Nothing
-        Dim engine As New Engine()
-        engine.SetValue("fnOpen", New Action(Of String, String, String)(Sub(u, n, f) opened = u))
-        engine.Execute("var window = { open: fnOpen, event: null };")
-        engine.Execute(String.Join(vbLf, b.Doc.DocumentNode.SelectNodes("//head/script").Select(Function(s) s.InnerText)))
-        engine.Execute("fnCallSearchDialog();")
-        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=1", opened)
-        Dim dialog = Browser.SignIn(1).Open(New Uri(New Uri(b.Url), opened).PathAndQuery)
-        dialog.Fields("TBAcvMemo") = memo
-        Dim ok = FrmSearchTests.RunOK(dialog)
+        Dim ok = Search(b, Sub(d) d.Fields("TBAcvMemo") = memo)
+        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=1", ok.Opened)
         Assert.Contains("actVisa1", ok.FindSql)
-        b.Fields("TBFindSql") = ok.FindSql
-        b.PostBack(ok.PostBack)
         Assert.Equal({no.ToString()}, Nos(b))
         Assert.Equal(no.ToString(), Current(b))
     End Sub

@@ -1,19 +1,13 @@
-Imports System.Text.RegularExpressions
-Imports Jint
 Imports Xunit
 
-''' <summary>FrmCysalinOther (其他-代支): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
+''' <summary>FrmCysalinOther (其他-代支): each job through the page as a user runs it, then the rules the jobs rest on; Job4, Job7 and the rules both payment pages share are in PayPageTests.</summary>
 Public Class FrmCysalinOtherTests
     Inherits PayPageTests
     Private Const Clerk = "其他代支", Supervisor = "其他代支單位主管審核", Secretary = "其他代支秘書室確認", Accounting = "其他代支會計室審核"
 
     Public Sub New()
-        MyBase.New("UCOtherMain", "UCOtherVisa", "TOther")
+        MyBase.New("UCOtherMain", "UCOtherVisa", "TOther", Clerk, "採購代支")
     End Sub
-
-    Private Shared Function Pay(no As Integer) As Dictionary(Of String, Object)
-        Return Row("SELECT * FROM actpay WHERE acmyear=@p0 AND acmno=@p1", Year, no)
-    End Function
 
     ' ---- the jobs ----
 
@@ -33,7 +27,7 @@ Public Class FrmCysalinOtherTests
         b.Fields("DDLSortMonth") = "0" : b.PostBack("DDLSortMonth")
         Assert.Equal(11, Count(b))
         Assert.Equal(nos.Take(10).Select(Function(n) n.ToString()), Grid(b).Select(Function(r) r(2)))
-        b.PostBack(PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) a.InnerText = "2")))
+        b.PostBack(GridLink(b, "2"))
         Assert.Equal({nos(10).ToString()}, Grid(b).Select(Function(r) r(2)))
         b.Fields("DDLSortMonth") = "1" : b.PostBack("DDLSortMonth")
         Assert.Equal({1, 3, 5, 7, 9}.Select(Function(i) nos(i).ToString()), Grid(b).Select(Function(r) r(2)))
@@ -64,19 +58,10 @@ Public Class FrmCysalinOtherTests
         b.Fields("TBSearchSql") = Year & "99999" : b.PostBack("TBSearchSql")
         Assert.Equal({"找不到 " & Year & "99999 該筆資料。"}, b.Alerts())
         ' The search button opens FrmSearch on the payments' lines; its OK hands the condition back.
-        Dim opened As String = Nothing
-        Dim engine As New Engine()
-        engine.SetValue("fnOpen", New Action(Of String, String, String)(Sub(u, n, f) opened = u))
-        engine.SetValue("fnField", New Func(Of String, Object)(Function(id) New Dictionary(Of String, Object) From {{"value", b.Fields(id)}}))
-        engine.Execute("var window = { open: fnOpen, event: null }; var document = { getElementById: fnField };")
-        engine.Execute(String.Join(vbLf, b.Doc.DocumentNode.SelectNodes("//head/script").Select(Function(s) s.InnerText)))
-        engine.Execute("fnCallSearchDialog();")
-        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=P", opened)
-        Dim dialog = Browser.SignIn(1).Open(New Uri(New Uri(b.Url), opened).PathAndQuery)
-        dialog.Fields("TBMemo") = subject : dialog.Fields("DDLPlan") = "P01" : dialog.Fields("DDLOul") = "1:2051"
-        Dim ok = FrmSearchTests.RunOK(dialog)
-        b.Fields("TBFindSql") = ok.FindSql
-        b.PostBack(ok.PostBack)
+        Dim ok = Search(b, Sub(d)
+                               d.Fields("TBMemo") = subject : d.Fields("DDLPlan") = "P01" : d.Fields("DDLOul") = "1:2051"
+                           End Sub)
+        Assert.Equal("FrmSearch.aspx?mod=1&stageflag=P", ok.Opened)
         Assert.Equal({no.ToString()}, Grid(b).Select(Function(r) r(2)))
         Assert.Equal(no.ToString(), Current(b))
     End Sub
@@ -104,27 +89,6 @@ Public Class FrmCysalinOtherTests
         Assert.Equal("A002|350", Vals(Row("SELECT * FROM actpayname WHERE acmyear=@p0 AND acmno=@p1", Year, no), "paycode", "apnmoney"))
         Assert.Equal("A3|3", Vals(Row("SELECT * FROM actpaygrpitem WHERE acmyear=@p0 AND acmno=@p1", Year, no), "atkcode", "atino"))
         Assert.Equal((no.ToString(), "V"), (Current(b), Grid(b).Single(Function(r) r(2) = no.ToString())(0)))
-    End Sub
-
-    <Fact>
-    Public Sub Job4_EditCancelAndDeleteAfterTwoConfirmations()
-        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
-        Dim no = AddCase(b, Tag(), 400)
-        b.Click("BtnEdit")
-        Dim subject = Tag()
-        b.Fields("UCOtherMain$TBAcmMemo") = subject : b.Fields("UCOtherMain$TBAcmMoney") = "500"
-        AddLine(b, 100)
-        b.Click("BtnSave")
-        Assert.Equal(subject & "|500|500", Vals(CaseRow(no), "acmsubmemo", "acmmoney") & "|" & Vals(Pay(no), "acpmoney"))
-        Assert.Equal(2, Rows("actpayvisa", no))
-        b.Click("BtnEdit")
-        b.Fields("UCOtherMain$TBAcmMemo") = "不存"
-        b.Click("BtnCancel")
-        Assert.Equal((subject, subject), (Value(b, "UCOtherMain_TBAcmMemo"), Vals(CaseRow(no), "acmsubmemo")))
-        Assert.Equal(2, Regex.Matches(b.Doc.GetElementbyId("BtnDelete").GetAttributeValue("onclick", ""), "confirm\(").Count)
-        b.Click("BtnDelete")
-        Assert.All({"actmain", "actpay", "actpayvisa", "actpaystage", "actpayname"}, Sub(t) Assert.Equal(0, Rows(t, no)))
-        Assert.DoesNotContain(no.ToString(), Grid(b).Select(Function(r) r(2)))
     End Sub
 
     <Fact>
@@ -184,52 +148,7 @@ Public Class FrmCysalinOtherTests
         Assert.Equal("", linked())
     End Sub
 
-    <Fact>
-    Public Sub Job7_ProdExShowsAndSavesTheProcurementAndProductSubForms()
-        Dim b = Browser.SignIn(1).OpenMenu("採購代支")
-        Assert.Contains("display:black", b.Doc.GetElementbyId("UCProdApply_DGProd").ParentNode.ParentNode.OuterHtml)
-        Dim no = AddCase(b, Tag(), 300, Sub(x)
-                                            x.Fields("UCProdApply$TBName") = "紙" : x.Fields("UCProdApply$TBQty") = "3" : x.Fields("UCProdApply$TBPrice") = "100"
-                                            x.Click("UCProdApply$BtnAddItem")
-                                            x.Fields("UCProdApply$TBFac1") = "大成文具行" : x.Fields("UCProdApply$TBFac") = "大成文具行"
-                                            x.Fields("UCActMainProd$TBQuotMoney") = "300"
-                                        End Sub)
-        Assert.Equal("ProdEx", Vals(CaseRow(no), "acmkidnum"))
-        Assert.Equal("紙|300", Vals(Row("SELECT * FROM actmainproddtl WHERE acmyear=@p0 AND acmno=@p1", Year, no), "apdname", "apdmoney"))
-        Assert.Equal("大成文具行|大成文具行|300", Vals(Row("SELECT * FROM actmainprod WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acmprodfac1", "acmprodfac", "acmquotmoney"))
-        Assert.Contains("紙", b.Doc.GetElementbyId("UCProdApply_DGProd").InnerText)
-    End Sub
-
     ' ---- the rules the jobs rest on ----
-
-    <Fact>
-    Public Sub AfterASearchTheFormAndButtonsFollowTheFoundCase()
-        Dim passed = InsertCase("03", Date.Today.Month, 10, unitPass:="1")
-        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), passed)
-        Assert.True(Disabled(b, "BtnEdit"))
-        Dim subject = Tag()
-        Dim open = InsertCase("03", Date.Today.Month, 20)
-        Browser.Rows("UPDATE actmain SET acmmemo=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, open, subject)
-        b.Fields("TBFindSql") = " And M.acmMemo Like '" & subject & "'"
-        b.PostBack("BtnSearch")
-        Assert.Equal(open.ToString(), Current(b))
-        Assert.DoesNotContain("checked", b.Doc.GetElementbyId("CBAcmUnitPassFlag").OuterHtml)
-        Assert.False(Disabled(b, "BtnEdit"))
-    End Sub
-
-    <Fact>
-    Public Sub ABudgetLineRefusesWhatItHasNotGotUpToEachMonthFromTheCasesMonthOn()
-        Browser.Rows("DELETE FROM actpayvisa WHERE acmyear=@p0 AND acvplancode='P02' AND ouloutlaycode='2054'", Year)
-        Dim m = Date.Today.Month, budget = 3000 * m
-        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
-        Assert.Equal(0, AddCase(b, Tag(), budget + 1, plan:="P02", outlay:="1:2054"))
-        Assert.Equal({$"預算不足，無法存檔：{vbCrLf}{Year}年度 單位 03 計畫 P02 用途別 2054 截至 {m} 月預算 {budget:#,0} 元，已用 {budget + 1:#,0} 元，超出 1 元。"}, b.Alerts())
-        b.Click("BtnCancel")
-        Assert.NotEqual(0, AddCase(b, Tag(), budget, plan:="P02", outlay:="1:2054"))
-        ' One more in January fits January's amount but not what is left up to this month.
-        Assert.Equal(0, AddCase(b, Tag(), 1, Sub(x) x.Fields("UCOtherMain$TBAcmMarkDate") = $"{Year}/01/02", "P02", "1:2054"))
-        Assert.Contains($"截至 {m} 月", b.Alerts().Single())
-    End Sub
 
     <Fact>
     Public Sub ApproversAddingACasePassItTheAccountingOfficeTheUnitPassOnBehalf()

@@ -3,8 +3,6 @@ Imports Xunit
 
 ''' <summary>FrmSearch: the criteria dialog of the case pages' search button.</summary>
 Public Class FrmSearchTests
-    Private Shared ReadOnly Year As Integer = Date.Today.Year - 1911
-
     Private Shared Function Codes(b As Browser, id As String) As List(Of String)
         Return b.Options(id).Select(Function(o) o.Value).ToList()
     End Function

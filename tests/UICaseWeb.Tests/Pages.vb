@@ -1,5 +1,6 @@
 Imports System.Text.RegularExpressions
 Imports HtmlAgilityPack
+Imports Jint
 
 ''' <summary>
 ''' What the case pages' tests read the same way on every page: the list (DataGrid1), a control's
@@ -28,6 +29,48 @@ Friend Module Pages
         Return rows
     End Function
 
+    ''' <summary>The postback target of the grid's link (a pager number, a sortable header) with the text.</summary>
+    Friend Function GridLink(b As Browser, text As String) As String
+        Return PostTarget(b.Doc.GetElementbyId("DataGrid1").SelectNodes(".//a").First(Function(a) HtmlEntity.DeEntitize(a.InnerText) = text))
+    End Function
+
+    ''' <summary>The acmNo of the case the form shows (TBAcmWordNum's tooltip).</summary>
+    Friend Function Current(b As Browser) As String
+        Return b.Doc.GetElementbyId("TBAcmWordNum").GetAttributeValue("title", "")
+    End Function
+
+    ''' <summary>Jumps through the page's 尋找動支編號 box to the word number typed (with "-n" to a re-sign's).</summary>
+    Friend Function Find(b As Browser, text As String) As Browser
+        b.Fields("TBSearchSql") = text
+        Return b.PostBack("TBSearchSql")
+    End Function
+
+    ''' <summary>Jumps to the case through the page's 尋找動支編號 box.</summary>
+    Friend Function Find(b As Browser, no As Integer) As Browser
+        Return Find(b, WordNum(no))
+    End Function
+
+    ''' <summary>
+    ''' Searches as the page's search button does: runs its script (fnCallSearchDialog), opens the FrmSearch dialog it
+    ''' opens (signed in as user 1), fills it, runs its OK and posts the condition back to the page. The dialog's
+    ''' address and the condition.
+    ''' </summary>
+    Friend Function Search(b As Browser, fill As Action(Of Browser)) As (Opened As String, FindSql As String)
+        Dim opened As String = Nothing
+        Dim engine As New Engine()
+        engine.SetValue("fnOpen", New Action(Of String, String, String)(Sub(u, n, f) opened = u))
+        engine.SetValue("fnField", New Func(Of String, Object)(Function(id) New Dictionary(Of String, Object) From {{"value", b.Fields(id)}}))
+        engine.Execute("var window = { open: fnOpen, event: null }; var document = { getElementById: fnField };")
+        engine.Execute(String.Join(vbLf, b.Doc.DocumentNode.SelectNodes("//head/script").Select(Function(s) s.InnerText)))
+        engine.Execute("fnCallSearchDialog();")
+        Dim dialog = Browser.SignIn(1).Open(New Uri(New Uri(b.Url), opened).PathAndQuery)
+        fill(dialog)
+        Dim ok = FrmSearchTests.RunOK(dialog)
+        b.Fields("TBFindSql") = ok.FindSql
+        b.PostBack(ok.PostBack)
+        Return (opened, ok.FindSql)
+    End Function
+
     ''' <summary>The value a control shows (also when it is disabled and so not among the form's fields).</summary>
     Friend Function Value(b As Browser, id As String) As String
         Return HtmlEntity.DeEntitize(b.Doc.GetElementbyId(id).GetAttributeValue("value", ""))
@@ -54,60 +97,12 @@ Friend Module Pages
         Return Row("SELECT * FROM actmain WHERE acmyear=@p0 AND acmno=@p1", Year, no)
     End Function
 
+    Friend Function WordNum(no As Integer) As String
+        Return CStr(CaseRow(no)("acmwordnum"))
+    End Function
+
     ''' <summary>How many rows of the table belong to the case.</summary>
     Friend Function Rows(table As String, no As Integer) As Integer
         Return CInt(Row("SELECT count(*) AS n FROM " & table & " WHERE acmyear=@p0 AND acmno=@p1", Year, no)("n"))
     End Function
 End Module
-
-''' <summary>
-''' The payment pages' test classes (FrmCaseOther, FrmCysalinOther): their pages differ only in the IDs of the case's
-''' main sub-form and of its payment lines, and in the kind of their main menu entry.
-''' </summary>
-Public MustInherit Class PayPageTests
-    Private ReadOnly strMain, strVisa, strKind As String
-
-    Protected Sub New(main As String, visa As String, kind As String)
-        strMain = main : strVisa = visa : strKind = kind
-    End Sub
-
-    ''' <summary>The acmNo of the case the main sub-form shows.</summary>
-    Protected Function Current(b As Browser) As String
-        Return b.Doc.GetElementbyId(strMain & "_TBAcmWordNum").GetAttributeValue("title", "")
-    End Function
-
-    Protected Sub AddLine(b As Browser, money As Integer, Optional plan As String = "P01", Optional outlay As String = "1:2051")
-        b.Fields(strVisa & "$DDLPlan") = plan : b.Fields(strVisa & "$DDLOul") = outlay : b.Fields(strVisa & "$TBAcvMoney") = money.ToString()
-        b.Click(strVisa & "$BtnAddVisa")
-    End Sub
-
-    ''' <summary>Adds a case on the open page: one payment line of the money, then Save; its acmNo (0 when it was not saved).</summary>
-    Protected Function AddCase(b As Browser, subject As String, money As Integer, Optional more As Action(Of Browser) = Nothing,
-                               Optional plan As String = "P01", Optional outlay As String = "1:2051") As Integer
-        b.Click("BtnAdd")
-        AddLine(b, money, plan, outlay)
-        b.Fields(strMain & "$TBAcmMemo") = subject : b.Fields(strMain & "$TBAcmMoney") = money.ToString()
-        more?.Invoke(b)
-        b.Click("BtnSave")
-        Dim r = Browser.Rows("SELECT acmno FROM actmain WHERE acmsubmemo=@p0", subject)
-        Return If(r.Count = 0, 0, CInt(r.Single()("acmno")))
-    End Function
-
-    ''' <summary>A case of the kind (by default the main menu entry's) written straight into the database, with its payment of one line.</summary>
-    Protected Function InsertCase(unit As String, month As Integer, money As Integer, Optional unitPass As String = "0", Optional kind As String = Nothing,
-                                  Optional lineUnit As String = Nothing, Optional empNo As String = "x") As Integer
-        Dim no = CInt(Row("INSERT INTO actmain (acmyear, acmno, acmkidnum, acmmonth, acmwordnum, acmmarkdate, acmworkunitno, acmempno, acmmoney, acmsubmemo, acmunitpassflag)" &
-                          " SELECT @p0, n, @p5, @p2, @p0::text || lpad(n::text, 5, '0'), make_date(@p0 + 1911, @p2, 1), @p1, @p6, @p3, 'm' || n, @p4" &
-                          " FROM (SELECT COALESCE(MAX(acmno), 0) + 1 AS n FROM actmain WHERE acmyear=@p0) s RETURNING acmno", Year, unit, month, money, unitPass, If(kind, strKind), empNo)("acmno"))
-        Browser.Rows("INSERT INTO actpay (acmyear, acmno, acppayyear, acppayno, acmno1, acpmoney) VALUES (@p0, @p1, @p0, 1, 0, @p2);" &
-                     " INSERT INTO actpayvisa (acmyear, acmno, acppayyear, acppayno, acvno, acvbgtdepcode, acvplancode, codcodever, ouloutlaycode, acvmemo, acvmoney, acmnoprv)" &
-                     " VALUES (@p0, @p1, @p0, 1, 1, @p3, 'P01', 1, '2051', 'line' || @p1, @p2, @p1)", Year, no, money, If(lineUnit, unit))
-        Return no
-    End Function
-
-    ''' <summary>Jumps to the case through the page's 尋找動支編號 box.</summary>
-    Protected Shared Function Find(b As Browser, no As Integer) As Browser
-        b.Fields("TBSearchSql") = CStr(CaseRow(no)("acmwordnum"))
-        Return b.PostBack("TBSearchSql")
-    End Function
-End Class
