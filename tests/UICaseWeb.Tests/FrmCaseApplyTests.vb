@@ -34,11 +34,7 @@ Public Class FrmCaseApplyTests
         Assert.Equal(CInt(expected), Count(b))
         Assert.Equal(Date.Today.Month.ToString(), b.Fields("DDLSortMonth"))
         Assert.Equal({"03"}, b.Options("DDLSortDep").Select(Function(o) o.Value))
-        For Each path In {"/src/FrmCaseApply.aspx", "/src/FrmCaseApply.aspx?MenuID=999"}
-            b.Open(path)
-            Assert.Equal({"您沒有權限進入此單元。"}, b.Alerts())
-            Assert.Null(b.Doc.GetElementbyId("DataGrid1"))
-        Next
+        AssertRefusedWithoutMenuEntry(b, "FrmCaseApply")
     End Sub
 
     <Fact>

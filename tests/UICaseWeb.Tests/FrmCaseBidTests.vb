@@ -55,11 +55,7 @@ Public Class FrmCaseBidTests
 
     <Fact>
     Public Sub Job1_OpenListsTheCasesAndReSignsWithTheirAwardsByMonthAndUnitPagedAndSortedAndShowsTheChosenRow()
-        For Each path In {"/src/FrmCaseBid.aspx", "/src/FrmCaseBid.aspx?MenuID=999"}
-            Dim r = Browser.SignIn(1).Open(path)
-            Assert.Equal({"您沒有權限進入此單元。"}, r.Alerts())
-            Assert.Null(r.Doc.GetElementbyId("DataGrid1"))
-        Next
+        AssertRefusedWithoutMenuEntry(Browser.SignIn(1), "FrmCaseBid")
         Dim nos = Enumerable.Range(1, 11).Select(Function(i) InsertCase(100 * i)).ToList()
         InsertReSign(nos(10), 1, 40)
         Browser.Rows("INSERT INTO actmain2 (acmyear, acmno, acmno1, acmno2, acmmoney, acmpassflag) VALUES (@p0, @p1, 0, 1, 90, '1')", Year, nos(9))

@@ -13,11 +13,7 @@ Public Class FrmCaseOtherTests
 
     <Fact>
     Public Sub Job1_OpenListsTheYearsCasesOfTheKindFilteredPagedSortedAndShowsTheChosenOne()
-        For Each path In {"/src/FrmCaseOther.aspx", "/src/FrmCaseOther.aspx?MenuID=999"}
-            Dim r = Browser.SignIn(4).Open(path)
-            Assert.Equal({"您沒有權限進入此單元。"}, r.Alerts())
-            Assert.Null(r.Doc.GetElementbyId("DataGrid1"))
-        Next
+        AssertRefusedWithoutMenuEntry(Browser.SignIn(4), "FrmCaseOther")
         Browser.Rows("DELETE FROM actmain WHERE acmyear=@p0 AND acmworkunitno='01'", Year)
         Dim nos = Enumerable.Range(1, 12).Select(Function(i) InsertCase("01", i Mod 3 + 1, 100 * i, If(i <= 4, "1", "0"))).ToList()
         InsertCase("01", 2, 5, kind:="Case")

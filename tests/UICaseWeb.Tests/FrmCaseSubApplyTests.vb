@@ -82,11 +82,7 @@ Public Class FrmCaseSubApplyTests
         Assert.DoesNotContain(mine(10).ToString(), Nos(b))
         b.Fields("DDLSortDep") = "03" : b.PostBack("DDLSortDep")
         Assert.Equal(mine(10).ToString(), Nos(b)(0))
-        For Each path In {"/src/FrmCaseSubApply.aspx", "/src/FrmCaseSubApply.aspx?MenuID=999"}
-            b.Open(path)
-            Assert.Equal({"您沒有權限進入此單元。"}, b.Alerts())
-            Assert.Null(b.Doc.GetElementbyId("DataGrid1"))
-        Next
+        AssertRefusedWithoutMenuEntry(b, "FrmCaseSubApply")
     End Sub
 
     <Fact>

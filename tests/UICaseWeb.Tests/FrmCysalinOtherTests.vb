@@ -13,11 +13,7 @@ Public Class FrmCysalinOtherTests
 
     <Fact>
     Public Sub Job1_OpenListsTheYearsCasesOfTheKindFilteredPagedSortedAndShowsTheChosenOne()
-        For Each path In {"/src/FrmCysalinOther.aspx", "/src/FrmCysalinOther.aspx?MenuID=999"}
-            Dim r = Browser.SignIn(4).Open(path)
-            Assert.Equal({"您沒有權限進入此單元。"}, r.Alerts())
-            Assert.Null(r.Doc.GetElementbyId("DataGrid1"))
-        Next
+        AssertRefusedWithoutMenuEntry(Browser.SignIn(4), "FrmCysalinOther")
         Browser.Rows("DELETE FROM actmain WHERE acmyear=@p0 AND acmworkunitno='01' AND acmkidnum='TOther'", Year)
         Dim nos = Enumerable.Range(1, 11).Select(Function(i) InsertCase("01", i Mod 2 + 1, 100 * i, If(i <= 3, "1", "0"))).ToList()
         InsertCase("01", 2, 5, kind:="Other")

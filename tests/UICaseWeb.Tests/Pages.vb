@@ -1,6 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports HtmlAgilityPack
 Imports Jint
+Imports Xunit
 
 ''' <summary>
 ''' What the case pages' tests read the same way on every page: the list (DataGrid1), a control's
@@ -28,6 +29,15 @@ Friend Module Pages
         Next
         Return rows
     End Function
+
+    ''' <summary>Opening the page without a menu entry, or with one that does not exist, is refused.</summary>
+    Friend Sub AssertRefusedWithoutMenuEntry(b As Browser, page As String)
+        For Each path In {"/src/" & page & ".aspx", "/src/" & page & ".aspx?MenuID=999"}
+            b.Open(path)
+            Assert.Equal({"您沒有權限進入此單元。"}, b.Alerts())
+            Assert.Null(b.Doc.GetElementbyId("DataGrid1"))
+        Next
+    End Sub
 
     ''' <summary>The postback target of the grid's link (a pager number, a sortable header) with the text.</summary>
     Friend Function GridLink(b As Browser, text As String) As String
