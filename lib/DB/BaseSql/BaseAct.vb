@@ -40,11 +40,8 @@ Namespace DB.BaseSql.DAT
             Dim lstCols As New List(Of String) From {"acmYear", "acmNo"}
             Dim lstVals As New ArrayList From {CInt(objArgs(0)), CInt(objArgs(1))}
             ActMainValues(objArgs, True, lstCols, lstVals)
-            Dim strPars As New List(Of String)
-            For i As Integer = 0 To lstCols.Count - 1
-                strPars.Add("@p" & i)
-            Next
-            MsDbFun.Exec(TryCast(objArgs(63), SqlTransaction), "INSERT INTO actMain (" & String.Join(", ", lstCols) & ") VALUES (" & String.Join(", ", strPars) & ")", lstVals.ToArray())
+            MsDbFun.Exec(TryCast(objArgs(63), SqlTransaction), "INSERT INTO actMain (" & String.Join(", ", lstCols) & ") VALUES (" & _
+                         String.Join(", ", lstCols.Select(Function(c, i) "@p" & i)) & ")", lstVals.ToArray())
         End Sub
 
         ''' <summary>Updates a case from the same 92 positional arguments as InsertActMainData (creation date and user are kept).</summary>
@@ -52,13 +49,9 @@ Namespace DB.BaseSql.DAT
             Dim lstCols As New List(Of String)
             Dim lstVals As New ArrayList
             ActMainValues(objArgs, False, lstCols, lstVals)
-            Dim strSets As New List(Of String)
-            For i As Integer = 0 To lstCols.Count - 1
-                strSets.Add(lstCols(i) & "=@p" & i)
-            Next
             lstVals.Add(CInt(objArgs(0))) : lstVals.Add(CInt(objArgs(1)))
-            MsDbFun.Exec(TryCast(objArgs(63), SqlTransaction), "UPDATE actMain SET " & String.Join(", ", strSets) & _
-                         " WHERE acmYear=@p" & (lstVals.Count - 2) & " AND acmNo=@p" & (lstVals.Count - 1), lstVals.ToArray())
+            MsDbFun.Exec(TryCast(objArgs(63), SqlTransaction), "UPDATE actMain SET " & String.Join(", ", lstCols.Select(Function(c, i) c & "=@p" & i)) & _
+                         " WHERE acmYear=@p" & lstCols.Count & " AND acmNo=@p" & (lstCols.Count + 1), lstVals.ToArray())
         End Sub
 
         ''' <summary>Deletes a case and its ready flag (its sub-forms delete their own rows).</summary>
