@@ -44,7 +44,7 @@ INSERT INTO codOutlay (codCodeVer, oulOutlayCode, oulOutlayName, oulBeginYear, o
 GO
 INSERT INTO bgtBudget (bgtYear, bgtDepCode, plnCode, codCodeVer, oulOutlayCode, bgtMonth, bgtMoney)
  SELECT YEAR(GETDATE()) - 1911, L.d, L.p, 1, L.o, M.m, L.v FROM
-  (VALUES ('03', 'P01', '2051', 20000), ('03', 'P01', '2054', 50000), ('03', 'P02', '3030', 300000),
+  (VALUES ('03', 'P01', '2051', 100000), ('03', 'P01', '2054', 50000), ('03', 'P02', '3030', 300000),
           ('04', 'P01', '2003', 10000)) L(d, p, o, v),
   (VALUES (1), (2), (3), (4), (5), (6), (7), (8), (9), (10), (11), (12)) M(m)
 GO
