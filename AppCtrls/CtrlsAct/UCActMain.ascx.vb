@@ -63,9 +63,6 @@ Namespace AppCtrls
         Public strUnitPassFlag, strUnitPassUser, strUnitPassDate As String
         Public strCtrlDocFlag, strCtrlAllowanceFlag, strCtrlSeparateFlag, strCtrlEtcPayment As String
 
-        Private dtRow As DataTable
-        Private intRowAcmNo As Integer = -1
-
         Public Sub New()
             ID = "UCActMain"
         End Sub
@@ -121,16 +118,12 @@ Namespace AppCtrls
             End Set
         End Property
 
-        ' The saved row of the case (Nothing when there is none), read once per case and request.
+        ' The saved row of the case (Nothing when there is none), read within the request's open transaction, if any.
         Private Function Row() As DataRow
-            Dim intAcmNo As Integer = GetAcmNo
-            If intAcmNo <> intRowAcmNo Then
-                dtRow = MsDbFun.Query(Nothing, "SELECT acmWordNum, CONVERT(varchar, acmMarkDate, 111) AS acmMarkDate, acmTopWordNum, acmWorkUnitNo, acmEmpNo," & _
-                    " acmMoney, acmSubMemo, acmProdLevelKind, acmProdKind, acmProdVisaKind, acmEtcPayment, acmAutoPrePayFlag, acmPassFlag, acmPassUser, acmPassMemo," & _
-                    " CONVERT(varchar, acmPassDate, 111) AS acmPassDate, acmUnitPassFlag, acmUnitPassUser, CONVERT(varchar, acmUnitPassDate, 111) AS acmUnitPassDate" & _
-                    " FROM actMain WHERE acmYear=@p0 AND acmNo=@p1", intCtrlDefYear, intAcmNo)
-                intRowAcmNo = intAcmNo
-            End If
+            Dim dtRow As DataTable = MsDbFun.Query(MsDbFun.OpenTrans, "SELECT acmWordNum, CONVERT(varchar, acmMarkDate, 111) AS acmMarkDate, acmTopWordNum, acmWorkUnitNo, acmEmpNo," & _
+                " acmMoney, acmSubMemo, acmProdLevelKind, acmProdKind, acmProdVisaKind, acmEtcPayment, acmAutoPrePayFlag, acmPassFlag, acmPassUser, acmPassMemo," & _
+                " CONVERT(varchar, acmPassDate, 111) AS acmPassDate, acmUnitPassFlag, acmUnitPassUser, CONVERT(varchar, acmUnitPassDate, 111) AS acmUnitPassDate" & _
+                " FROM actMain WHERE acmYear=@p0 AND acmNo=@p1", intCtrlDefYear, GetAcmNo)
             Return If(dtRow.Rows.Count > 0, dtRow.Rows(0), Nothing)
         End Function
 
@@ -221,6 +214,7 @@ Namespace AppCtrls
         ''' </summary>
         Public Sub SaveData(Optional ByVal comtmp As SqlCommand = Nothing, Optional ByVal trtmp As SqlTransaction = Nothing)
             RaiseEvent GetAllSessionData_Even()
+            MsDbFun.OpenTrans = trtmp
             If WebDateFun.StrToDate(TBAcmMarkDate.Text) Is Nothing Then Throw New Exception("請輸入正確的報支日期。")
             If TBAcmMemo.Text.Trim() = "" Then Throw New Exception("請輸入事由。")
             Dim dblMoney As Double = Val(Replace(TBAcmMoney.Text, ",", ""))
@@ -250,7 +244,6 @@ Namespace AppCtrls
                 MsDbFun.Exec(trtmp, "UPDATE actMain SET " & String.Join(", ", lstCols.Select(Function(c, i) c & "=@p" & i)) & _
                              " WHERE acmYear=@p" & lstCols.Count & " AND acmNo=@p" & (lstCols.Count + 1), lstVals.ToArray())
             End If
-            intRowAcmNo = -1
         End Sub
 
         ' NULL for an empty text.

@@ -6,10 +6,10 @@ Namespace MyDBTools
     Public Class DBSQLTool
 
         ''' <summary>
-        ''' Without a transaction: opens a connection of its own, begins a transaction, makes a command
-        ''' on both and returns True (the caller commits or rolls back and closes them). With a
-        ''' transaction: takes its connection and makes a command on it where they are missing, and
-        ''' returns False (the caller's unit of work goes on).
+        ''' Without a transaction: opens a connection of its own, begins a transaction (the request's
+        ''' MsDbFun.OpenTrans), makes a command on both and returns True (the caller commits or rolls
+        ''' back and closes them). With a transaction: takes its connection and makes a command on it
+        ''' where they are missing, and returns False (the caller's unit of work goes on).
         ''' </summary>
         Public Shared Function CheckConnection(ByRef cmd As SqlCommand, ByRef tr As SqlTransaction, ByRef cn As SqlConnection) As Boolean
             Dim bolOwn As Boolean = tr Is Nothing
@@ -17,6 +17,7 @@ Namespace MyDBTools
                 cn = MsDbFun.NewConn()
                 cn.Open()
                 tr = cn.BeginTransaction()
+                MsDbFun.OpenTrans = tr
                 cmd = Nothing
             End If
             If cn Is Nothing Then cn = tr.Connection

@@ -1,6 +1,7 @@
 Imports System.Configuration
 Imports System.Data
 Imports System.Data.SqlClient
+Imports System.Web
 
 Namespace ToolsFun
     ''' <summary>
@@ -17,6 +18,20 @@ Namespace ToolsFun
             End If
             Return New SqlConnection(strConnString)
         End Function
+
+        ''' <summary>
+        ''' The request's open unit of work: the transaction last handed to a sub-form's save or begun by
+        ''' DBSQLTool.CheckConnection, while it is neither committed nor rolled back; else Nothing.
+        ''' </summary>
+        Public Property OpenTrans As SqlTransaction
+            Get
+                Dim tr As SqlTransaction = TryCast(HttpContext.Current.Items("MsDbFun.OpenTrans"), SqlTransaction)
+                Return If(tr IsNot Nothing AndAlso tr.Connection IsNot Nothing, tr, Nothing)
+            End Get
+            Set(ByVal value As SqlTransaction)
+                HttpContext.Current.Items("MsDbFun.OpenTrans") = value
+            End Set
+        End Property
 
         ' Runs fn on a command of the statement with its values bound as @p0, @p1, ...: on the transaction's
         ' connection, or on a connection of its own that is closed afterwards.

@@ -114,6 +114,7 @@ Public Class FrmCaseOtherTests
         b.Check("CBAccPassFlag") : b.PostBack("CBAccPassFlag")
         Assert.Equal("1|張會計|核准|1", Vals(CaseRow(no), "acmpassflag", "acmpassuser", "acmpassmemo", "acmfinalflag"))
         Assert.Equal(New Date(Date.Today.Year, 1, 5), CDate(CaseRow(no)("acmpassdate")))
+        AssertPassShown(b, no, $"{Year}/01/05")
         Assert.Equal("1|張會計", Vals(Pay(no), "acppassflag", "acppassuser"))
         Assert.Equal("1", Vals(Row("SELECT apsreadyflag FROM actpaystage WHERE acmyear=@p0 AND acmno=@p1", Year, no), "apsreadyflag"))
         Dim sent = Row("SELECT V.acvmoney, E.accmonth FROM accexchvisa V JOIN accexch E ON E.accyear=V.accyear AND E.accexchno=V.accexchno WHERE V.acmyear=@p0 AND V.acmno=@p1", Year, no)
@@ -130,7 +131,9 @@ Public Class FrmCaseOtherTests
         Browser.Rows("UPDATE accexchvisa SET acccashflag=NULL WHERE acmyear=@p0 AND acmno=@p1", Year, no)
         b.Check("CBAccPassFlag", False) : b.PostBack("CBAccPassFlag")
         Assert.Equal("0||0", Vals(CaseRow(no), "acmpassflag", "acmpassdate", "acmfinalflag"))
-        Assert.Equal("0", Vals(Pay(no), "acppassflag"))
+        AssertPassShown(b, no, "")
+        b.Click("BtnEdit") : b.Click("BtnSave")
+        Assert.Equal("0|0", Vals(CaseRow(no), "acmpassflag") & "|" & Vals(Pay(no), "acppassflag"))
         Assert.Equal(0, Rows("accexchvisa", no))
     End Sub
 

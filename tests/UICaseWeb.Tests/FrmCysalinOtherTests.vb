@@ -103,6 +103,7 @@ Public Class FrmCysalinOtherTests
         b.Check("CBAccPassFlag") : b.PostBack("CBAccPassFlag")
         Assert.Equal("1|張會計|核准|1", Vals(CaseRow(no), "acmpassflag", "acmpassuser", "acmpassmemo", "acmfinalflag"))
         Assert.Equal(New Date(Date.Today.Year, 1, 5), CDate(CaseRow(no)("acmpassdate")))
+        AssertPassShown(b, no, $"{Year}/01/05")
         Assert.Equal("1|張會計", Vals(Pay(no), "acppassflag", "acppassuser"))
         Assert.Equal("1", Vals(Row("SELECT apsreadyflag FROM actpaystage WHERE acmyear=@p0 AND acmno=@p1", Year, no), "apsreadyflag"))
         Assert.Equal("600", Vals(Row("SELECT acvmoney FROM accexchvisa WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acvmoney"))
@@ -115,6 +116,9 @@ Public Class FrmCysalinOtherTests
         Browser.Rows("UPDATE accexchvisa SET acccashflag=NULL WHERE acmyear=@p0 AND acmno=@p1", Year, no)
         b.Check("CBAccPassFlag", False) : b.PostBack("CBAccPassFlag")
         Assert.Equal("0||0|0", Vals(CaseRow(no), "acmpassflag", "acmpassdate", "acmfinalflag") & "|" & Vals(Pay(no), "acppassflag"))
+        AssertPassShown(b, no, "")
+        b.Click("BtnEdit") : b.Click("BtnSave")
+        Assert.Equal("0|0", Vals(CaseRow(no), "acmpassflag") & "|" & Vals(Pay(no), "acppassflag"))
         Assert.Equal(0, Rows("accexchvisa", no))
     End Sub
 

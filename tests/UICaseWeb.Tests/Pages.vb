@@ -94,6 +94,10 @@ Friend Module Pages
         Return b.Doc.GetElementbyId(id).Attributes.Contains("disabled")
     End Function
 
+    Friend Function Checked(b As Browser, id As String) As Boolean
+        Return b.Doc.GetElementbyId(id).Attributes.Contains("checked")
+    End Function
+
     Friend Function Row(sql As String, ParamArray values() As Object) As Dictionary(Of String, Object)
         Return Browser.Rows(sql, values).Single()
     End Function

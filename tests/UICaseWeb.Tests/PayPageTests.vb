@@ -51,6 +51,16 @@ Public MustInherit Class PayPageTests
         Return no
     End Function
 
+    ''' <summary>
+    ''' After a pass or an unpass the page shows what the database holds (the box, 審核日期 and the main sub-form's 會計審核
+    ''' label, passDate "" for none), and the final date is the pass date.
+    ''' </summary>
+    Protected Sub AssertPassShown(b As Browser, no As Integer, passDate As String)
+        Assert.Equal((passDate <> "", passDate, If(passDate = "", "", "張會計 " & passDate)),
+                     (Checked(b, "CBAccPassFlag"), Value(b, "TBAcmPassDate"), b.Doc.GetElementbyId(strMain & "_LBAccPass").InnerText.Trim()))
+        Assert.Equal(CaseRow(no)("acmpassdate"), CaseRow(no)("acmfinaldate"))
+    End Sub
+
     ' ---- the jobs both pages share ----
 
     <Fact>
@@ -59,11 +69,18 @@ Public MustInherit Class PayPageTests
         Dim no = AddCase(b, Tag(), 400)
         b.Click("BtnEdit")
         Dim subject = Tag()
-        b.Fields(strMain & "$TBAcmMemo") = subject : b.Fields(strMain & "$TBAcmMoney") = "500"
+        b.Fields(strMain & "$TBAcmMemo") = subject : b.Fields(strMain & "$TBAcmMoney") = "500" : b.Check("CBDocFlag")
         AddLine(b, 100)
         b.Click("BtnSave")
-        Assert.Equal(subject & "|500|500", Vals(CaseRow(no), "acmsubmemo", "acmmoney") & "|" & Vals(Pay(no), "acpmoney"))
+        Assert.Equal(subject & "|500|1|500", Vals(CaseRow(no), "acmsubmemo", "acmmoney", "acmprodlevelkind") & "|" & Vals(Pay(no), "acpmoney"))
         Assert.Equal(2, Rows("actpayvisa", no))
+        ' The page shows the case as saved, and a second save in the same visit keeps it.
+        Assert.Equal((subject, "500", True), (Value(b, strMain & "_TBAcmMemo"), Value(b, strMain & "_TBAcmMoney"), Checked(b, "CBDocFlag")))
+        b.Click("BtnEdit")
+        subject = Tag()
+        b.Fields(strMain & "$TBAcmMemo") = subject
+        b.Click("BtnSave")
+        Assert.Equal(subject & "|500|1", Vals(CaseRow(no), "acmsubmemo", "acmmoney", "acmprodlevelkind"))
         b.Click("BtnEdit")
         b.Fields(strMain & "$TBAcmMemo") = "不存"
         b.Click("BtnCancel")
