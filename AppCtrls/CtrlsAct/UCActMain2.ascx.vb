@@ -9,7 +9,8 @@ Namespace AppCtrls
     ''' the page shows: a list to choose one by its number acmNo2, and its date, memo and money. Shown
     ''' (not while adding or editing), it keeps the chosen award of the same case and re-sign (or the
     ''' one chosen in the list), else the newest, and hands the page its closed flag (SetVisaTypeVal,
-    ''' changeable in mode 2) and whether Edit and Delete have an award (SetBtnStatusByVisaMoneyLeft).
+    ''' changeable in mode 2) and whether Edit has an award (SetBtnStatusByVisaMoneyLeft); it does so in
+    ''' the page's PreRender, before the page's check box takes its state for the next postback.
     ''' AddData gives the next number. It saves and deletes its row within the page's transaction.
     ''' The events are Shared (the page attaches them through the class name), heard by the request's page only.
     ''' </summary>
@@ -110,7 +111,11 @@ Namespace AppCtrls
             SetEnabled(True)
         End Sub
 
-        Private Sub UCActMain2_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
+        Private Sub UCActMain2_Init(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Init
+            AddHandler Page.PreRender, AddressOf UCActMain2_PreRender
+        End Sub
+
+        Private Sub UCActMain2_PreRender(ByVal sender As Object, ByVal e As EventArgs)
             SetEnabled(IsEditing())
             If IsEditing() Then Return
             RaiseEvent GetAllSessionData_Even()
@@ -121,7 +126,7 @@ Namespace AppCtrls
             Dim dr As DataRow = ShowRow(DDLAcmNo2, dt, "acmNo2", intAcmNo2)
             ViewState("AcmNo") = intDefAcmNo : ViewState("AcmNo1") = intCtrlAcmNo1 : ViewState("AcmNo2") = intAcmNo2
             RaiseEvent SetVisaTypeVal(False, False, False, False, dr("acmPassFlag") & "" = "1", strCtrlModFlag = "2" AndAlso intAcmNo2 > 0, False)
-            RaiseEvent SetBtnStatusByVisaMoneyLeft(False, intAcmNo2 = 0, intAcmNo2 = 0)
+            RaiseEvent SetBtnStatusByVisaMoneyLeft(False, intAcmNo2 = 0, False)
         End Sub
 
         ''' <summary>Writes the award being added (with the case's or re-sign's word number and units) or edited: date, money, memo.</summary>

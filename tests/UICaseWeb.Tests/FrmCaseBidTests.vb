@@ -164,6 +164,9 @@ Public Class FrmCaseBidTests
         Assert.Empty(b.Alerts())
         Assert.Equal("1|張會計", Vals(Award(no, 0, 1), "acmpassflag", "acmpassuser"))
         Assert.Equal(400D, Leftover(no, plan))
+        ' A later visit: the office's own unit lists nothing, then it finds the closed award.
+        b = Find(Browser.SignIn(5).OpenMenu(Accounting), WordNum(no))
+        Assert.Equal(("on", False), (b.Fields("CBAccPassFlag"), Disabled(b, "BtnDelete")))
         ' Reopening or deleting would take the 400 out of an overspent line: refused with the budget check's message.
         b.Check("CBAccPassFlag", False) : b.PostBack("CBAccPassFlag")
         Assert.StartsWith("預算不足，無法存檔：", b.Alerts().Single())
