@@ -250,7 +250,7 @@ Public Class FrmCaseApplyTests
         Dim no = AddCase(b, Tag(), 200, Sub(x) x.Fields("TBAcmTopWordNum") = priorWord)
         Assert.Equal(priorWord & "|" & priorWord, Vals(CaseRow(no), "acmtopwordnum", "acmsourwordnum"))
         Assert.Equal(prior.ToString(), Vals(Row("SELECT acmnoprv FROM actvisa WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acmnoprv"))
-        Assert.Contains("checked", b.Doc.GetElementbyId("CBAddVisa").OuterHtml)
+        Assert.True(Checked(b, "CBAddVisa"))
     End Sub
 
     <Fact>

@@ -120,7 +120,7 @@ Public MustInherit Class PayPageTests
         b.Fields("TBFindSql") = " And M.acmMemo Like '" & subject & "'"
         b.PostBack("BtnSearch")
         Assert.Equal(open.ToString(), Current(b))
-        Assert.DoesNotContain("checked", b.Doc.GetElementbyId("CBAcmUnitPassFlag").OuterHtml)
+        Assert.False(Checked(b, "CBAcmUnitPassFlag"))
         Assert.False(Disabled(b, "BtnEdit"))
     End Sub
 
