@@ -129,10 +129,10 @@ Partial Public Class FrmCaseApply
 
         If strLoadSortDepFlag = 0 Then
             TmpTable1 = LoadGrid1Data(-1, Nothing, CInt(Me.DDLSortMonth.SelectedValue), CInt(Me.DDLSortMonth.SelectedValue), Me.DDLSortDep.SelectedValue, Nothing, Nothing, _
-            TBFindSql.Value, Nothing)
+            FrmSearch.FindWhere(TBFindSql.Value), Nothing)
         Else
             TmpTable1 = LoadGrid1Data(-1, Nothing, CInt(Me.DDLSortMonth.SelectedValue), CInt(Me.DDLSortMonth.SelectedValue), Nothing, Me.DDLSortDep.SelectedValue, Nothing, _
-            TBFindSql.Value, Nothing)
+            FrmSearch.FindWhere(TBFindSql.Value), Nothing)
         End If
 
 

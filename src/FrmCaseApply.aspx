@@ -6,7 +6,7 @@
   <meta charset="utf-8" />
   <title>簽案</title>
   <script type="text/javascript">
-    // The search button opens the criteria dialog; its OK puts a WHERE fragment into TBFindSql and
+    // The search button opens the criteria dialog; its OK puts the chosen values into TBFindSql and
     // posts back BtnSearch. Modes 2 and 3 see every unit, so the dialog then lists every unit too.
     function fnCallSearchDialog() {
       var e = window.event;

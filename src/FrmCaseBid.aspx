@@ -6,8 +6,8 @@
   <meta charset="utf-8" />
   <title>決標</title>
   <script type="text/javascript">
-    // The search button opens the criteria dialog over the awards' lines (stageflag 2); its OK puts a
-    // WHERE fragment into TBFindSql and posts back BtnSearch. Mode 2 sees every unit, so the dialog does too.
+    // The search button opens the criteria dialog over the awards' lines (stageflag 2); its OK puts the
+    // chosen values into TBFindSql and posts back BtnSearch. Mode 2 sees every unit, so the dialog does too.
     function fnCallSearchDialog() {
       var e = window.event;
       if (e) { if (e.preventDefault) e.preventDefault(); e.returnValue = false; }

@@ -344,9 +344,9 @@ Public Class FrmCaseBid
         '因為日期帶不進，所以不用日期去找
 
         If strLoadSortDepFlag = 0 Then
-            dt = LoadGrid1Data(, , , , DDLSortMonth.SelectedValue, DDLSortDep.SelectedValue, , , TBFindSql.Value, , 2)
+            dt = LoadGrid1Data(, , , , DDLSortMonth.SelectedValue, DDLSortDep.SelectedValue, , , FrmSearch.FindWhere(TBFindSql.Value), , 2)
         Else
-            dt = LoadGrid1Data(, , , , DDLSortMonth.SelectedValue, , DDLSortDep.SelectedValue, , TBFindSql.Value, , 2)
+            dt = LoadGrid1Data(, , , , DDLSortMonth.SelectedValue, , DDLSortDep.SelectedValue, , FrmSearch.FindWhere(TBFindSql.Value), , 2)
         End If
         With dt
             If .Rows.Count > 0 Then
@@ -610,7 +610,7 @@ Public Class FrmCaseBid
         '這段的用意是gData1的parWhereTxt就算代入資料，這部份還是會給gDATA1.whereTxt，以便顯示正確資訊
         '若用DB.BaseSQL.Dat.BaseFun.Load1Table，則不會更改.whereTxt值
         If String.IsNullOrEmpty(parWhereTxt) Then
-            parWhereTxt = TBFindSql.Value
+            parWhereTxt = FrmSearch.FindWhere(TBFindSql.Value)
         End If
         dt = LoadGrid1Data(parAcmNo, parAcmNo1, parAcmWordNum, parSMonth, DDLSortMonth.SelectedValue, Nothing, DDLSortDep.SelectedValue, parField, parWhereTxt, TBOrderTxt.Value, parVisaStageFlag)
         DataGrid1.DataSource = dt

@@ -497,9 +497,9 @@ Partial Public Class FrmCaseOther
         Dim CurrentData As New DataTable
 
         If CDbl(strLoadSortDepFlag) = 0 Then
-            CurrentData = LoadGrid1Data(-1, Nothing, 0, 0, DDLSortDep.SelectedValue, Nothing, Nothing, TBFindSql.Value, TBOrderTxt.Value)
+            CurrentData = LoadGrid1Data(-1, Nothing, 0, 0, DDLSortDep.SelectedValue, Nothing, Nothing, FrmSearch.FindWhere(TBFindSql.Value), TBOrderTxt.Value)
         Else
-            CurrentData = LoadGrid1Data(-1, Nothing, 0, 0, Nothing, DDLSortDep.SelectedValue, Nothing, TBFindSql.Value, TBOrderTxt.Value)
+            CurrentData = LoadGrid1Data(-1, Nothing, 0, 0, Nothing, DDLSortDep.SelectedValue, Nothing, FrmSearch.FindWhere(TBFindSql.Value), TBOrderTxt.Value)
         End If
 
         With CurrentData

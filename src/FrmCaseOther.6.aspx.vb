@@ -60,7 +60,7 @@ Partial Class FrmCaseOther
             stfWhere &= " And M.acmWordNum='" & Replace(strAcmWordNum, "'", "''") & "'"
         End If
 
-        parWhereTxt = TBFindSql.Value & stfWhere
+        parWhereTxt = FrmSearch.FindWhere(TBFindSql.Value) & stfWhere
         If strLoadAddMe <> "" Then
             If strAcmWordNum <> strLoadAddMe Then
                 parWhereTxt &= " Or M.acmWordNum='" & Replace(strLoadAddMe, "'", "''") & "'" & vbCrLf

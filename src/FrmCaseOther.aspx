@@ -7,7 +7,7 @@
   <title>報支</title>
   <script type="text/javascript">
     // The search button opens the criteria dialog on the payments' visa lines (stageflag P); its OK
-    // puts a WHERE fragment into TBFindSql and posts back BtnSearch. Modes 2 and 3 see every unit.
+    // puts the chosen values into TBFindSql and posts back BtnSearch. Modes 2 and 3 see every unit.
     function fnCallSearchDialog() {
       var e = window.event;
       if (e) { if (e.preventDefault) e.preventDefault(); e.returnValue = false; }

@@ -5,8 +5,8 @@
   <meta charset="utf-8" />
   <title>再簽</title>
   <script type="text/javascript">
-    // The search button opens the criteria dialog over the re-signs' lines (stageflag 1); its OK puts a
-    // WHERE fragment into TBFindSql and posts back BtnSearch. Mode 2 sees every unit, so the dialog does too.
+    // The search button opens the criteria dialog over the re-signs' lines (stageflag 1); its OK puts the
+    // chosen values into TBFindSql and posts back BtnSearch. Mode 2 sees every unit, so the dialog does too.
     function fnCallSearchDialog() {
       var e = window.event;
       if (e) { if (e.preventDefault) e.preventDefault(); e.returnValue = false; }

@@ -931,12 +931,12 @@ Public Class FrmCaseSubApply
         If strLoadSortDepFlag = 0 Then
             tmpDT = LoadGrid1Data(, , ,
                                       DDLSortMonth.SelectedValue,
-                                      DDLSortDep.SelectedValue, Nothing, Nothing, TBFindSql.Value, Nothing)
+                                      DDLSortDep.SelectedValue, Nothing, Nothing, FrmSearch.FindWhere(TBFindSql.Value), Nothing)
 
         Else
             tmpDT = LoadGrid1Data(, , ,
                                       DDLSortMonth.SelectedValue,
-                                      Nothing, DDLSortDep.SelectedValue, Nothing, TBFindSql.Value, Nothing)
+                                      Nothing, DDLSortDep.SelectedValue, Nothing, FrmSearch.FindWhere(TBFindSql.Value), Nothing)
 
         End If
 
@@ -1672,7 +1672,7 @@ Public Class FrmCaseSubApply
             parWhereTxt = parWhereTxt & " And M.acmWordNum='" & Replace(strAcmWordNum, "'", "''") & "'"
         End If
 
-        strWhereTxt = strWhereTxt & parWhereTxt & TBFindSql.Value
+        strWhereTxt = strWhereTxt & parWhereTxt & FrmSearch.FindWhere(TBFindSql.Value)
 
         If strLoadAddMe <> "" Then  '增加后，不過濾而只顯示增加的那一筆
             If strLoadSortDepFlag = 0 Then

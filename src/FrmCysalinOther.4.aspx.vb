@@ -468,9 +468,9 @@ Partial Public Class FrmCysalinOther
         Dim dt As New DataTable
         Dim intI As Integer
         If strLoadSortDepFlag = 0 Then
-            dt = LoadGrid1Data(-1, Nothing, 0, 0, DDLSortDep.SelectedValue, Nothing, Nothing, TBFindSql.Value, TBOrderTxt.Value)
+            dt = LoadGrid1Data(-1, Nothing, 0, 0, DDLSortDep.SelectedValue, Nothing, Nothing, FrmSearch.FindWhere(TBFindSql.Value), TBOrderTxt.Value)
         Else
-            dt = LoadGrid1Data(-1, Nothing, 0, 0, Nothing, DDLSortDep.SelectedValue, Nothing, TBFindSql.Value, TBOrderTxt.Value)
+            dt = LoadGrid1Data(-1, Nothing, 0, 0, Nothing, DDLSortDep.SelectedValue, Nothing, FrmSearch.FindWhere(TBFindSql.Value), TBOrderTxt.Value)
         End If
 
         With dt

@@ -68,7 +68,7 @@ Partial Public Class FrmCysalinOther
 
         If strAcmWordNum <> "" Then strWhereTxt = strWhereTxt & " And M.acmWordNum='" & Replace(strAcmWordNum, "'", "''") & "'"
 
-        parWhereTxt = TBFindSql.Value & strWhereTxt
+        parWhereTxt = FrmSearch.FindWhere(TBFindSql.Value) & strWhereTxt
 
         If strLoadAddMe <> "" Then
             If strAcmWordNum <> strLoadAddMe Then '單號不是自己所填的才執行 

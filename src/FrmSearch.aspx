@@ -6,34 +6,18 @@
   <title>查詢條件</title>
   <base target="_self" />
   <script type="text/javascript">
-    // Builds the chosen conditions into a WHERE fragment on the opener's alias M (actMain), puts it
-    // into the opener's TBFindSql and starts the opener's search. Conditions on budget lines look
-    // into the visa table of the stage the opener gives in stageflag.
-    function fnQ(s) { return "'" + s.replace(/'/g, "''") + "'"; }
+    // Hands the chosen values (by control ID, URL-encoded) with the stageflag the opener gave to the opener's
+    // TBFindSql and starts the opener's search; the opener turns them into its conditions (FrmSearch.FindWhere).
     function fnV(id) { var o = document.getElementById(id); return o ? o.value.replace(/^\s+|\s+$/g, "") : ""; }
-    function fnNum(s) { s = s.replace(/,/g, ""); return isNaN(parseFloat(s)) ? "" : String(parseFloat(s)); }
-    function fnBuildWhere() {
-      var w = "", x = "", s;
-      var tbl = { "1": "actVisa1", "2": "actVisa2", "P": "actPayVisa" }["<%= strStageFlag %>"] || "actVisa";
-      if ((s = fnV("DDLBgtDep")) != "") w += " And IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo)=" + fnQ(s);
-      if ((s = fnV("DDLWorkDep")) != "") w += " And M.acmWorkUnitNo=" + fnQ(s);
-      if ((s = fnV("DDLMonth")) != "") w += " And M.acmMonth=" + parseInt(s, 10);
-      if ((s = fnV("TBStaff")) != "") w += " And M.acmWorkUserNo Like " + fnQ("%" + s + "%");
-      if ((s = fnV("TBMemo")) != "") w += " And M.acmMemo Like " + fnQ("%" + s + "%");
-      if ((s = fnNum(fnV("TBMoney"))) != "") w += " And M.acmMoney=" + s;
-      if ((s = fnV("DDLAccKind")) != "") x += " And P.ackCode=" + fnQ(s);
-      if ((s = fnV("DDLBgtSource")) != "") x += " And P.bgsCode=" + fnQ(s);
-      if ((s = fnV("DDLWorkUnit")) != "") x += " And P.bizCode=" + fnQ(s);
-      if ((s = fnV("DDLPlan")) != "") x += " And V.acvPlanCode=" + fnQ(s);
-      if ((s = fnV("DDLOul")).indexOf(":") > 0) x += " And V.codCodeVer=" + parseInt(s.split(":")[0], 10) + " And V.oulOutlayCode=" + fnQ(s.split(":")[1]);
-      if ((s = fnV("TBAcvMemo")) != "") x += " And V.acvMemo Like " + fnQ("%" + s + "%");
-      if ((s = fnNum(fnV("TBacvMoney"))) != "") x += " And V.acvMoney=" + s;
-      if (x != "") w += " And Exists (Select * From " + tbl + " V Left Join codPlan P On P.plnYear=V.acmYear And P.plnCode=V.acvPlanCode" +
-                        " Where V.acmYear=M.acmYear And V.acmNo=M.acmNo" + x + ")";
-      return w;
+    function fnBuildFind() {
+      var ids = ["DDLBgtDep", "DDLWorkDep", "DDLMonth", "TBStaff", "TBMemo", "TBMoney", "DDLAccKind", "DDLBgtSource",
+                 "DDLWorkUnit", "DDLPlan", "DDLOul", "TBAcvMemo", "TBacvMoney"], q = "", s;
+      for (var i = 0; i < ids.length; i++)
+        if ((s = fnV(ids[i])) != "") q += "&" + ids[i] + "=" + encodeURIComponent(s);
+      return q == "" ? "" : "stageflag=" + encodeURIComponent("<%= strStageFlag %>") + q;
     }
     function fnOK() {
-      var w = fnBuildWhere();
+      var w = fnBuildFind();
       if (window.opener && !window.opener.closed) {
         window.opener.document.getElementById("TBFindSql").value = w;
         window.opener.__doPostBack("BtnSearch", "");

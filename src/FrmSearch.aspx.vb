@@ -74,15 +74,54 @@ Partial Class FrmSearch
 
 #Region "最細更新事件"
     Protected Sub DDLPlan_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DDLPlan.SelectedIndexChanged
-        Dim strCodeVer, strOulCode As String
-        ' The current outlay selection is reused as the filter for the reloaded list.
-        Dim oulary() As String = DDLOul.SelectedValue.Split(":")
-        If UBound(oulary) = 1 Then
-            strCodeVer = Val(oulary(0)) : strOulCode = oulary(1)
-        End If
+        ' The outlays are reloaded for the chosen plan (every outlay of the year for "......").
         WebDDListFun.SetItems(DDLOul, _
-                       DB.LSBAct.DAT.BasicData.GetOutlayDT(Nothing, intDefYear, CStr(Date.Today), strOulCode, strCodeVer, Nothing, Nothing, 0, ":", True, Nothing, Nothing), "......", , , False)
+                       DB.LSBAct.DAT.BasicData.GetOutlayDT(DDLPlan.SelectedValue, intDefYear, CStr(Date.Today), Nothing, Nothing, Nothing, Nothing, 0, ":", True, Nothing, Nothing), "......", , , False)
 
     End Sub
+#End Region
+
+#Region "查詢條件"
+    ''' <summary>
+    ''' The WHERE fragment, on the opener's main table aliased M, of what the dialog's OK hands the opener in its
+    ''' TBFindSql: the chosen values by control ID, URL-encoded, with the stageflag the opener gave ("" when none
+    ''' is chosen). Each value goes in as a quoted literal or a number; conditions on budget lines look into the
+    ''' visa table of that stage.
+    ''' </summary>
+    Public Shared Function FindWhere(ByVal strFind As String) As String
+        Dim q As Specialized.NameValueCollection = System.Web.HttpUtility.ParseQueryString(strFind & "")
+        Dim strWhere As String = "", strVisa As String = ""
+        If q("DDLBgtDep") <> "" Then strWhere &= " And IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo)=" & SqlText(q("DDLBgtDep"))
+        If q("DDLWorkDep") <> "" Then strWhere &= " And M.acmWorkUnitNo=" & SqlText(q("DDLWorkDep"))
+        If q("DDLMonth") <> "" Then strWhere &= " And M.acmMonth=" & CInt(Val(q("DDLMonth")))
+        If q("TBStaff") <> "" Then strWhere &= " And M.acmWorkUserNo Like " & SqlText("%" & q("TBStaff") & "%")
+        If q("TBMemo") <> "" Then strWhere &= " And M.acmMemo Like " & SqlText("%" & q("TBMemo") & "%")
+        If SqlNum(q("TBMoney")) <> "" Then strWhere &= " And M.acmMoney=" & SqlNum(q("TBMoney"))
+        If q("DDLAccKind") <> "" Then strVisa &= " And P.ackCode=" & SqlText(q("DDLAccKind"))
+        If q("DDLBgtSource") <> "" Then strVisa &= " And P.bgsCode=" & SqlText(q("DDLBgtSource"))
+        If q("DDLWorkUnit") <> "" Then strVisa &= " And P.bizCode=" & SqlText(q("DDLWorkUnit"))
+        If q("DDLPlan") <> "" Then strVisa &= " And V.acvPlanCode=" & SqlText(q("DDLPlan"))
+        Dim oulary() As String = (q("DDLOul") & "").Split(":")
+        If UBound(oulary) = 1 Then strVisa &= " And V.codCodeVer=" & CInt(Val(oulary(0))) & " And V.oulOutlayCode=" & SqlText(oulary(1))
+        If q("TBAcvMemo") <> "" Then strVisa &= " And V.acvMemo Like " & SqlText("%" & q("TBAcvMemo") & "%")
+        If SqlNum(q("TBacvMoney")) <> "" Then strVisa &= " And V.acvMoney=" & SqlNum(q("TBacvMoney"))
+        If strVisa <> "" Then
+            Dim strTable As String = If(q("stageflag") = "1", "actVisa1", If(q("stageflag") = "2", "actVisa2", If(q("stageflag") = "P", "actPayVisa", "actVisa")))
+            strWhere &= " And Exists (Select * From " & strTable & " V Left Join codPlan P On P.plnYear=V.acmYear And P.plnCode=V.acvPlanCode" & _
+                        " Where V.acmYear=M.acmYear And V.acmNo=M.acmNo" & strVisa & ")"
+        End If
+        Return strWhere
+    End Function
+
+    Private Shared Function SqlText(ByVal strVal As String) As String
+        Return "'" & Replace(strVal, "'", "''") & "'"
+    End Function
+
+    ' A money as a number (thousands separators dropped); "" when it is none.
+    Private Shared Function SqlNum(ByVal strVal As String) As String
+        Dim decVal As Decimal
+        If Decimal.TryParse(Replace(strVal & "", ",", ""), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, decVal) Then Return decVal.ToString(Globalization.CultureInfo.InvariantCulture)
+        Return ""
+    End Function
 #End Region
 End Class

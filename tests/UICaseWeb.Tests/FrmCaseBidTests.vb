@@ -108,7 +108,7 @@ Public Class FrmCaseBidTests
         ' The search button opens FrmSearch on the awards' lines; its OK hands the condition back.
         Dim ok = Search(b, Sub(d) d.Fields("TBAcvMemo") = memo)
         Assert.Equal("FrmSearch.aspx?mod=1&stageflag=2", ok.Opened)
-        Assert.Contains("actVisa2", ok.FindSql)
+        Assert.StartsWith("stageflag=2&", ok.FindSql)
         Assert.Equal({no & "|0", no & "|1", no & "|2"}, Rows(b).Select(Function(r) r(2) & "|" & r(9)))
         Assert.Equal(no.ToString(), Current(b))
     End Sub

@@ -64,7 +64,7 @@ Public Class FrmCaseOtherTests
                                d.Fields("TBMemo") = subject : d.Fields("DDLPlan") = "P01" : d.Fields("DDLOul") = "1:2051"
                            End Sub)
         Assert.Equal("FrmSearch.aspx?mod=1&stageflag=P", ok.Opened)
-        Assert.Contains("actPayVisa", ok.FindSql)
+        Assert.StartsWith("stageflag=P&", ok.FindSql)
         Assert.Equal({no.ToString()}, Grid(b).Select(Function(r) r(2)))
         Assert.Equal(no.ToString(), Current(b))
     End Sub

@@ -103,7 +103,7 @@ Public Class FrmCaseSubApplyTests
         ' The search button opens FrmSearch on the re-signs' lines; its OK hands the condition back.
         Dim ok = Search(b, Sub(d) d.Fields("TBAcvMemo") = memo)
         Assert.Equal("FrmSearch.aspx?mod=1&stageflag=1", ok.Opened)
-        Assert.Contains("actVisa1", ok.FindSql)
+        Assert.StartsWith("stageflag=1&", ok.FindSql)
         Assert.Equal({no.ToString()}, Nos(b))
         Assert.Equal(no.ToString(), Current(b))
     End Sub

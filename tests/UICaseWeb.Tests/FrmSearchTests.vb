@@ -36,18 +36,21 @@ Public Class FrmSearchTests
     End Sub
 
     <Fact>
-    Public Sub PlanChangeReloadsTheOutlaysOfTheYearsCodeVersion()
+    Public Sub PlanChangeReloadsThePlansOutlays()
         Dim b = Browser.SignIn(1).Open("/src/FrmSearch.aspx?mod=2")
+        Dim planned = Function(plan As String) Browser.Rows("SELECT DISTINCT codcodever || ':' || ouloutlaycode AS c FROM bgtbudget WHERE bgtyear=@p0 AND plncode=@p1", Year, plan).Select(Function(r) CStr(r("c"))).OrderBy(Function(c) c)
         b.Fields("DDLPlan") = "P02"
         b.PostBack("DDLPlan")
-        Dim inUse = Browser.Rows("SELECT codcodever || ':' || ouloutlaycode AS c FROM codoutlay WHERE @p0 BETWEEN oulbeginyear AND oulendyear", Year).Select(Function(r) CStr(r("c")))
-        Assert.Equal(inUse.OrderBy(Function(c) c), Codes(b, "DDLOul").Skip(1).OrderBy(Function(c) c))
-        Assert.DoesNotContain("0:2050", Codes(b, "DDLOul"))
-        ' A chosen outlay is kept as the filter of the reloaded list, as the page's code does.
+        Assert.Equal(planned("P02"), Codes(b, "DDLOul").Skip(1).OrderBy(Function(c) c))
+        ' A chosen outlay does not narrow the list another plan reloads; "......" lists the outlays in use in the year.
         b.Fields("DDLOul") = "1:2054"
         b.Fields("DDLPlan") = "P01"
         b.PostBack("DDLPlan")
-        Assert.Equal({"", "1:2054"}, Codes(b, "DDLOul"))
+        Assert.Equal(planned("P01"), Codes(b, "DDLOul").Skip(1).OrderBy(Function(c) c))
+        b.Fields("DDLPlan") = ""
+        b.PostBack("DDLPlan")
+        Dim inUse = Browser.Rows("SELECT codcodever || ':' || ouloutlaycode AS c FROM codoutlay WHERE @p0 BETWEEN oulbeginyear AND oulendyear", Year).Select(Function(r) CStr(r("c")))
+        Assert.Equal(inUse.OrderBy(Function(c) c), Codes(b, "DDLOul").Skip(1).OrderBy(Function(c) c))
     End Sub
 
     ''' <summary>Runs the page's own script for its OK button against the chosen values and an opener page.</summary>
@@ -75,8 +78,8 @@ Public Class FrmSearchTests
         b.Fields("DDLOul") = "1:2051"
         Dim r = RunOK(b)
         Assert.Equal("BtnSearch", r.PostBack)
-        Assert.Equal(" And M.acmWorkUnitNo='03' And M.acmMemo Like '%王''s%' And Exists (Select * From actVisa V Left Join codPlan P On P.plnYear=V.acmYear And P.plnCode=V.acvPlanCode" &
-                     " Where V.acmYear=M.acmYear And V.acmNo=M.acmNo And V.acvPlanCode='P01' And V.codCodeVer=1 And V.oulOutlayCode='2051')", r.FindSql)
+        ' The chosen values, not SQL: the opener builds its conditions from them.
+        Assert.Equal("stageflag=&DDLWorkDep=03&TBMemo=%E7%8E%8B's&DDLPlan=P01&DDLOul=1%3A2051", r.FindSql)
         ' Nothing chosen: no condition.
         Assert.Equal("", RunOK(Browser.SignIn(1).Open("/src/FrmSearch.aspx?mod=2")).FindSql)
     End Sub

@@ -117,7 +117,7 @@ Public MustInherit Class PayPageTests
         Dim subject = Tag()
         Dim open = InsertCase("03", Date.Today.Month, 20)
         Browser.Rows("UPDATE actmain SET acmsubmemo=@p2, acmmemo=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, open, subject)
-        b.Fields("TBFindSql") = " And M.acmMemo Like '" & subject & "'"
+        b.Fields("TBFindSql") = "TBMemo=" & subject
         b.PostBack("BtnSearch")
         Assert.Equal(open.ToString(), Current(b))
         Assert.False(Checked(b, "CBAcmUnitPassFlag"))

@@ -64,7 +64,7 @@ Namespace DB.BaseSql.DAT
         ''' Cases of the year with their names, sums of later stages (BidMoney, TmpPayMoney, PayMoney)
         ''' and a pass text, main table aliased M. An argument left at its default does not filter:
         ''' intAcmNo -1, strAcmWordNum Nothing, months 0 (an end month 0 has no upper bound), units
-        ''' Nothing. strWhereTxt is appended to the conditions as it is, strOrderTxt is the order.
+        ''' Nothing. strWhereTxt is appended to the conditions as it is, strOrderTxt is the order (a column and ASC or DESC).
         ''' intStage is the stage level: 0 the case itself (actMain); 1 the cases with their re-signs
         ''' (actMain1), newest first, the re-signs' work unit as MA.assWorkUnitNo; 2 one row per case
         ''' (acmNo1 0) and per re-sign with its bid awards, newest case first (see its SQL).
@@ -133,6 +133,8 @@ Namespace DB.BaseSql.DAT
             If intEMonth > 0 Then strSql &= " AND M.acmMonth<=@p" & lstVals.Add(intEMonth)
             If strWorkUnitNo & "" <> "" Then strSql &= " AND M.acmWorkUnitNo=@p" & lstVals.Add(strWorkUnitNo)
             If strBgtUnitNo & "" <> "" Then strSql &= " AND ISNULL(M.acmBgtUnitNo, M.acmWorkUnitNo)=@p" & lstVals.Add(strBgtUnitNo)
+            ' The order is taken only as a page's sort column and direction ("M.acmMoney DESC"); any other text gives the default order.
+            If Not Text.RegularExpressions.Regex.IsMatch(strOrderTxt & "", "^\w+(\.\w+)? (ASC|DESC)$") Then strOrderTxt = Nothing
             strSql &= " " & strWhereTxt & " ORDER BY " & If(strOrderTxt & "" = "", Choose(intStage + 1, "M.acmNo", "M.acmNo DESC", "M.acmNo DESC, M.acmNo1"), strOrderTxt)
             Return MsDbFun.Query(Nothing, strSql, lstVals.ToArray())
         End Function
