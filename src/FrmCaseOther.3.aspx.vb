@@ -458,9 +458,9 @@ Partial Public Class FrmCaseOther
         Dim sName As String
         sName = Request.QueryString("sName")
         If sName <> Nothing Then
-            ' sName names a session entry that must hold a value, or ToString throws. The entry is
-            ' removed after one read, so a refresh does not pick it up again.
-            TBOtherUnitFlag.Value = Session(sName).ToString
+            ' sName names the session entry the caller filled. The entry is removed after one read,
+            ' so a refresh finds it empty and the page opens without a hand-over.
+            TBOtherUnitFlag.Value = Session(sName) & ""
             Session(sName) = Nothing
             Call SetOtherUnitData()
         End If

@@ -143,6 +143,7 @@ Public Class FrmCaseOtherTests
         Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx")
         b.Fields("CBLRecord$0") = "E001" : b.Fields("CBLRecord$1") = "E002"
         b.Click("BtnSend")
+        Dim handed = b.Url
         Assert.Equal("5,200", b.Fields("UCActMain$TBAcmMoney"))
         Assert.Equal("5200", b.Fields("UCActPayVisa$TBAcvMoney"))
         Assert.False(Disabled(b, "BtnSave"))
@@ -159,6 +160,9 @@ Public Class FrmCaseOtherTests
                      Browser.Rows("SELECT concat_ws(' ', acpextno, acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtlextra WHERE acmyear=@p0 ORDER BY acpextno, apdno", Year).Select(Function(r) CStr(r("x"))))
         ' Handed rows are not listed again.
         Assert.Null(Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx").Doc.DocumentNode.SelectNodes("//input[@type='checkbox']"))
+        ' Opening the hand-over's address again, once its rows were taken, opens the page to browse.
+        b.Open(handed)
+        Assert.Equal((True, False), (Disabled(b, "BtnSave"), Disabled(b, "BtnAdd")))
     End Sub
 
     ' ---- the rules the jobs rest on ----
