@@ -38,6 +38,10 @@ Partial Public Class FrmCaseOther
             strSQLstring = ""
             strIsey = ""
             strDtlDate = ""
+            ' A case passed before keeps its pass date, which the box's tooltip holds as "user｜date".
+            If CBAcmUnitPassFlag.ToolTip.IndexOf("｜") > 0 Then
+                strDtlDate = CBAcmUnitPassFlag.ToolTip.Split("｜")(1)
+            End If
 
 
             '取得同一撥款單多需上傳項目部份已通過日

@@ -107,6 +107,10 @@ Public Class FrmCaseOtherTests
         b.Check("CBAcmUnitPassFlag", False) : b.PostBack("CBAcmUnitPassFlag")
         Assert.Equal("0|0", Vals(CaseRow(no), "acmunitpassflag") & "|" & Vals(Pay(no), "acpunitpassflag"))
         b.Check("CBAcmUnitPassFlag") : b.PostBack("CBAcmUnitPassFlag")
+        ' Saving the case again on a later day keeps the day it was passed.
+        Browser.Rows("UPDATE actmain SET acmunitpassdate=CURRENT_DATE - 10 WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+        Find(b, no).Click("BtnEdit") : b.Click("BtnSave")
+        Assert.Equal(Date.Today.AddDays(-10), CDate(CaseRow(no)("acmunitpassdate")))
         b = Browser.SignIn(5).OpenMenu(Accounting)
         b.Fields("DDLSortDep") = "" : b.PostBack("DDLSortDep")
         Find(b, no)
