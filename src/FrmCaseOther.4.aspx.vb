@@ -417,15 +417,6 @@ Partial Public Class FrmCaseOther
     End Sub
 
     Private Sub CheckBtnFun()
-        With DataGrid1
-            If (.SelectedIndex >= 0) And (.SelectedIndex < .Items.Count) Then
-                If Val(.Items(.SelectedIndex).Cells(10).Text) > 0 Then           '計畫編號 acmNoParent
-                    BtnEdit.Enabled = False
-                    BtnDelete.Enabled = False
-                End If
-            End If
-        End With
-
         If strDefUserLevel <> "" AndAlso CDbl(strDefUserLevel) <= 2.0 Then        'SELECT * FROM sysCode WHERE codeKind='UsrAut'
             BtnAdd.Enabled = True
             BtnEdit.Enabled = True
@@ -464,6 +455,15 @@ Partial Public Class FrmCaseOther
                     End If
             End Select
         End If
+
+        With DataGrid1
+            If (.SelectedIndex >= 0) And (.SelectedIndex < .Items.Count) Then
+                If Val(.Items(.SelectedIndex).Cells(10).Text) > 0 Then           '計畫編號 acmNoParent
+                    BtnEdit.Enabled = False
+                    BtnDelete.Enabled = False
+                End If
+            End If
+        End With
 
         If DataGrid1.Items.Count = 0 Then
             '無資料

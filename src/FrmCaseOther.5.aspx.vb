@@ -350,10 +350,6 @@ Partial Public Class FrmCaseOther
     Private Sub BtnEdit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnEdit.Click
         Dim strChkAccStatusResult As String
 
-        ' This runs before the status becomes "edit", so it applies the previous status. If a
-        ' check below exits, the row links stay as that status left them.
-        DisableGrid1LinkBtn()
-
         If DataGrid1.Items.Count > 0 Then
             ' SelectedIndex is -1 when no row is selected. The upper bound also rejects an index
             ' past the current page's rows.
@@ -385,8 +381,10 @@ Partial Public Class FrmCaseOther
         End If
 
         ' The status becomes "edit" only after the selection, power and account status checks all
-        ' pass.
+        ' pass. It must be set before DisableGrid1LinkBtn, which reads it to disable every row
+        ' link while editing.
         Me.ViewState("strWorkStatus") = "edit"
+        DisableGrid1LinkBtn()
         BtnAddStatus()
 
         LoadDDLData()
@@ -413,6 +411,7 @@ Partial Public Class FrmCaseOther
         If Not objCtrl6 Is Nothing Then objCtrl6.CancelData()
         If Not objCtrl7 Is Nothing Then objCtrl7.CancelData()
         If Not objCtrl8 Is Nothing Then objCtrl8.CancelData()
+        If Not objCtrl9 Is Nothing Then objCtrl9.CancelData()
     End Sub
 
     Private Sub BtnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnSave.Click

@@ -215,6 +215,29 @@ Public Class FrmCaseOtherTests
     End Sub
 
     <Fact>
+    Public Sub APaymentDrawingOnAnotherCaseCannotBeChangedOrDeleted()
+        Dim parent = InsertCase("03", Date.Today.Month, 10, kind:="Case")
+        Dim no = InsertCase("03", Date.Today.Month, 10)
+        Browser.Rows("UPDATE actpayvisa SET acmnoprv=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, no, parent)
+        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
+        Assert.Equal(no.ToString(), Current(b))
+        Assert.True(Disabled(b, "BtnEdit") AndAlso Disabled(b, "BtnDelete"))
+    End Sub
+
+    <Fact>
+    Public Sub WhileEditingNoOtherRowOfTheListCanBeChosen()
+        Browser.Rows("DELETE FROM actmain WHERE acmyear=@p0 AND acmworkunitno='04' AND acmkidnum='Other'", Year)
+        Dim nos = {InsertCase("04", Date.Today.Month, 10, "1"), InsertCase("04", Date.Today.Month, 20, "1")}
+        Dim b = Browser.SignIn(5).OpenMenu(Accounting)
+        b.Fields("DDLSortDep") = "04" : b.PostBack("DDLSortDep")
+        b.PostBack(Grid(b)(1)(0))
+        b.Click("BtnEdit")
+        Assert.Equal(nos(1).ToString(), Current(b))
+        Assert.False(Disabled(b, "BtnSave"))
+        Assert.Equal({"", "V"}, Grid(b).Select(Function(r) r(0)))
+    End Sub
+
+    <Fact>
     Public Sub AccountingAddingACaseApprovesItAndTheUnitPassOnBehalf()
         Dim b = Browser.SignIn(5).OpenMenu(Accounting)
         ' Its own unit has no budget: choosing the work unit moves the budget unit and the staff list with it.
