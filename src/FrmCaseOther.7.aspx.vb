@@ -42,8 +42,8 @@ Partial Public Class FrmCaseOther
 
             If strSentFlag = "1" Then
                 ' Only cases already sent (strSentFlag "1") have their accounting visa data
-                ' removed here. This call gets no connection or transaction from this method.
-                PayVisaToAccData.DeleteAccVisaData(intDefYear, objCtrl1.GetAcmNo, 0, 0, intDefYear, 1, 0, 0, Nothing, Nothing, Nothing)
+                ' removed here, within this method's transaction, so a failed edit keeps them.
+                PayVisaToAccData.DeleteAccVisaData(intDefYear, objCtrl1.GetAcmNo, 0, 0, intDefYear, 1, 0, 0, sqlCmd, sqlCn, sqlTrans)
             End If
 
             ' objCtrl1 and objCtrl2 are saved every time, and the others may be Nothing. objCtrl5,
