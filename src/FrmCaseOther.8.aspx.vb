@@ -132,29 +132,29 @@ Partial Public Class FrmCaseOther
 
         strKindNum = LCase(strDefKidNum)
 
-        ' strDefKidNum is compared without regard to case. Any value other than Extra, Travel
-        ' or STrl leaves strSQL empty, and no statement runs.
+        ' strDefKidNum is compared without regard to case. Any value other than Extra, the travel
+        ' kinds (Travel, Trl1, Trl2) or STrl leaves strSQL empty, and no statement runs.
         If (strKindNum = LCase("Extra")) Then
             ' Detail rows now linked to this payment are unlinked first, then only the listed
             ' keys are linked. Running the two statements in the other order would make the
             ' clearing undo the new links.
             strSQL = " Update actPayDtlExtra Set acmNo= Null, acmNo1=Null, acpPayYear=Null, acpPayNo=Null" & vbCrLf & "                   Where acmYear=" & CStr(parAcmYear) & " And  acmNo=" & CStr(parAcmNo) & " And acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                        And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
-            ' When parUpdateFlag is False the rows are only unlinked.
-            If parUpdateFlag Then
+            ' When parUpdateFlag is False, or no key is listed, the rows are only unlinked.
+            If parUpdateFlag AndAlso lstUnitKeys.Count > 0 Then
                 strSQL = strSQL & "; Update actPayDtlExtra Set acmNo=" & CStr(parAcmNo) & ", acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                       , acpPayYear=" & parAcpPayYear & ", acpPayNo=" & parAcpPayNo & vbCrLf _
                     & "                   Where acmYear=" & CStr(parAcmYear) & " And acpExtNo In (" & strUnitKeyParams & ")"
             End If
 
-        ElseIf (strKindNum = LCase("Travel")) Then
+        ElseIf (strKindNum = LCase("Travel") OrElse strKindNum = LCase("Trl1") OrElse strKindNum = LCase("Trl2")) Then
             strSQL = " Update actPayDtlTrl Set acmNo= Null, acvNo=Null, acmNo1=Null, acvNo1=Null, acpPayYear=Null, acpPayNo=Null, acvSubNo=Null " & vbCrLf & "                   Where acmYear=" & CStr(parAcmYear) & " And  acmNo=" & CStr(parAcmNo) & " And acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                        And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
-            If parUpdateFlag Then
-                strSQL = strSQL & "; Update actPayDtlExtraTrl Set acmNo=" & CStr(parAcmNo) & ", acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                       , acpPayYear=" & parAcpPayYear & ", acpPayNo=" & parAcpPayNo & vbCrLf _
+            If parUpdateFlag AndAlso lstUnitKeys.Count > 0 Then
+                strSQL = strSQL & "; Update actPayDtlTrl Set acmNo=" & CStr(parAcmNo) & ", acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                       , acpPayYear=" & parAcpPayYear & ", acpPayNo=" & parAcpPayNo & vbCrLf _
                     & "                   Where acmYear=" & CStr(parAcmYear) & " And acpExtNo In (" & strUnitKeyParams & ")"
             End If
 
         ElseIf (strKindNum = LCase("STrl")) Then
             strSQL = " Update actPayDtlExtraTrl Set acmNo= Null, acmNo1=Null, acpPayYear=Null, acpPayNo=Null" & vbCrLf & "                   Where acmYear=" & CStr(parAcmYear) & " And  acmNo=" & CStr(parAcmNo) & " And acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                        And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
-            If parUpdateFlag Then
+            If parUpdateFlag AndAlso lstUnitKeys.Count > 0 Then
                 strSQL = strSQL & "; Update actPayDtlExtraTrl Set acmNo=" & CStr(parAcmNo) & ", acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                       , acpPayYear=" & parAcpPayYear & " , acpPayNo=" & parAcpPayNo & vbCrLf & "                   Where acmYear=" & CStr(parAcmYear) & " And acpExtNo In (" & strUnitKeyParams & ")"
             End If
 
@@ -163,8 +163,8 @@ Partial Public Class FrmCaseOther
         ' only when some SQL was built.
         If strSQL <> Nothing Then
             ' True means the connection and transaction were created here, so this method
-            ' commits, rolls back and disposes them. Otherwise the caller owns them, and
-            ' errors are rethrown to it.
+            ' commits, rolls back and disposes them. Otherwise the caller owns them. Either way
+            ' errors are rethrown to the caller.
             blnChkTrn = CheckConnection(parSqlCm, parSqlTrans, parSqlCn)
             With parSqlCm
                 .CommandText = strSQL
@@ -187,9 +187,8 @@ Partial Public Class FrmCaseOther
             Catch ex As Exception
                 If blnChkTrn Then
                     parSqlTrans.Rollback()
-                Else
-                    Throw ex
                 End If
+                Throw ex
             Finally
                 If blnChkTrn Then
                     parSqlCm.Dispose()
