@@ -122,9 +122,10 @@ Partial Public Class FrmCaseOther
         Else
             CBSecrearyFlag.Checked = False
         End If
-        ' The tooltip stores the approver as user name, then the full-width "｜", then date and
-        ' time. SetCBStatus splits it back apart on that separator.
-        CBSecrearyFlag.ToolTip = parUserName & "｜" & parDateTime
+        ' The tooltip stores the approver of a confirmed record as user name, then the full-width
+        ' "｜", then date and time. SetCBStatus splits it back apart on that separator; an
+        ' unconfirmed record leaves it empty, so a tick stamps the login user and time.
+        CBSecrearyFlag.ToolTip = IIf(parQuot = "1", parUserName & "｜" & parDateTime, "")
     End Sub
     ''' <summary>
     ''' A checked box with an empty tooltip is stamped with the login user and the current time.

@@ -182,7 +182,7 @@ Partial Public Class FrmCaseOther
             .strCtrlDefUserName = strDefUserName                 '人員人員姓名，新增時為登入者人員統一姓名，修改時為案件人員姓名
             .strCtrlTeamNo = strDefTeamNo                        '人員組別，新增時為登入者組別，修改時為案件組別
             .strCtrlLoginUserNo = strLoginUserNo                 '登入者人員統一編號
-            .strCtrlLoginUserName = strDefUserName               '登入者人員姓名
+            .strCtrlLoginUserName = strLoginUserName             '登入者人員姓名
             .strCtrlLoginDepNo = strLoginDepNo                   '登入者所屬單位
             .strCtrlCateGrpFlag = strCateGrpFlag                 '類別組合共用
 
@@ -191,7 +191,7 @@ Partial Public Class FrmCaseOther
                 .strCtrlAutoPrePayFlag = IIf(objCtrl.Checked, "1", "0") '自動計算代收付
             End If
             If strShowPassFlag = "1" Then
-                .strShowByPassFlag = "display:black"     '是否現實投資執行中動態紀錄(TRUE=顯示)
+                .strShowByPassFlag = "display:block"     '是否現實投資執行中動態紀錄(TRUE=顯示)
             End If
             .strCtrlEnableMarkDate = strEnableMarkDate       '可編輯各項文件送出日及核銷專用公文辦理日
             .strCtrlEnableWorkUserName = strEnableWorkUserName
