@@ -107,6 +107,10 @@ Public Class FrmCaseOtherTests
         b.Check("CBAcmUnitPassFlag", False) : b.PostBack("CBAcmUnitPassFlag")
         Assert.Equal("0|0", Vals(CaseRow(no), "acmunitpassflag") & "|" & Vals(Pay(no), "acpunitpassflag"))
         b.Check("CBAcmUnitPassFlag") : b.PostBack("CBAcmUnitPassFlag")
+        ' Saving the case again on a later day keeps the day it was passed.
+        Browser.Rows("UPDATE actmain SET acmunitpassdate=CURRENT_DATE - 10 WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+        Find(b, no).Click("BtnEdit") : b.Click("BtnSave")
+        Assert.Equal(Date.Today.AddDays(-10), CDate(CaseRow(no)("acmunitpassdate")))
         b = Browser.SignIn(5).OpenMenu(Accounting)
         b.Fields("DDLSortDep") = "" : b.PostBack("DDLSortDep")
         Find(b, no)
@@ -143,6 +147,7 @@ Public Class FrmCaseOtherTests
         Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx")
         b.Fields("CBLRecord$0") = "E001" : b.Fields("CBLRecord$1") = "E002"
         b.Click("BtnSend")
+        Dim handed = b.Url
         Assert.Equal("5,200", b.Fields("UCActMain$TBAcmMoney"))
         Assert.Equal("5200", b.Fields("UCActPayVisa$TBAcvMoney"))
         Assert.False(Disabled(b, "BtnSave"))
@@ -159,6 +164,9 @@ Public Class FrmCaseOtherTests
                      Browser.Rows("SELECT concat_ws(' ', acpextno, acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtlextra WHERE acmyear=@p0 ORDER BY acpextno, apdno", Year).Select(Function(r) CStr(r("x"))))
         ' Handed rows are not listed again.
         Assert.Null(Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx").Doc.DocumentNode.SelectNodes("//input[@type='checkbox']"))
+        ' Opening the hand-over's address again, once its rows were taken, opens the page to browse.
+        b.Open(handed)
+        Assert.Equal((True, False), (Disabled(b, "BtnSave"), Disabled(b, "BtnAdd")))
     End Sub
 
     ' ---- the rules the jobs rest on ----
@@ -204,6 +212,29 @@ Public Class FrmCaseOtherTests
         Browser.Rows("UPDATE actpayvisa SET acvbgtdepcode='03' WHERE acmyear=@p0 AND acmno=@p1", Year, no)
         b.Click("BtnEdit")
         Assert.False(Disabled(b, "BtnSave"))
+    End Sub
+
+    <Fact>
+    Public Sub APaymentDrawingOnAnotherCaseCannotBeChangedOrDeleted()
+        Dim parent = InsertCase("03", Date.Today.Month, 10, kind:="Case")
+        Dim no = InsertCase("03", Date.Today.Month, 10)
+        Browser.Rows("UPDATE actpayvisa SET acmnoprv=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, no, parent)
+        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
+        Assert.Equal(no.ToString(), Current(b))
+        Assert.True(Disabled(b, "BtnEdit") AndAlso Disabled(b, "BtnDelete"))
+    End Sub
+
+    <Fact>
+    Public Sub WhileEditingNoOtherRowOfTheListCanBeChosen()
+        Browser.Rows("DELETE FROM actmain WHERE acmyear=@p0 AND acmworkunitno='04' AND acmkidnum='Other'", Year)
+        Dim nos = {InsertCase("04", Date.Today.Month, 10, "1"), InsertCase("04", Date.Today.Month, 20, "1")}
+        Dim b = Browser.SignIn(5).OpenMenu(Accounting)
+        b.Fields("DDLSortDep") = "04" : b.PostBack("DDLSortDep")
+        b.PostBack(Grid(b)(1)(0))
+        b.Click("BtnEdit")
+        Assert.Equal(nos(1).ToString(), Current(b))
+        Assert.False(Disabled(b, "BtnSave"))
+        Assert.Equal({"", "V"}, Grid(b).Select(Function(r) r(0)))
     End Sub
 
     <Fact>
