@@ -156,13 +156,10 @@ Partial Public Class FrmCaseApply
                     If strErrMsg <> "" Then strErrMsg += vbCrLf
                     intCnt = intCnt + 1
                     strErrMsg += intCnt & ".補原動支承辦單位(" & dtTmp.Rows(0).Item("WorkDepName") & "" & ") 和此筆補簽的承辦單位不同，請重新輸入。"
-                ElseIf strWorkDepDef <> "" Then
-
-                    If (dtTmp.Rows(0).Item("acmBgtUnitNo") & "") <> strWorkDepDef Then
-                        If strErrMsg <> "" Then strErrMsg += vbCrLf
-                        intCnt = intCnt + 1
-                        strErrMsg += intCnt & ".補原動支預算單位(" & dtTmp.Rows(0).Item("BgtDepName") & "" & ") 和此筆補簽的預算單位不同，請重新輸入。"
-                    End If
+                ElseIf strWorkDepDef <> "" AndAlso (dtTmp.Rows(0).Item("acmBgtUnitNo") & "") <> strWorkDepDef Then
+                    If strErrMsg <> "" Then strErrMsg += vbCrLf
+                    intCnt = intCnt + 1
+                    strErrMsg += intCnt & ".補原動支預算單位(" & dtTmp.Rows(0).Item("BgtDepName") & "" & ") 和此筆補簽的預算單位不同，請重新輸入。"
                 Else
                     TBAcmTopWordNum.ToolTip = dtTmp.Rows(0).Item("acmTopWordNum")
                     objCtrl = DirectCast(FindControl("TBAcmNoPrv"), TextBox)

@@ -250,6 +250,8 @@ Public Class FrmCaseApplyTests
         Dim no = AddCase(b, Tag(), 200, Sub(x) x.Fields("TBAcmTopWordNum") = priorWord)
         Assert.Equal(priorWord & "|" & priorWord, Vals(CaseRow(no), "acmtopwordnum", "acmsourwordnum"))
         Assert.Equal(prior.ToString(), Vals(Row("SELECT acmnoprv FROM actvisa WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acmnoprv"))
+        ' The prior case's number shows beside its word number.
+        Assert.Equal(prior.ToString(), Value(b, "TBAcmNoPrv"))
         Assert.True(Checked(b, "CBAddVisa"))
     End Sub
 
