@@ -268,10 +268,11 @@ Partial Public Class FrmCaseApply
             UpdateAcmReadyFlag()
             UpdateEditData = "Y"
         Catch e As Exception
-            ' The message is shown before the rollback, and the caller gets "N". The Finally block
-            ' closes the connection on every path.
+            ' The message is shown before the rollback, and the caller gets "N". A failure after the
+            ' commit (approval step, ready flag) finds tx already completed, so only an open tx is
+            ' rolled back. The Finally block closes the connection on every path.
             ToolsFun.WebMsgFun.Show(e.Message())
-            tx.Rollback()
+            If tx.Connection IsNot Nothing Then tx.Rollback()
             UpdateEditData = "N"
         Finally
             cmd.Dispose()

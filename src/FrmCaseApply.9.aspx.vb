@@ -293,9 +293,11 @@ Partial Public Class FrmCaseApply
 
             Return "Y"
         Catch ex As Exception
-            ' The message is shown before the rollback is attempted.
+            ' The message is shown before the rollback. A failure after the commit (approval step,
+            ' word-number check, transfer update) finds trs already completed, so only an open trs
+            ' is rolled back.
             WebMsgFun.Show(ex.Message)
-            trs.Rollback()
+            If trs.Connection IsNot Nothing Then trs.Rollback()
             Return "N"
         Finally
             cmdChild.Dispose()
