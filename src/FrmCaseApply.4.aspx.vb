@@ -460,7 +460,7 @@ Partial Class FrmCaseApply
                             DataGrid1.DataBind()
                             ShowGridSelectData(.Rows(intCount))
                             If Not objCtrl2 Is Nothing Then
-                                objCtrl2.SetDefAcmNo = .Rows(0)("acmNo")
+                                objCtrl2.SetDefAcmNo = .Rows(intCount)("acmNo")
                             End If
                             Exit For
                         End If
@@ -472,7 +472,7 @@ Partial Class FrmCaseApply
                             DataGrid1.DataBind()
                             ShowGridSelectData(.Rows(intCount))
                             If Not objCtrl2 Is Nothing Then
-                                objCtrl2.SetDefAcmNo = .Rows(0)("acmNo")
+                                objCtrl2.SetDefAcmNo = .Rows(intCount)("acmNo")
                             End If
                             Exit For
                         End If
