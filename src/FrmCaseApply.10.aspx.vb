@@ -140,13 +140,13 @@ Partial Public Class FrmCaseApply
             Me.DataGrid1.DataSource = TmpTable1
             If parRecIndex >= 0 AndAlso parRecIndex <= Me.DataGrid1.Items.Count - 1 Then
                 Me.DataGrid1.SelectedIndex = parRecIndex
-                If parPageIndex > Me.DataGrid1.PageCount - 1 Then
+                If parPageIndex <= Me.DataGrid1.PageCount - 1 Then
                     Me.DataGrid1.CurrentPageIndex = parPageIndex
                 Else
                     Me.DataGrid1.CurrentPageIndex = Me.DataGrid1.PageCount - 1
                 End If
             Else
-                If parPageIndex > Me.DataGrid1.PageCount - 1 Then
+                If parPageIndex <= Me.DataGrid1.PageCount - 1 Then
                     Me.DataGrid1.CurrentPageIndex = parPageIndex
                 Else
                     Me.DataGrid1.CurrentPageIndex = Me.DataGrid1.PageCount - 1
