@@ -363,7 +363,7 @@ Partial Public Class FrmCaseApply
 #End Region
     ''' <summary>
     ''' The tooltip is stored as "name｜datetime", so name "A" and time "T" give "A｜T". With an empty
-    ''' name, only the date time is stored.
+    ''' name the date time keeps its separator ("｜T"); with no date time only the name is stored.
     ''' </summary>
     Private Sub SetQuotFlag(ByRef parQuot As String, ByRef parUserName As String, ByRef parDateTime As String, ByRef parPassMemo As String, ByRef parPassMoney As Double)
         '顯示代收人與日期時間 
@@ -371,7 +371,7 @@ Partial Public Class FrmCaseApply
         If parQuot = "1" Then
             CBSecrearyFlag.Checked = True
             CBSecrearyFlag.ToolTip = parUserName & ""
-            If CBSecrearyFlag.ToolTip <> "" And parDateTime <> "" Then CBSecrearyFlag.ToolTip &= "｜" & parDateTime Else CBSecrearyFlag.ToolTip &= parDateTime
+            If parDateTime <> "" Then CBSecrearyFlag.ToolTip &= "｜" & parDateTime
         Else
             CBSecrearyFlag.Checked = False
             CBSecrearyFlag.ToolTip = ""
@@ -394,9 +394,9 @@ Partial Public Class FrmCaseApply
                 ' The current time is converted to a string using the current culture.
                 parDateTime = Date.Now
             Else
-                ' The separator must come after position 0. Without one, the whole tooltip becomes
-                ' the user name and the time is left empty.
-                If CBSecrearyFlag.ToolTip.IndexOf("｜") > 0 Then    '代表上方已有代收人與日期
+                ' A separator at position 0 means an empty user name. Without one, the whole
+                ' tooltip is the user name and the time is left empty.
+                If CBSecrearyFlag.ToolTip.IndexOf("｜") >= 0 Then    '代表上方已有代收人與日期
                     Dim strssary() As String
                     ' Only the first two pieces are used, and any further "｜" parts are dropped.
                     strssary = CBSecrearyFlag.ToolTip.Split("｜"c)
