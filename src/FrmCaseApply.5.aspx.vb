@@ -591,7 +591,7 @@ Partial Class FrmCaseApply
         Dim lvDdl As DropDownList
         lvDdl = CType(FindControl("DDLStaffName"), DropDownList)
         If Not lvDdl Is Nothing Then
-            lvDdl.Enabled = True
+            lvDdl.Enabled = False
         End If
 
         Dim lvTb As TextBox
