@@ -37,13 +37,14 @@ Partial Public Class FrmCaseApply
         If Not Me.PreviousPage Is Nothing Then
             Try
                 ' Builds "acmno=..&acmmoney=..&acmTrlNo=..&acmMemo=..", the format
-                ' SetOtherUnitData splits on "&" and "=". Commas are stripped before Val, so
-                ' "1,250" becomes 1250 and an empty box gives 0.
+                ' SetOtherUnitData splits on "&" and "=", so the number and memo texts are
+                ' URL-encoded. Commas are stripped before Val, so "1,250" becomes 1250 and an empty
+                ' box gives 0.
                 TBOtherUnitFlag.Value = "acmno=" + _
-                    CType(Me.PreviousPage.FindControl("txt_acmNo"), System.Web.UI.WebControls.TextBox).Text + _
+                    HttpUtility.UrlEncode(CType(Me.PreviousPage.FindControl("txt_acmNo"), System.Web.UI.WebControls.TextBox).Text) + _
                     "&acmmoney=" + CStr(Val(Replace(CType(Me.PreviousPage.FindControl("txt_TotalMoney"), System.Web.UI.WebControls.TextBox).Text, ",", "") & "")) + _
                     "&acmTrlNo=" + CStr(Val(Replace(CType(Me.PreviousPage.FindControl("txt_acmTrlNo"), System.Web.UI.WebControls.TextBox).Text, ",", "") & "")) + _
-                    "&acmMemo=" + CType(Me.PreviousPage.FindControl("txt_acmTrlMemo"), System.Web.UI.WebControls.TextBox).Text
+                    "&acmMemo=" + HttpUtility.UrlEncode(CType(Me.PreviousPage.FindControl("txt_acmTrlMemo"), System.Web.UI.WebControls.TextBox).Text)
                 SetOtherUnitData()
             Catch ex As Exception
                 ' If any field is missing on the earlier page, FindControl returns Nothing and the
@@ -77,7 +78,7 @@ Partial Public Class FrmCaseApply
                     ElseIf LCase(Split(strFlag(mintI), "=")(0)) = LCase("acmTrlNo") Then
                         intUnitTrlNo = CInt(Split(strFlag(mintI), "=")(1))
                     ElseIf LCase(Split(strFlag(mintI), "=")(0)) = LCase("acmMemo") Then
-                        strUnitAcmMemo = CStr(Split(strFlag(mintI), "=")(1))
+                        strUnitAcmMemo = HttpUtility.UrlDecode(Split(strFlag(mintI), "=")(1))
                     End If
                 Next
                 ' No item named acmyear is written by GetOtherUnitData, so the year normally falls
