@@ -341,7 +341,7 @@ Partial Class FrmCaseApply
                     strWorkDepNo = objCtrl2.GetBgtDep
 
                     With obj
-                        ToolsFun.WebDDListFun.SetItems(obj, DB.BasicData.DAT.BasicData.GetStaffDataForDDL(1, strWorkDepNo), , , True)
+                        ToolsFun.WebDDListFun.SetItems(obj, DB.BasicData.DAT.BasicData.GetStaffDataForDDL(1, strWorkDepNo), , , True, True)
                         If Me.ViewState("strWorkStatus") = "add" Then
                             .SelectedIndex = ToolsFun.WebDDListFun.FindIdx(.Items, strDefUserNo)
                             objWebCtrl = CType(FindControl("TBTel"), TextBox)
@@ -357,7 +357,7 @@ Partial Class FrmCaseApply
                 Case "5"  '待分攤
                     '只能顯示在案件上所登錄承辦單位之人員清單，不可變換，但可以再從人員清單上變更人員
                     With obj
-                        ToolsFun.WebDDListFun.SetItems(obj, DB.BasicData.DAT.BasicData.GetStaffDataForDDL(1, strDefDepNo), , , True)
+                        ToolsFun.WebDDListFun.SetItems(obj, DB.BasicData.DAT.BasicData.GetStaffDataForDDL(1, strDefDepNo), , , True, True)
                         If Me.ViewState("strWorkStatus") = "add" Then
                             .SelectedIndex = ToolsFun.WebDDListFun.FindIdx(.Items, strDefUserNo)
                             objWebCtrl = CType(FindControl("TBTel"), TextBox)

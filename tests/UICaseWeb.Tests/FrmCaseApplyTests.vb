@@ -269,6 +269,18 @@ Public Class FrmCaseApplyTests
     End Sub
 
     <Fact>
+    Public Sub TheUnitSupervisorEditingACaseKeepsItsStaffMember()
+        Dim no = AddCase(Browser.SignIn(2).OpenMenu(Clerk), Tag(), 100)
+        Dim b = Browser.SignIn(3).OpenMenu(Supervisor)
+        Find(b, no)
+        b.Click("BtnEdit")
+        Dim subject = Tag()
+        b.Fields("TBAcmSubMemo") = subject
+        b.Click("BtnSave")
+        Assert.Equal(subject & "|A002", Vals(CaseRow(no), "acmsubmemo", "acmempno"))
+    End Sub
+
+    <Fact>
     Public Sub AnApprovedPaidOrLockedCaseCannotBeEditedOrDeletedByTheClerk()
         Dim approved = InsertCase("03", Date.Today.Month, 10, unitPass:="1")
         Dim paid = InsertCase("03", Date.Today.Month, 20)
