@@ -203,7 +203,7 @@ Partial Public Class FrmCaseApply
             ' gives 1234567, not 1. The old budget department is passed only when it differs from
             ' the DDLWorkDep choice, otherwise Nothing. Passing tx puts the main record in the
             ' same unit of work.
-            BaseAct.EditActMainData(intDefYear, Trim(TBAcmWordNum.ToolTip), strDefKidNum, strYear, strMon, ActMarkDate, Nothing, 0, 0, 0, IIf(strPreBgtDep = DDLWorkDep.SelectedValue, Nothing, strPreBgtDep), Nothing, Nothing, TBAcmWordNum.Text, strAcmWordSubNum, TBAcmTopWordNum.Text, TBAcmTopWordNum.Text, strAcmMarkDate, strDefTeamNo, strLoginDepNo, Nothing, strLoginUserNo, DDLWorkDep.SelectedValue, Nothing, TBEmpName.Text, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Val(Replace(TBAcmMoney.Text, ",", "")), strAcmMemo_New, strAcmSubMemo, 0, Nothing, 0, strAcmDocFlag, strAcmAllowanceFlag, strAcmSeparateFlag, strPayName, 0, Nothing, Nothing, Nothing, Now, strLoginUserName, IIf(CBAccPassFlag.Checked, "1", "0"), Nothing, Nothing, strLoginUserName, Nothing, Nothing, Nothing, 0, Nothing, strStaffName, IIf(CBAcmUnitPassFlag.Checked, "1", "0"), Nothing, strBgtCode, strBgtNo, -1, Nothing, tx, Nothing, strAcmEPayment, strAcpAutoTempPay, Nothing, strAcpVisaKind, strAcmCaseKind, strAcpProdMethod, Format(Now, "yyyy/MM/dd HH:m:ss"), strAcpAutoBid, intAcpPayHour, strAcpReturnDate, Nothing, strAcpPrePayDate, strAcpApplyDepCode, strAcpApplyUserName, strAcmCateGrpFlag, Nothing, strAcmSelfProdFlag, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            BaseAct.EditActMainData(intDefYear, Trim(TBAcmWordNum.ToolTip), strDefKidNum, strYear, strMon, ActMarkDate, Nothing, 0, 0, 0, IIf(strPreBgtDep = DDLWorkDep.SelectedValue, Nothing, strPreBgtDep), Nothing, Nothing, TBAcmWordNum.Text, strAcmWordSubNum, TBAcmTopWordNum.Text, TBAcmTopWordNum.Text, strAcmMarkDate, strDefTeamNo, strLoginDepNo, Nothing, strLoginUserNo, DDLWorkDep.SelectedValue, Nothing, TBEmpName.Text, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Val(Replace(TBAcmMoney.Text, ",", "")), strAcmMemo_New, strAcmSubMemo, 0, Nothing, 0, strAcmDocFlag, strAcmAllowanceFlag, strAcmSeparateFlag, strPayName, 0, Nothing, Nothing, Nothing, Now, strLoginUserName, IIf(CBAccPassFlag.Checked, "1", "0"), Nothing, Nothing, strLoginUserName, Nothing, Nothing, Nothing, 0, Nothing, strStaffName, IIf(CBAcmUnitPassFlag.Checked, "1", "0"), Nothing, strBgtCode, strBgtNo, -1, Nothing, tx, Nothing, strAcmEPayment, strAcpAutoTempPay, Nothing, strAcpVisaKind, strAcmCaseKind, strAcpProdMethod, Format(Now, "yyyy/MM/dd HH:mm:ss"), strAcpAutoBid, intAcpPayHour, strAcpReturnDate, Nothing, strAcpPrePayDate, strAcpApplyDepCode, strAcpApplyUserName, strAcmCateGrpFlag, Nothing, strAcmSelfProdFlag, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' Each section control that exists on this page saves inside the same transaction,
             ' after the main record.
             If Not objCtrl1 Is Nothing Then
@@ -268,10 +268,11 @@ Partial Public Class FrmCaseApply
             UpdateAcmReadyFlag()
             UpdateEditData = "Y"
         Catch e As Exception
-            ' The message is shown before the rollback, and the caller gets "N". The Finally block
-            ' closes the connection on every path.
+            ' The message is shown before the rollback, and the caller gets "N". A failure after the
+            ' commit (approval step, ready flag) finds tx already completed, so only an open tx is
+            ' rolled back. The Finally block closes the connection on every path.
             ToolsFun.WebMsgFun.Show(e.Message())
-            tx.Rollback()
+            If tx.Connection IsNot Nothing Then tx.Rollback()
             UpdateEditData = "N"
         Finally
             cmd.Dispose()

@@ -250,6 +250,8 @@ Public Class FrmCaseApplyTests
         Dim no = AddCase(b, Tag(), 200, Sub(x) x.Fields("TBAcmTopWordNum") = priorWord)
         Assert.Equal(priorWord & "|" & priorWord, Vals(CaseRow(no), "acmtopwordnum", "acmsourwordnum"))
         Assert.Equal(prior.ToString(), Vals(Row("SELECT acmnoprv FROM actvisa WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acmnoprv"))
+        ' The prior case's number shows beside its word number.
+        Assert.Equal(prior.ToString(), Value(b, "TBAcmNoPrv"))
         Assert.True(Checked(b, "CBAddVisa"))
     End Sub
 
@@ -264,6 +266,18 @@ Public Class FrmCaseApplyTests
         b.Click("BtnSave")
         Assert.Equal((0, 0, 1, 1), (Rows("actmain2", no), Rows("actvisa2", no), Rows("actpay", no), Rows("actpayvisa", no)))
         Assert.Equal("0|1", Vals(CaseRow(no), "acmautobidflag", "acmautoprepayflag"))
+    End Sub
+
+    <Fact>
+    Public Sub TheUnitSupervisorEditingACaseKeepsItsStaffMember()
+        Dim no = AddCase(Browser.SignIn(2).OpenMenu(Clerk), Tag(), 100)
+        Dim b = Browser.SignIn(3).OpenMenu(Supervisor)
+        Find(b, no)
+        b.Click("BtnEdit")
+        Dim subject = Tag()
+        b.Fields("TBAcmSubMemo") = subject
+        b.Click("BtnSave")
+        Assert.Equal(subject & "|A002", Vals(CaseRow(no), "acmsubmemo", "acmempno"))
     End Sub
 
     <Fact>
