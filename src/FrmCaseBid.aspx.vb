@@ -633,7 +633,7 @@ Public Class FrmCaseBid
 
         '正整數的值, 是指某一種類的經費中, 政風 與非政風辦公用品
         If strDefKidNumNot <> Nothing Then
-            If dt.Rows.Count > 0 Then dt = dt.Select("  ISNULL(acmKidNum,'')  NOT IN ('" & strDefKidNumNot.Replace(",", "','") & "')").CopyToDataTable
+            If dt.Rows.Count > 0 Then dt = New DataView(dt, "  ISNULL(acmKidNum,'')  NOT IN ('" & strDefKidNumNot.Replace(",", "','") & "')", "", DataViewRowState.CurrentRows).ToTable
         End If
         Return dt
     End Function

@@ -87,6 +87,11 @@ Public Class FrmCaseBidTests
         Assert.Contains(jan.ToString(), Rows(b).Select(Function(r) r(2)))
         Assert.DoesNotContain(feb.ToString(), Rows(b).Select(Function(r) r(2)))
         Assert.DoesNotContain(nos(10).ToString(), Rows(b).Select(Function(r) r(2)))
+        ' An entry that leaves a kind out lists nothing where a unit has only cases of that kind (the office's own unit).
+        Browser.Rows("INSERT INTO sysmenu (pk_mnuno, mnuname, mnualias, mnuurl, mnumode) VALUES (62, '決標會計室結案(不含採購)', '決標', 'FrmCaseBid.aspx', 'mod=2&AcmKidNumNot=Prod') ON CONFLICT DO NOTHING")
+        Browser.Rows("UPDATE actmain SET acmkidnum='Prod' WHERE acmyear=@p0 AND acmno=@p1", Year, InsertCase(80, unit:="02"))
+        b = Browser.SignIn(5).OpenMenu("決標會計室結案(不含採購)")
+        Assert.Equal(("02", 0), (b.Fields("DDLSortDep"), Count(b)))
     End Sub
 
     <Fact>
