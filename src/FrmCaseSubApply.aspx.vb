@@ -1251,13 +1251,16 @@ Public Class FrmCaseSubApply
 
     Private Sub BtnAdd_Click(sender As Object, e As EventArgs) Handles BtnAdd.Click
 
-        Dim intPreAcmNo As Integer = IIf(IsNumeric(TBAcmWordNum.ToolTip) = True, Integer.Parse(TBAcmWordNum.ToolTip), 0)
+        Dim intPreAcmNo As Integer = IIf(IsNumeric(TBAcmWordNum.ToolTip) = True, Val(TBAcmWordNum.ToolTip), 0)
         If intPreAcmNo > 0 Then
             Dim result = VerifyRule01(Sys.BusinessLayer.Info.SysSessions.default_Year, intPreAcmNo)
             If Not result Then
                 ToolsFun.WebMsgFun.Show("此筆動支不可進行再簽。原因為決標或報支階段已經有資料存在。")
                 Exit Sub
             End If
+        Else
+            ToolsFun.WebMsgFun.Show("請點選一筆資料。")
+            Exit Sub
         End If
 
         ViewState("strWorkStatus") = "add"

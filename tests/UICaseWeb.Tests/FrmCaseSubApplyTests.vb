@@ -140,6 +140,12 @@ Public Class FrmCaseSubApplyTests
         Assert.Equal({"此筆動支不可進行再簽。原因為決標或報支階段已經有資料存在。"}, b.Alerts())
         Assert.True(Disabled(b, "BtnSave"))
         Assert.Equal(0, SubRows("actmain1", bid, 1))
+        ' With no case listed (the accounting office's own unit) there is nothing to add a re-sign to.
+        b = Browser.SignIn(5).OpenMenu(Accounting)
+        Assert.Equal(0, Count(b))
+        b.Click("BtnAdd")
+        Assert.Equal({"請點選一筆資料。"}, b.Alerts())
+        Assert.True(Disabled(b, "BtnSave"))
     End Sub
 
     <Fact>
