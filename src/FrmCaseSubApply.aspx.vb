@@ -2403,7 +2403,7 @@ Public Class FrmCaseSubApply
         Try
             Dim strSecrearyDate As String
 
-            strSecrearyDate = objCtrl2.GetAcmQuotDate
+            If objCtrl2 IsNot Nothing Then strSecrearyDate = objCtrl2.GetAcmQuotDate
 
             If strSecrearyDate = "" Then
                 strSecrearyDate = Date.Today().Date

@@ -218,6 +218,14 @@ Public Class FrmCaseSubApplyTests
         Assert.Equal("0|1", Vals(ReSign(no, 1), "acmpassflag", "acmunitpassflag"))
         Assert.Equal("0|0", Vals(Row("SELECT P.acppassflag, S.amsreadyflag FROM actpay P, actmain1stage S WHERE P.acmyear=@p0 AND P.acmno=@p1 AND S.acmyear=@p0 AND S.acmno=@p1", Year, no), "acppassflag", "amsreadyflag"))
         Assert.Equal("0", Vals(Row("SELECT acmprodassflag FROM actmainprod WHERE acmyear=@p0 AND acmno=@p1 AND acmno1=1", Year, no), "acmprodassflag"))
+        ' A supervisor's entry of another kind than Prod (so without the procurement form) approves too.
+        Browser.Rows("INSERT INTO sysmenu (pk_mnuno, mnuname, mnualias, mnuurl, mnumode) VALUES (34, '再簽主管審核(一般)', '簽案', 'FrmCaseSubApply.aspx', 'mod=3&AcmKidNum=Case&HisListFlag=0') ON CONFLICT DO NOTHING")
+        Dim plain = InsertCase("A001", 300)
+        InsertReSign(plain, 1, 30)
+        b = Find(Browser.SignIn(3).OpenMenu("再簽主管審核(一般)"), WordNum(plain) & "-1")
+        b.Check("CBSecrearyFlag") : b.PostBack("CBSecrearyFlag")
+        Assert.Empty(b.Alerts())
+        Assert.Equal("1|李主任-(代)", Vals(ReSign(plain, 1), "acmunitpassflag", "acmunitpassuser"))
     End Sub
 
     ' ---- the rules the jobs rest on ----
