@@ -2234,6 +2234,7 @@ Public Class FrmCaseSubApply
 
         If strChkFunc <> "OK" Then
             ToolsFun.WebMsgFun.Show(strChkFunc)
+            Exit Sub
         End If
 
         Dim conn As SqlConnection = MsDbFun.NewConn()
