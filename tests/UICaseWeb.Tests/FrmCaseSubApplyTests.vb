@@ -140,6 +140,12 @@ Public Class FrmCaseSubApplyTests
         Assert.Equal({"此筆動支不可進行再簽。原因為決標或報支階段已經有資料存在。"}, b.Alerts())
         Assert.True(Disabled(b, "BtnSave"))
         Assert.Equal(0, SubRows("actmain1", bid, 1))
+        ' With no case listed (the accounting office's own unit) there is nothing to add a re-sign to.
+        b = Browser.SignIn(5).OpenMenu(Accounting)
+        Assert.Equal(0, Count(b))
+        b.Click("BtnAdd")
+        Assert.Equal({"請點選一筆資料。"}, b.Alerts())
+        Assert.True(Disabled(b, "BtnSave"))
     End Sub
 
     <Fact>
@@ -212,6 +218,14 @@ Public Class FrmCaseSubApplyTests
         Assert.Equal("0|1", Vals(ReSign(no, 1), "acmpassflag", "acmunitpassflag"))
         Assert.Equal("0|0", Vals(Row("SELECT P.acppassflag, S.amsreadyflag FROM actpay P, actmain1stage S WHERE P.acmyear=@p0 AND P.acmno=@p1 AND S.acmyear=@p0 AND S.acmno=@p1", Year, no), "acppassflag", "amsreadyflag"))
         Assert.Equal("0", Vals(Row("SELECT acmprodassflag FROM actmainprod WHERE acmyear=@p0 AND acmno=@p1 AND acmno1=1", Year, no), "acmprodassflag"))
+        ' A supervisor's entry of another kind than Prod (so without the procurement form) approves too.
+        Browser.Rows("INSERT INTO sysmenu (pk_mnuno, mnuname, mnualias, mnuurl, mnumode) VALUES (34, '再簽主管審核(一般)', '簽案', 'FrmCaseSubApply.aspx', 'mod=3&AcmKidNum=Case&HisListFlag=0') ON CONFLICT DO NOTHING")
+        Dim plain = InsertCase("A001", 300)
+        InsertReSign(plain, 1, 30)
+        b = Find(Browser.SignIn(3).OpenMenu("再簽主管審核(一般)"), WordNum(plain) & "-1")
+        b.Check("CBSecrearyFlag") : b.PostBack("CBSecrearyFlag")
+        Assert.Empty(b.Alerts())
+        Assert.Equal("1|李主任-(代)", Vals(ReSign(plain, 1), "acmunitpassflag", "acmunitpassuser"))
     End Sub
 
     ' ---- the rules the jobs rest on ----
