@@ -425,11 +425,9 @@ Partial Class FrmCaseApply
         Dim intCount As Integer
         Dim DT1 As New DataTable
 
-        ' Zero, which is also the default for an Integer left as Nothing, takes the month selected
-        ' in DDLSortMonth. When neither month is given, the range is that single month.
-        If parSMonth = 0 Then
-            parSMonth = DDLSortMonth.SelectedValue
-        End If
+        ' A start month of zero, which is also the default for an Integer left as Nothing, has no
+        ' lower bound, and an end month of zero takes the month selected in DDLSortMonth, so the
+        ' rows are those the list (BindGrid1Data) shows and the found row's position is its place there.
         If parEMonth = 0 Then
             parEMonth = DDLSortMonth.SelectedValue
         End If

@@ -129,6 +129,8 @@ Public Class FrmCaseApplyTests
 
     <Fact>
     Public Sub Job5_EditSavesTheChangesAndCancelReturnsToTheSavedCase()
+        ' A case of an earlier month sits in the list (every month up to the chosen one) before the new one.
+        If Date.Today.Month > 1 Then InsertCase("03", Date.Today.Month - 1, 5)
         Dim b = Browser.SignIn(1).OpenMenu(Clerk)
         Dim no = AddCase(b, Tag(), 500)
         b.Click("BtnEdit")
@@ -137,6 +139,7 @@ Public Class FrmCaseApplyTests
         b.Fields("UCProdApply$TBName") = "加購" : b.Fields("UCProdApply$TBQty") = "2" : b.Fields("UCProdApply$TBPrice") = "50"
         b.Click("UCProdApply$BtnAddItem")
         b.Click("BtnSave")
+        Assert.Equal(no.ToString(), Current(b))
         ' With one visa line, the amount follows the product lines and so does the line.
         Assert.Equal(subject & "|600", Vals(CaseRow(no), "acmsubmemo", "acmmoney"))
         Assert.Equal("600", Vals(Row("SELECT acvmoney FROM actvisa WHERE acmyear=@p0 AND acmno=@p1", Year, no), "acvmoney"))
