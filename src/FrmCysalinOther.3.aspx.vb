@@ -376,7 +376,8 @@ Partial Public Class FrmCysalinOther
             Exit Sub
         End If
 
-        TBOtherUnitFlag.Value = Session(strKey).ToString '取得session 資料
+        ' An entry already taken (the address opened again) is missing, and then nothing is handed over.
+        TBOtherUnitFlag.Value = Session(strKey) & "" '取得session 資料
         Session.Item(strKey) = Nothing
 
         SetOtherUnitData()

@@ -131,6 +131,7 @@ Public Class FrmCysalinOtherTests
         b.Fields("CBLRecord$0") = "S001"
         b.Click("BtnSend")
         Assert.Contains("FrmCysalinOther.aspx", b.Url)
+        Dim handed = New Uri(b.Url).PathAndQuery
         Assert.Equal(("800", "800"), (b.Fields("UCOtherMain$TBAcmMoney"), b.Fields("UCOtherVisa$TBAcvMoney")))
         Dim no = CInt(Current(b))
         b.Fields("UCOtherMain$TBAcmMemo") = Tag()
@@ -146,6 +147,9 @@ Public Class FrmCysalinOtherTests
         b.Click("BtnDelete")
         Assert.Equal(0, Rows("actmain", no))
         Assert.Equal("", linked())
+        ' Opening the handed address again, its hand-over already taken, opens the page as the menu entry does.
+        b.Open(handed)
+        Assert.Equal((False, True), (Disabled(b, "BtnAdd"), Disabled(b, "BtnSave")))
     End Sub
 
     ' ---- the rules the jobs rest on ----
