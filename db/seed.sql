@@ -109,6 +109,9 @@ GO
 INSERT INTO actPayDtlExtraTrl (acmYear, acpExtNo, apdNo, apdName, apdMoney)
  SELECT YEAR(GETDATE()) - 1911, 'S001', 1, N'李主任', 800
 GO
+INSERT INTO actPayDtlTrl (acmYear, acpExtNo, apdNo, apdName, apdMoney)
+ SELECT YEAR(GETDATE()) - 1911, D.n, D.i, D.m, D.v FROM (VALUES ('T001', 1, N'王小明', 300), ('T001', 2, N'陳大同', 200)) D(n, i, m, v)
+GO
 -- The other (代支) payment page (FrmCysalinOther): its kinds Travel and TOther (Extra, STrl and ProdEx are above), its menu
 -- entries (one per kind for clerks; kind TOther also for the unit supervisor mod=5, the secretary mod=3 and the accounting
 -- office mod=2) and its attachment kind.

@@ -270,6 +270,14 @@ Partial Public Class FrmCysalinOther
 
                 Case LCase("Travel")
                     strOthType = "差旅費"
+                    ' The travel rows' own amounts, the keys bound as @p1, @p2, ...
+                    Dim lstTrlVals As New ArrayList From {intDefYear}
+                    lstTrlVals.AddRange(SplitUnitKeys(strUnitKey))
+                    strSql = " Select Sum(apdMoney) From actPayDtlTrl Where acmYear =@p0 And acpExtNo In (@p1"
+                    For intKey As Integer = 2 To lstTrlVals.Count - 1
+                        strSql &= ",@p" & intKey
+                    Next
+                    dblOthVisaMoney = Val(MsDbFun.Scalar(Nothing, strSql & ")", lstTrlVals.ToArray()) & "")
                 Case LCase("STrl")
                     strOthType = "短差費"
                     strSql = " Select Sum(acpExtMoney) From actPayExtraTrl Where acmYear =" & intDefYear & " And acpExtNo In (" & strUnitKey & ")"

@@ -135,7 +135,7 @@ Partial Class FrmCysalinOther
                         And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
                 If parUpdateFlag = True Then
                     '新增出差虛檔-將此次abrMain1的acmNo,acpPayyear,acpPayno 放入
-                    sqlstr &= "; Update actPayDtlExtraTrl Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & "
+                    sqlstr &= "; Update actPayDtlTrl Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & "
                        , acpPayYear=" & parAcpPayYear & ", acpPayNo=" & parAcpPayNo & "
                    Where acmYear=" & parAcmYear & " And acpExtNo In (" & strUnitKeyParams & ")"
                 End If

@@ -1,4 +1,4 @@
-' Stand-in for another subsystem's page that hands duty pay (Extra) or short travel (STrl) records
+' Stand-in for another subsystem's page that hands duty pay (Extra), short travel (STrl) or travel (Travel) records
 ' over to the payment page FrmCaseOther (or, with ?page=FrmCysalinOther, the other payment page),
 ' which is not part of this program: it lists the year's records none of whose detail rows is paid
 ' yet, puts "unitYear=..&unitkey='k1','k2'&unitmoney=.." for the ticked ones into Session under a
@@ -15,9 +15,13 @@ Namespace HandOver
         Protected WithEvents CBLRecord As CheckBoxList
         Protected WithEvents BtnSend As Button
 
-        ' The kind's record and detail tables.
+        ' The kind's record and detail tables (travel has only its rows, a record being the rows of one acpExtNo).
         Private Function Tables() As String()
-            Return If(DDLKind.SelectedValue = "Extra", {"actPayExtra", "actPayDtlExtra"}, {"actPayExtraTrl", "actPayDtlExtraTrl"})
+            Select Case DDLKind.SelectedValue
+                Case "Extra" : Return {"actPayExtra", "actPayDtlExtra"}
+                Case "Travel" : Return {"(SELECT acmYear, acpExtNo, MIN(apdName) AS acpExtMemo, SUM(apdMoney) AS acpExtMoney FROM actPayDtlTrl GROUP BY acmYear, acpExtNo)", "actPayDtlTrl"}
+                Case Else : Return {"actPayExtraTrl", "actPayDtlExtraTrl"}
+            End Select
         End Function
 
         Private Sub ShowRecords()
@@ -48,7 +52,7 @@ Namespace HandOver
             Next
             Dim lstVals As New List(Of Object) From {intYear}
             lstVals.AddRange(lstKeys)
-            Dim dblMoney As Double = Val(MsDbFun.Scalar(Nothing, "SELECT SUM(acpExtMoney) FROM " & Tables()(0) & " WHERE acmYear=@p0 AND acpExtNo IN (" & _
+            Dim dblMoney As Double = Val(MsDbFun.Scalar(Nothing, "SELECT SUM(acpExtMoney) FROM " & Tables()(0) & " E WHERE acmYear=@p0 AND acpExtNo IN (" & _
                                                          String.Join(", ", lstPars) & ")", lstVals.ToArray()) & "")
             Session("OtherUnitData") = "unitYear=" & intYear & "&unitkey='" & String.Join("','", lstKeys) & "'&unitmoney=" & dblMoney
             Dim strPage As String = If(Request.QueryString("page") = "FrmCysalinOther", "FrmCysalinOther", "FrmCaseOther")

@@ -152,6 +152,26 @@ Public Class FrmCysalinOtherTests
         Assert.Equal((False, True), (Disabled(b, "BtnAdd"), Disabled(b, "BtnSave")))
     End Sub
 
+    <Fact>
+    Public Sub Job6_HandedTravelRowsAreCheckedAgainstTheirTotalAndLinkedToTheCase()
+        Dim linked = Function() String.Join(",", Browser.Rows("SELECT concat_ws(' ', acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtltrl WHERE acmyear=@p0 AND acpextno='T001' ORDER BY apdno", Year).Select(Function(r) r("x").ToString()))
+        Browser.Rows("UPDATE actpaydtltrl SET acmno=NULL, acvno=NULL, acmno1=NULL, acvno1=NULL, acppayyear=NULL, acppayno=NULL, acvsubno=NULL WHERE acmyear=@p0", Year)
+        Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx?page=FrmCysalinOther")
+        b.Fields("DDLKind") = "Travel" : b.PostBack("DDLKind")
+        b.Fields("CBLRecord$0") = "T001"
+        b.Click("BtnSend")
+        Assert.Equal("500", b.Fields("UCOtherMain$TBAcmMoney"))
+        Dim no = CInt(Current(b))
+        b.Fields("UCOtherMain$TBAcmMemo") = Tag()
+        AddLine(b, 500)
+        b.Click("BtnSave")
+        Assert.Empty(b.Alerts())
+        Assert.Equal("Travel|500", Vals(CaseRow(no), "acmkidnum", "acmmoney"))
+        Assert.Equal($"{no} 0 {Year} 1,{no} 0 {Year} 1", linked())
+        b.Click("BtnDelete")
+        Assert.Equal(",", linked())
+    End Sub
+
     ' ---- the rules the jobs rest on ----
 
     <Fact>
