@@ -30,6 +30,8 @@ Partial Class FrmCysalinOther
             Dim strAcmNo As Integer = objCtrl1.GetAcmNo
             Dim strStrUnitKey As String = "", strDepDate As String = ""
             Dim strDepPassDate As String = ""
+            ' A case already passed keeps its pass date (the ToolTip's "user｜date" of the row shown).
+            If CBAcmUnitPassFlag.ToolTip.IndexOf("｜") > 0 Then strDepDate = CBAcmUnitPassFlag.ToolTip.Split("｜"c)(1)
 
             ' Ticked stores a pass date; unticked sends an empty date along with flag "0".
             If CBAcmUnitPassFlag.Checked = True Then
@@ -37,7 +39,7 @@ Partial Class FrmCysalinOther
                     strDepPassDate = ToolsFun.WebDateFun.StrToDate(strDepDate, 0) & ""
                 End If
                 If strDepPassDate = "" Then
-                    ' Falls back to today's date when no date was given.
+                    ' Falls back to today's date when the case was not passed yet.
                     strDepPassDate = Date.Today.Date
                 End If
             Else

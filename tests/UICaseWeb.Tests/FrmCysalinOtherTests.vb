@@ -205,4 +205,17 @@ Public Class FrmCysalinOtherTests
         Assert.Empty(a.Alerts())
         Assert.Equal("x3", Vals(CaseRow(no), "acmsubmemo"))
     End Sub
+
+    <Fact>
+    Public Sub TheSupervisorsSaveKeepsTheDayTheCaseWasUnitPassed()
+        Dim s = Browser.SignIn(3).OpenMenu(Supervisor)
+        Dim no = AddCase(s, Tag(), 60)
+        Browser.Rows("UPDATE actmain SET acmunitpassdate=make_date(@p0 + 1911, 1, 5) WHERE acmyear=@p0 AND acmno=@p1;" &
+                     " UPDATE actpay SET acpunitpassdate=make_date(@p0 + 1911, 1, 5) WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+        s = Find(Browser.SignIn(3).OpenMenu(Supervisor), no)
+        s.Click("BtnEdit")
+        s.Fields("UCOtherMain$TBAcmMemo") = Tag() : s.Click("BtnSave")
+        Assert.Empty(s.Alerts())
+        Assert.Equal((New Date(Date.Today.Year, 1, 5), New Date(Date.Today.Year, 1, 5)), (CDate(CaseRow(no)("acmunitpassdate")), CDate(Pay(no)("acpunitpassdate"))))
+    End Sub
 End Class
