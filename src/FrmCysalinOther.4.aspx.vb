@@ -378,15 +378,6 @@ Partial Public Class FrmCysalinOther
 
     Private Sub CheckBtnFun()
 
-        With DataGrid1
-            If .SelectedIndex >= 0 And .SelectedIndex < .Items.Count Then
-                If Val(.Items(.SelectedIndex).Cells(10).Text) > 0 Then
-                    BtnEdit.Enabled = False
-                    BtnDelete.Enabled = False
-                End If
-            End If
-        End With
-
         If strDefUserLevel <> "" AndAlso CDbl(strDefUserLevel) <= 2 Then
             BtnAdd.Enabled = True
             BtnEdit.Enabled = True
@@ -427,6 +418,17 @@ Partial Public Class FrmCysalinOther
                     End If
             End Select
         End If
+
+        ' A case whose payment lines belong to an earlier case (acmNoParent, cell 10) stays locked,
+        ' whatever the level or mode enabled above.
+        With DataGrid1
+            If .SelectedIndex >= 0 And .SelectedIndex < .Items.Count Then
+                If Val(.Items(.SelectedIndex).Cells(10).Text) > 0 Then
+                    BtnEdit.Enabled = False
+                    BtnDelete.Enabled = False
+                End If
+            End If
+        End With
 
         If DataGrid1.Items.Count = 0 Then
             BtnEdit.Enabled = False

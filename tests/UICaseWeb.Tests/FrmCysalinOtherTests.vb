@@ -218,4 +218,13 @@ Public Class FrmCysalinOtherTests
         Assert.Empty(s.Alerts())
         Assert.Equal((New Date(Date.Today.Year, 1, 5), New Date(Date.Today.Year, 1, 5)), (CDate(CaseRow(no)("acmunitpassdate")), CDate(Pay(no)("acpunitpassdate"))))
     End Sub
+
+    <Fact>
+    Public Sub ACaseWhosePaymentLinesBelongToAnEarlierCaseCannotBeEditedOrDeletedHere()
+        Dim earlier = InsertCase("03", Date.Today.Month, 30)
+        Dim no = InsertCase("03", Date.Today.Month, 40)
+        Browser.Rows("UPDATE actpayvisa SET acmnoprv=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, no, earlier)
+        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
+        Assert.Equal((no.ToString(), True, True), (Current(b), Disabled(b, "BtnEdit"), Disabled(b, "BtnDelete")))
+    End Sub
 End Class
