@@ -379,7 +379,6 @@ Partial Public Class FrmCysalinOther
     '作用:主檔--修改
     '********************************************************** 
     Private Sub BtnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnEdit.Click
-        DisableGrid1LinkBtn()
         If DataGrid1.Items.Count > 0 Then
             ' SelectedIndex is -1 when no row is selected, and it can point past the end after the
             ' grid shrinks. Both cases are refused.
@@ -410,6 +409,8 @@ Partial Public Class FrmCysalinOther
             End If
 
             Me.ViewState("strWorkStatus") = "edit"  '//狀態改為edit修改中
+            ' After the status is "edit", so the row links are disabled while editing, as in BtnAdd_Click.
+            DisableGrid1LinkBtn()
             BtnAddStatus()                      '//按鈕狀態新增修改中
             LoadDDLData()                       '//綁定G1,ListControl(學年度,期別,經辦部門...等等)
             SetAllCtrlVariable(CStr(Me.ViewState("strWorkStatus")), 1)    '//設定其他事項所有控制項變數,  flag:(0:修改,1:新增,-1:查詢)   

@@ -227,4 +227,14 @@ Public Class FrmCysalinOtherTests
         Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
         Assert.Equal((no.ToString(), True, True), (Current(b), Disabled(b, "BtnEdit"), Disabled(b, "BtnDelete")))
     End Sub
+
+    <Fact>
+    Public Sub WhileEditingTheListsRowsCannotBeChosen()
+        InsertCase("03", Date.Today.Month, 50)
+        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
+        AddCase(b, Tag(), 70)
+        b.Click("BtnEdit")
+        Assert.True(Grid(b).Count > 1)
+        Assert.All(Grid(b), Sub(r) Assert.Contains(r(0), {"V", ""}))
+    End Sub
 End Class
