@@ -37,7 +37,8 @@ Partial Public Class FrmCysalinOther
             CBAccPassFlag.Checked = False
             CBAccPassFlag.ToolTip = ""
         End If
-        CBSecrearyFlag.Checked = IIf((parRow("acmProdKind") & "") = "1", True, False)
+        ' The first review (秘書室確認) is stored on the case's procurement row, not in acmProdKind (the separate-payment flag).
+        CBSecrearyFlag.Checked = IIf((MsDbFun.Scalar(Nothing, "Select acmProdAssFlag From actMainProd Where acmYear=@p0 And acmNo=@p1 And acmNo1=0", parRow("acmYear"), parRow("acmNo")) & "") = "1", True, False)
         If (parRow("acmUnitPassFlag") & "") = "1" Then
             CBAcmUnitPassFlag.Checked = True
             CBAcmUnitPassFlag.ToolTip = parRow("acmUnitPassUser") & "｜" & parRow("acmUnitPassDate") & ""

@@ -122,7 +122,8 @@ Namespace AppCtrls
         Private Function Row() As DataRow
             Dim dtRow As DataTable = MsDbFun.Query(MsDbFun.OpenTrans, "SELECT acmWordNum, CONVERT(varchar, acmMarkDate, 111) AS acmMarkDate, acmTopWordNum, acmWorkUnitNo, acmEmpNo," & _
                 " acmMoney, acmSubMemo, acmProdLevelKind, acmProdKind, acmProdVisaKind, acmEtcPayment, acmAutoPrePayFlag, acmPassFlag, acmPassUser, acmPassMemo," & _
-                " CONVERT(varchar, acmPassDate, 111) AS acmPassDate, acmUnitPassFlag, acmUnitPassUser, CONVERT(varchar, acmUnitPassDate, 111) AS acmUnitPassDate" & _
+                " CONVERT(varchar, acmPassDate, 111) AS acmPassDate, acmUnitPassFlag, acmUnitPassUser, CONVERT(varchar, acmUnitPassDate, 111) AS acmUnitPassDate," & _
+                " (SELECT MP.acmProdAssFlag FROM actMainProd MP WHERE MP.acmYear=actMain.acmYear AND MP.acmNo=actMain.acmNo AND MP.acmNo1=0) AS acmProdAssFlag" & _
                 " FROM actMain WHERE acmYear=@p0 AND acmNo=@p1", intCtrlDefYear, GetAcmNo)
             Return If(dtRow.Rows.Count > 0, dtRow.Rows(0), Nothing)
         End Function
@@ -198,7 +199,8 @@ Namespace AppCtrls
                 ShowRow(dr)
                 If dr IsNot Nothing Then
                     Dim bolFlag As Func(Of String, Boolean) = Function(strName) dr(strName) & "" = "1"
-                    RaiseEvent SetVisaTypeVal(bolFlag("acmProdLevelKind"), bolFlag("acmProdKind"), bolFlag("acmProdVisaKind"), bolFlag("acmProdKind"), _
+                    ' The secretary's confirmation is the one on the case's procurement row (acmProdKind is the separate-payment flag).
+                    RaiseEvent SetVisaTypeVal(bolFlag("acmProdLevelKind"), bolFlag("acmProdKind"), bolFlag("acmProdVisaKind"), bolFlag("acmProdAssFlag"), _
                                               bolFlag("acmPassFlag"), bolFlag("acmUnitPassFlag"), bolFlag("acmEtcPayment"), bolFlag("acmAutoPrePayFlag"))
                     RaiseEvent SetPassData(dr("acmPassDate") & "", dr("acmPassUser") & "", dr("acmPassMemo") & "", dr("acmMoney") & "")
                 End If

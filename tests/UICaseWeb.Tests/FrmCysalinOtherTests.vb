@@ -207,6 +207,14 @@ Public Class FrmCysalinOtherTests
     End Sub
 
     <Fact>
+    Public Sub TheSecretarysBoxShowsTheStoredConfirmationNotTheSeparatePaymentFlag()
+        Dim no = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 20, Sub(x) x.Check("CBSeparateFlag"))
+        Assert.Equal("1", Vals(CaseRow(no), "acmprodkind"))
+        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
+        Assert.Equal((no.ToString(), True, False), (Current(b), Checked(b, "CBSeparateFlag"), Checked(b, "CBSecrearyFlag")))
+    End Sub
+
+    <Fact>
     Public Sub TheSupervisorsSaveKeepsTheDayTheCaseWasUnitPassed()
         Dim s = Browser.SignIn(3).OpenMenu(Supervisor)
         Dim no = AddCase(s, Tag(), 60)
