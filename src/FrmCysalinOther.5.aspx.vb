@@ -456,6 +456,9 @@ Partial Public Class FrmCysalinOther
         If Not objCtrl8 Is Nothing Then
             objCtrl8.CancelData()   '//Email
         End If
+        If Not objCtrl9 Is Nothing Then
+            objCtrl9.CancelData()   '//附件項目
+        End If
     End Sub
 
     '****************************************************
