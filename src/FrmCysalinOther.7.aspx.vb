@@ -34,9 +34,9 @@ Partial Public Class FrmCysalinOther
             ' the budget check sees rows as they were before and after this edit.
             dtNewVisaData = ActDataFun.GetActPayVisaDT(intDefYear, objCtrl1.GetAcmNo, intDefYear, "1", objConn, objTrans)
             If strSentFlag = "1" Then
-                ' This call passes no transaction, so it is outside the save transaction.
+                ' Within the save transaction, so a failed save keeps the posted ledger rows.
                 DB.ActToOldAcc.BIZ.PayVisaToAccData.DeleteAccVisaData(intDefYear, objCtrl1.GetAcmNo, 0, 0, _
-                                                       intDefYear, "1", 0, 0, Nothing, Nothing, Nothing)
+                                                       intDefYear, "1", 0, 0, objSql, objConn, objTrans)
             End If
             ' Sections save in this order under one transaction. objCtrl1 and objCtrl2 are always
             ' called; the others are skipped when Nothing.
@@ -171,7 +171,8 @@ Partial Public Class FrmCysalinOther
             ' buttons are reset.
             objCtrl1.strWorkStatus = ViewState("strWorkStatus")
             objCtrl2.SetWorkStatus = ViewState("strWorkStatus")
-            objTrans.Rollback()
+            ' A step after Commit may throw; the committed transaction is not rolled back then.
+            If objTrans.Connection IsNot Nothing Then objTrans.Rollback()
             If objCtrl3 IsNot Nothing Then objCtrl3.SetWorkStatus = ViewState("strWorkStatus")
             If objCtrl4 IsNot Nothing Then objCtrl4.SetWorkStatus = ViewState("strWorkStatus")
             If objCtrl5 IsNot Nothing Then objCtrl5.strWorkStatus = ViewState("strWorkStatus")
