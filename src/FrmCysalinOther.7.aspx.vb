@@ -374,8 +374,9 @@ Partial Public Class FrmCysalinOther
                 WebMsgFun.Show(ex.Message)
                 ' Rolls back only an owned transaction; otherwise the caller decides.
                 parSqlTrans.Rollback()
+            Else
+                Throw ex
             End If
-            WebMsgFun.Show(ex.Message)
         Finally
             If blnCloseConn Then
                 '關閉資料庫連線
