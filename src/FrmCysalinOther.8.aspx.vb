@@ -109,6 +109,8 @@ Partial Class FrmCysalinOther
         ' Each key gets its own numbered parameter. For example, "'A1','B2'" gives keys A1 and B2
         ' and the list "@acpExtNo0,@acpExtNo1".
         Dim lstUnitKeys As System.Collections.Generic.List(Of String) = SplitUnitKeys(parUnitKey)
+        ' With no keys there is nothing to link (an empty In () list would fail the batch), only the clearing runs.
+        If lstUnitKeys.Count = 0 Then parUpdateFlag = False
         Dim lstUnitKeyParams As New System.Collections.Generic.List(Of String)
         For i As Integer = 0 To lstUnitKeys.Count - 1
             lstUnitKeyParams.Add("@acpExtNo" & i)
@@ -177,11 +179,11 @@ Partial Class FrmCysalinOther
                 ToolsFun.MsDbFun.GetDbExec(parSqlCm, Nothing, Nothing, -1)
                 If booTempTrans Then parSqlTrans.Commit()
             Catch ex As Exception
+                ' An owned transaction is rolled back first; either way the caller gets the error.
                 If booTempTrans Then
                     parSqlTrans.Rollback()
-                Else
-                    Throw ex
                 End If
+                Throw ex
             Finally
                 If booTempTrans = True Then
                     ' The connection is closed and disposed only when this method opened it.
