@@ -158,9 +158,9 @@ Partial Class FrmCysalinOther
 
         If CBSecrearyFlag.Checked = True Then
             parQuot = IIf(CBSecrearyFlag.Checked, "1", "0")
-            ' An empty ToolTip means the box was checked on this page with no stamp loaded, so the
-            ' current user and time become the approver.
-            If CBSecrearyFlag.ToolTip = "" Then
+            ' A ToolTip with no stamp (empty, or only SetQuotFlag's "｜" of an unconfirmed case) means
+            ' the box was checked on this page, so the current user and time become the approver.
+            If CBSecrearyFlag.ToolTip.Replace("｜", "") = "" Then
                 parUserName = strLoginUserName
                 ' The DateTime is stored as text in the server culture's format. That text is what
                 ' later lands in the ToolTip.
