@@ -257,10 +257,9 @@ Partial Public Class FrmCysalinOther
             Dim myCheckBox As WebControls.CheckBox
             If strAcmWrodNum <> "" Then '如果存在該值
                 myCheckBox = CType(FindControl("CBAddVisa"), WebControls.CheckBox)
+                ' A layout without the box has nothing to tick.
                 If myCheckBox IsNot Nothing Then
                     myCheckBox.Checked = True
-                Else
-                    myCheckBox.Checked = False
                 End If
             End If
         End If
