@@ -382,7 +382,8 @@ Partial Public Class FrmCysalinOther
             If objCtrl8 IsNot Nothing Then objCtrl8.DeleteData(, FTrans)
             If objCtrl9 IsNot Nothing Then objCtrl9.DeleteData(, FTrans)
 
-            If strUnitKey <> Nothing Then UpdateOtherUnitData(intDefYear, objCtrl1.GetAcmNo, intDefYear, "1", strUnitKey, , , False, , , FTrans)
+            ' Frees the rows linked to the case, also on a later visit when no hand-over (strUnitKey) is open.
+            UpdateOtherUnitData(intDefYear, objCtrl1.GetAcmNo, intDefYear, "1", strUnitKey, , , False, , , FTrans)
 
             '改變主檔資料
             UpdateMyFinalFlag(intDefYear, objCtrl1.GetAcmWordNum, IIf(CBAccPassFlag.Checked, "1", "0"), objCtrl1.GetPassDate, Nothing, "12", cmdSQL, cnSQL, FTrans)

@@ -153,6 +153,25 @@ Public Class FrmCysalinOtherTests
     End Sub
 
     <Fact>
+    Public Sub Job6_DeletingAHandedCaseOnALaterVisitFreesItsRows()
+        Dim linked = Function() Browser.Rows("SELECT concat_ws(' ', acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtlextra WHERE acmyear=@p0 AND acpextno='E002'", Year).Single()("x").ToString()
+        Browser.Rows("UPDATE actpaydtlextra SET acmno=NULL, acmno1=NULL, acppayyear=NULL, acppayno=NULL WHERE acmyear=@p0", Year)
+        Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx?page=FrmCysalinOther")
+        b.Fields("CBLRecord$1") = "E002"
+        b.Click("BtnSend")
+        Dim no = CInt(Current(b))
+        b.Fields("UCOtherMain$TBAcmMemo") = Tag()
+        AddLine(b, 2200)
+        b.Click("BtnSave")
+        Assert.Equal($"{no} 0 {Year} 1", linked())
+        b = Find(Browser.SignIn(1).OpenMenu("值班費代支"), no)
+        Assert.Equal(no.ToString(), Current(b))
+        b.Click("BtnDelete")
+        Assert.Equal(0, Rows("actmain", no))
+        Assert.Equal("", linked())
+    End Sub
+
+    <Fact>
     Public Sub Job6_HandedTravelRowsAreCheckedAgainstTheirTotalAndLinkedToTheCase()
         Dim linked = Function() String.Join(",", Browser.Rows("SELECT concat_ws(' ', acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtltrl WHERE acmyear=@p0 AND acpextno='T001' ORDER BY apdno", Year).Select(Function(r) r("x").ToString()))
         Browser.Rows("UPDATE actpaydtltrl SET acmno=NULL, acvno=NULL, acmno1=NULL, acvno1=NULL, acppayyear=NULL, acppayno=NULL, acvsubno=NULL WHERE acmyear=@p0", Year)
