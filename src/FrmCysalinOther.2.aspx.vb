@@ -149,8 +149,9 @@ Partial Class FrmCysalinOther
             CBSecrearyFlag.Checked = False
         End If
 
-        ' The approver and time are kept in the ToolTip so SetCBStatus can read them back on save.
-        CBSecrearyFlag.ToolTip = parUserName & "｜" & parDateTime
+        ' The approver and time of a confirmed record are kept in the ToolTip so SetCBStatus can read
+        ' them back on save; an unconfirmed record leaves it empty, so a tick stamps the login user.
+        CBSecrearyFlag.ToolTip = IIf(parQuot = "1", parUserName & "｜" & parDateTime, "")
     End Sub
 
     Private Sub SetCBStatus(ByRef parQuot As String, ByRef parUserName As String, ByRef parDateTime As String)
@@ -158,9 +159,9 @@ Partial Class FrmCysalinOther
 
         If CBSecrearyFlag.Checked = True Then
             parQuot = IIf(CBSecrearyFlag.Checked, "1", "0")
-            ' A ToolTip with no stamp (empty, or only SetQuotFlag's "｜" of an unconfirmed case) means
-            ' the box was checked on this page, so the current user and time become the approver.
-            If CBSecrearyFlag.ToolTip.Replace("｜", "") = "" Then
+            ' An empty ToolTip means the box was checked on this page with no stamp loaded, so the
+            ' current user and time become the approver.
+            If CBSecrearyFlag.ToolTip = "" Then
                 parUserName = strLoginUserName
                 ' The DateTime is stored as text in the server culture's format. That text is what
                 ' later lands in the ToolTip.
