@@ -109,8 +109,6 @@ Partial Class FrmCysalinOther
         ' Each key gets its own numbered parameter. For example, "'A1','B2'" gives keys A1 and B2
         ' and the list "@acpExtNo0,@acpExtNo1".
         Dim lstUnitKeys As System.Collections.Generic.List(Of String) = SplitUnitKeys(parUnitKey)
-        ' With no keys there is nothing to link (an empty In () list would fail the batch), only the clearing runs.
-        If lstUnitKeys.Count = 0 Then parUpdateFlag = False
         Dim lstUnitKeyParams As New System.Collections.Generic.List(Of String)
         For i As Integer = 0 To lstUnitKeys.Count - 1
             lstUnitKeyParams.Add("@acpExtNo" & i)
@@ -125,8 +123,8 @@ Partial Class FrmCysalinOther
                 sqlstr = " Update actPayDtlExtra Set acmNo= Null, acmNo1=Null, acpPayYear=Null, acpPayNo=Null
                    Where acmYear=" & parAcmYear & " And  acmNo=" & parAcmNo & " And acmNo1=" & parAcmNo1 & "
                         And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
-                ' With parUpdateFlag False, only the clearing statement is built.
-                If parUpdateFlag = True Then
+                ' With parUpdateFlag False, or no key listed, only the clearing statement is built.
+                If parUpdateFlag = True AndAlso lstUnitKeys.Count > 0 Then
                     '新增電訪副檔-將此次abrMain1的acmNo,acpPayyear,acpPayno 放入
                     ' 2013/3/29 增加acpExtNo某領隊的AcmNo1, AcmNo2也要一併更新
                     sqlstr &= "; Update actPayDtlExtra Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & "
@@ -137,7 +135,7 @@ Partial Class FrmCysalinOther
                 sqlstr = " Update actPayDtlTrl Set acmNo= Null, acvNo=Null, acmNo1=Null, acvNo1=Null, acpPayYear=Null, acpPayNo=Null, acvSubNo=Null 
                    Where acmYear=" & parAcmYear & " And  acmNo=" & parAcmNo & " And acmNo1=" & parAcmNo1 & "
                         And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
-                If parUpdateFlag = True Then
+                If parUpdateFlag = True AndAlso lstUnitKeys.Count > 0 Then
                     '新增出差虛檔-將此次abrMain1的acmNo,acpPayyear,acpPayno 放入
                     sqlstr &= "; Update actPayDtlTrl Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & "
                        , acpPayYear=" & parAcpPayYear & ", acpPayNo=" & parAcpPayNo & "
@@ -147,7 +145,7 @@ Partial Class FrmCysalinOther
                 sqlstr = " Update actPayDtlExtraTrl Set acmNo= Null, acmNo1=Null, acpPayYear=Null, acpPayNo=Null
                    Where acmYear=" & parAcmYear & " And  acmNo=" & parAcmNo & " And acmNo1=" & parAcmNo1 & "
                         And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
-                If parUpdateFlag = True Then
+                If parUpdateFlag = True AndAlso lstUnitKeys.Count > 0 Then
                     '新增國內交流虛檔-將此次abrMain1的acmNo,acpPayyear,acpPayno 放入
                     sqlstr &= "; Update actPayDtlExtraTrl Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & "
                        , acpPayYear=" & parAcpPayYear & " , acpPayNo=" & parAcpPayNo & "
