@@ -149,8 +149,9 @@ Partial Class FrmCysalinOther
             CBSecrearyFlag.Checked = False
         End If
 
-        ' The approver and time are kept in the ToolTip so SetCBStatus can read them back on save.
-        CBSecrearyFlag.ToolTip = parUserName & "｜" & parDateTime
+        ' The approver and time of a confirmed record are kept in the ToolTip so SetCBStatus can read
+        ' them back on save; an unconfirmed record leaves it empty, so a tick stamps the login user.
+        CBSecrearyFlag.ToolTip = IIf(parQuot = "1", parUserName & "｜" & parDateTime, "")
     End Sub
 
     Private Sub SetCBStatus(ByRef parQuot As String, ByRef parUserName As String, ByRef parDateTime As String)

@@ -257,10 +257,9 @@ Partial Public Class FrmCysalinOther
             Dim myCheckBox As WebControls.CheckBox
             If strAcmWrodNum <> "" Then '如果存在該值
                 myCheckBox = CType(FindControl("CBAddVisa"), WebControls.CheckBox)
+                ' A layout without the box has nothing to tick.
                 If myCheckBox IsNot Nothing Then
                     myCheckBox.Checked = True
-                Else
-                    myCheckBox.Checked = False
                 End If
             End If
         End If
@@ -376,7 +375,8 @@ Partial Public Class FrmCysalinOther
             Exit Sub
         End If
 
-        TBOtherUnitFlag.Value = Session(strKey).ToString '取得session 資料
+        ' An entry already taken (the address opened again) is missing, and then nothing is handed over.
+        TBOtherUnitFlag.Value = Session(strKey) & "" '取得session 資料
         Session.Item(strKey) = Nothing
 
         SetOtherUnitData()

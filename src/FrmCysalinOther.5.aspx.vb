@@ -37,7 +37,8 @@ Partial Public Class FrmCysalinOther
             CBAccPassFlag.Checked = False
             CBAccPassFlag.ToolTip = ""
         End If
-        CBSecrearyFlag.Checked = IIf((parRow("acmProdKind") & "") = "1", True, False)
+        ' The first review (秘書室確認) is stored on the case's procurement row, not in acmProdKind (the separate-payment flag).
+        CBSecrearyFlag.Checked = IIf((MsDbFun.Scalar(Nothing, "Select acmProdAssFlag From actMainProd Where acmYear=@p0 And acmNo=@p1 And acmNo1=0", parRow("acmYear"), parRow("acmNo")) & "") = "1", True, False)
         If (parRow("acmUnitPassFlag") & "") = "1" Then
             CBAcmUnitPassFlag.Checked = True
             CBAcmUnitPassFlag.ToolTip = parRow("acmUnitPassUser") & "｜" & parRow("acmUnitPassDate") & ""
@@ -379,7 +380,6 @@ Partial Public Class FrmCysalinOther
     '作用:主檔--修改
     '********************************************************** 
     Private Sub BtnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnEdit.Click
-        DisableGrid1LinkBtn()
         If DataGrid1.Items.Count > 0 Then
             ' SelectedIndex is -1 when no row is selected, and it can point past the end after the
             ' grid shrinks. Both cases are refused.
@@ -410,6 +410,8 @@ Partial Public Class FrmCysalinOther
             End If
 
             Me.ViewState("strWorkStatus") = "edit"  '//狀態改為edit修改中
+            ' After the status is "edit", so the row links are disabled while editing, as in BtnAdd_Click.
+            DisableGrid1LinkBtn()
             BtnAddStatus()                      '//按鈕狀態新增修改中
             LoadDDLData()                       '//綁定G1,ListControl(學年度,期別,經辦部門...等等)
             SetAllCtrlVariable(CStr(Me.ViewState("strWorkStatus")), 1)    '//設定其他事項所有控制項變數,  flag:(0:修改,1:新增,-1:查詢)   
@@ -453,6 +455,9 @@ Partial Public Class FrmCysalinOther
         End If
         If Not objCtrl8 Is Nothing Then
             objCtrl8.CancelData()   '//Email
+        End If
+        If Not objCtrl9 Is Nothing Then
+            objCtrl9.CancelData()   '//附件項目
         End If
     End Sub
 

@@ -270,6 +270,7 @@ Partial Public Class FrmCysalinOther
 
                 Case LCase("Travel")
                     strOthType = "差旅費"
+                    dblOthVisaMoney = GetOtherUnitTrlMoney()
                 Case LCase("STrl")
                     strOthType = "短差費"
                     strSql = " Select Sum(acpExtMoney) From actPayExtraTrl Where acmYear =" & intDefYear & " And acpExtNo In (" & strUnitKey & ")"
@@ -344,6 +345,23 @@ Partial Public Class FrmCysalinOther
 
     End Function
 
+    ''' <summary>
+    ''' The total of the handed travel detail rows (actPayDtlTrl) that strUnitKey lists, its keys
+    ''' bound as parameters; 0 when it lists none.
+    ''' </summary>
+    Private Function GetOtherUnitTrlMoney() As Double
+        Dim lstUnitKeys As System.Collections.Generic.List(Of String) = SplitUnitKeys(strUnitKey)
+        Dim lstParamNames As New System.Collections.Generic.List(Of String)
+        Dim lstValues As New System.Collections.Generic.List(Of Object)
+        If lstUnitKeys.Count = 0 Then Return 0
+        lstValues.Add(intDefYear)
+        For intIdx As Integer = 0 To lstUnitKeys.Count - 1
+            lstParamNames.Add("@p" & CStr(intIdx + 1))
+            lstValues.Add(lstUnitKeys(intIdx))
+        Next
+        Return Val(ToolsFun.MsDbFun.Scalar(Nothing, " Select Sum(apdMoney) From actPayDtlTrl Where acmYear =@p0 And acpExtNo In (" & String.Join(", ", lstParamNames.ToArray()) & ")", lstValues.ToArray()) & "")
+    End Function
+
     '刪除資料，找出對應的子檔資料 
     Private Function UpdateDeleteData() As String
         '開啟連結 
@@ -374,7 +392,8 @@ Partial Public Class FrmCysalinOther
             If objCtrl8 IsNot Nothing Then objCtrl8.DeleteData(, FTrans)
             If objCtrl9 IsNot Nothing Then objCtrl9.DeleteData(, FTrans)
 
-            If strUnitKey <> Nothing Then UpdateOtherUnitData(intDefYear, objCtrl1.GetAcmNo, intDefYear, "1", strUnitKey, , , False, , , FTrans)
+            ' Frees the rows linked to the case, also on a later visit when no hand-over (strUnitKey) is open.
+            UpdateOtherUnitData(intDefYear, objCtrl1.GetAcmNo, intDefYear, "1", strUnitKey, , , False, , , FTrans)
 
             '改變主檔資料
             UpdateMyFinalFlag(intDefYear, objCtrl1.GetAcmWordNum, IIf(CBAccPassFlag.Checked, "1", "0"), objCtrl1.GetPassDate, Nothing, "12", cmdSQL, cnSQL, FTrans)

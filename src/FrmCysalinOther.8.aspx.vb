@@ -30,6 +30,8 @@ Partial Class FrmCysalinOther
             Dim strAcmNo As Integer = objCtrl1.GetAcmNo
             Dim strStrUnitKey As String = "", strDepDate As String = ""
             Dim strDepPassDate As String = ""
+            ' A case already passed keeps its pass date (the ToolTip's "user｜date" of the row shown).
+            If CBAcmUnitPassFlag.ToolTip.IndexOf("｜") > 0 Then strDepDate = CBAcmUnitPassFlag.ToolTip.Split("｜"c)(1)
 
             ' Ticked stores a pass date; unticked sends an empty date along with flag "0".
             If CBAcmUnitPassFlag.Checked = True Then
@@ -37,7 +39,7 @@ Partial Class FrmCysalinOther
                     strDepPassDate = ToolsFun.WebDateFun.StrToDate(strDepDate, 0) & ""
                 End If
                 If strDepPassDate = "" Then
-                    ' Falls back to today's date when no date was given.
+                    ' Falls back to today's date when the case was not passed yet.
                     strDepPassDate = Date.Today.Date
                 End If
             Else
@@ -121,8 +123,8 @@ Partial Class FrmCysalinOther
                 sqlstr = " Update actPayDtlExtra Set acmNo= Null, acmNo1=Null, acpPayYear=Null, acpPayNo=Null
                    Where acmYear=" & parAcmYear & " And  acmNo=" & parAcmNo & " And acmNo1=" & parAcmNo1 & "
                         And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
-                ' With parUpdateFlag False, only the clearing statement is built.
-                If parUpdateFlag = True Then
+                ' With parUpdateFlag False, or no key listed, only the clearing statement is built.
+                If parUpdateFlag = True AndAlso lstUnitKeys.Count > 0 Then
                     '新增電訪副檔-將此次abrMain1的acmNo,acpPayyear,acpPayno 放入
                     ' 2013/3/29 增加acpExtNo某領隊的AcmNo1, AcmNo2也要一併更新
                     sqlstr &= "; Update actPayDtlExtra Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & "
@@ -133,9 +135,9 @@ Partial Class FrmCysalinOther
                 sqlstr = " Update actPayDtlTrl Set acmNo= Null, acvNo=Null, acmNo1=Null, acvNo1=Null, acpPayYear=Null, acpPayNo=Null, acvSubNo=Null 
                    Where acmYear=" & parAcmYear & " And  acmNo=" & parAcmNo & " And acmNo1=" & parAcmNo1 & "
                         And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
-                If parUpdateFlag = True Then
+                If parUpdateFlag = True AndAlso lstUnitKeys.Count > 0 Then
                     '新增出差虛檔-將此次abrMain1的acmNo,acpPayyear,acpPayno 放入
-                    sqlstr &= "; Update actPayDtlExtraTrl Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & "
+                    sqlstr &= "; Update actPayDtlTrl Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & "
                        , acpPayYear=" & parAcpPayYear & ", acpPayNo=" & parAcpPayNo & "
                    Where acmYear=" & parAcmYear & " And acpExtNo In (" & strUnitKeyParams & ")"
                 End If
@@ -143,7 +145,7 @@ Partial Class FrmCysalinOther
                 sqlstr = " Update actPayDtlExtraTrl Set acmNo= Null, acmNo1=Null, acpPayYear=Null, acpPayNo=Null
                    Where acmYear=" & parAcmYear & " And  acmNo=" & parAcmNo & " And acmNo1=" & parAcmNo1 & "
                         And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
-                If parUpdateFlag = True Then
+                If parUpdateFlag = True AndAlso lstUnitKeys.Count > 0 Then
                     '新增國內交流虛檔-將此次abrMain1的acmNo,acpPayyear,acpPayno 放入
                     sqlstr &= "; Update actPayDtlExtraTrl Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & "
                        , acpPayYear=" & parAcpPayYear & " , acpPayNo=" & parAcpPayNo & "
@@ -175,11 +177,11 @@ Partial Class FrmCysalinOther
                 ToolsFun.MsDbFun.GetDbExec(parSqlCm, Nothing, Nothing, -1)
                 If booTempTrans Then parSqlTrans.Commit()
             Catch ex As Exception
+                ' An owned transaction is rolled back first; either way the caller gets the error.
                 If booTempTrans Then
                     parSqlTrans.Rollback()
-                Else
-                    Throw ex
                 End If
+                Throw ex
             Finally
                 If booTempTrans = True Then
                     ' The connection is closed and disposed only when this method opened it.

@@ -131,6 +131,7 @@ Public Class FrmCysalinOtherTests
         b.Fields("CBLRecord$0") = "S001"
         b.Click("BtnSend")
         Assert.Contains("FrmCysalinOther.aspx", b.Url)
+        Dim handed = New Uri(b.Url).PathAndQuery
         Assert.Equal(("800", "800"), (b.Fields("UCOtherMain$TBAcmMoney"), b.Fields("UCOtherVisa$TBAcvMoney")))
         Dim no = CInt(Current(b))
         b.Fields("UCOtherMain$TBAcmMemo") = Tag()
@@ -146,6 +147,48 @@ Public Class FrmCysalinOtherTests
         b.Click("BtnDelete")
         Assert.Equal(0, Rows("actmain", no))
         Assert.Equal("", linked())
+        ' Opening the handed address again, its hand-over already taken, opens the page as the menu entry does.
+        b.Open(handed)
+        Assert.Equal((False, True), (Disabled(b, "BtnAdd"), Disabled(b, "BtnSave")))
+    End Sub
+
+    <Fact>
+    Public Sub Job6_DeletingAHandedCaseOnALaterVisitFreesItsRows()
+        Dim linked = Function() Browser.Rows("SELECT concat_ws(' ', acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtlextra WHERE acmyear=@p0 AND acpextno='E002'", Year).Single()("x").ToString()
+        Browser.Rows("UPDATE actpaydtlextra SET acmno=NULL, acmno1=NULL, acppayyear=NULL, acppayno=NULL WHERE acmyear=@p0", Year)
+        Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx?page=FrmCysalinOther")
+        b.Fields("CBLRecord$1") = "E002"
+        b.Click("BtnSend")
+        Dim no = CInt(Current(b))
+        b.Fields("UCOtherMain$TBAcmMemo") = Tag()
+        AddLine(b, 2200)
+        b.Click("BtnSave")
+        Assert.Equal($"{no} 0 {Year} 1", linked())
+        b = Find(Browser.SignIn(1).OpenMenu("值班費代支"), no)
+        Assert.Equal(no.ToString(), Current(b))
+        b.Click("BtnDelete")
+        Assert.Equal(0, Rows("actmain", no))
+        Assert.Equal("", linked())
+    End Sub
+
+    <Fact>
+    Public Sub Job6_HandedTravelRowsAreCheckedAgainstTheirTotalAndLinkedToTheCase()
+        Dim linked = Function() String.Join(",", Browser.Rows("SELECT concat_ws(' ', acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtltrl WHERE acmyear=@p0 AND acpextno='T001' ORDER BY apdno", Year).Select(Function(r) r("x").ToString()))
+        Browser.Rows("UPDATE actpaydtltrl SET acmno=NULL, acvno=NULL, acmno1=NULL, acvno1=NULL, acppayyear=NULL, acppayno=NULL, acvsubno=NULL WHERE acmyear=@p0", Year)
+        Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx?page=FrmCysalinOther")
+        b.Fields("DDLKind") = "Travel" : b.PostBack("DDLKind")
+        b.Fields("CBLRecord$0") = "T001"
+        b.Click("BtnSend")
+        Assert.Equal("500", b.Fields("UCOtherMain$TBAcmMoney"))
+        Dim no = CInt(Current(b))
+        b.Fields("UCOtherMain$TBAcmMemo") = Tag()
+        AddLine(b, 500)
+        b.Click("BtnSave")
+        Assert.Empty(b.Alerts())
+        Assert.Equal("Travel|500", Vals(CaseRow(no), "acmkidnum", "acmmoney"))
+        Assert.Equal($"{no} 0 {Year} 1,{no} 0 {Year} 1", linked())
+        b.Click("BtnDelete")
+        Assert.Equal(",", linked())
     End Sub
 
     ' ---- the rules the jobs rest on ----
@@ -180,5 +223,45 @@ Public Class FrmCysalinOtherTests
         a.Fields("UCOtherMain$TBAcmMemo") = "x3" : a.Click("BtnSave")
         Assert.Empty(a.Alerts())
         Assert.Equal("x3", Vals(CaseRow(no), "acmsubmemo"))
+    End Sub
+
+    <Fact>
+    Public Sub TheSecretarysBoxShowsTheStoredConfirmationNotTheSeparatePaymentFlag()
+        Dim no = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 20, Sub(x) x.Check("CBSeparateFlag"))
+        Assert.Equal("1", Vals(CaseRow(no), "acmprodkind"))
+        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
+        Assert.Equal((no.ToString(), True, False), (Current(b), Checked(b, "CBSeparateFlag"), Checked(b, "CBSecrearyFlag")))
+    End Sub
+
+    <Fact>
+    Public Sub TheSupervisorsSaveKeepsTheDayTheCaseWasUnitPassed()
+        Dim s = Browser.SignIn(3).OpenMenu(Supervisor)
+        Dim no = AddCase(s, Tag(), 60)
+        Browser.Rows("UPDATE actmain SET acmunitpassdate=make_date(@p0 + 1911, 1, 5) WHERE acmyear=@p0 AND acmno=@p1;" &
+                     " UPDATE actpay SET acpunitpassdate=make_date(@p0 + 1911, 1, 5) WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+        s = Find(Browser.SignIn(3).OpenMenu(Supervisor), no)
+        s.Click("BtnEdit")
+        s.Fields("UCOtherMain$TBAcmMemo") = Tag() : s.Click("BtnSave")
+        Assert.Empty(s.Alerts())
+        Assert.Equal((New Date(Date.Today.Year, 1, 5), New Date(Date.Today.Year, 1, 5)), (CDate(CaseRow(no)("acmunitpassdate")), CDate(Pay(no)("acpunitpassdate"))))
+    End Sub
+
+    <Fact>
+    Public Sub ACaseWhosePaymentLinesBelongToAnEarlierCaseCannotBeEditedOrDeletedHere()
+        Dim earlier = InsertCase("03", Date.Today.Month, 30)
+        Dim no = InsertCase("03", Date.Today.Month, 40)
+        Browser.Rows("UPDATE actpayvisa SET acmnoprv=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, no, earlier)
+        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
+        Assert.Equal((no.ToString(), True, True), (Current(b), Disabled(b, "BtnEdit"), Disabled(b, "BtnDelete")))
+    End Sub
+
+    <Fact>
+    Public Sub WhileEditingTheListsRowsCannotBeChosen()
+        InsertCase("03", Date.Today.Month, 50)
+        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
+        AddCase(b, Tag(), 70)
+        b.Click("BtnEdit")
+        Assert.True(Grid(b).Count > 1)
+        Assert.All(Grid(b), Sub(r) Assert.Contains(r(0), {"V", ""}))
     End Sub
 End Class
