@@ -155,7 +155,7 @@ Partial Public Class FrmCaseOther
         ' This is an exact, case-insensitive match. The product controls are only loaded for
         ' "ProdEx".
         If LCase(strDefKidNum) = LCase("ProdEx") Then
-            strShowFlagByAcmKidNum = "display:black"
+            strShowFlagByAcmKidNum = "display:block"
 
             Dim PlaceHolder As System.Web.UI.WebControls.PlaceHolder
             PlaceHolder = CType(FindControl("PlaceHolder3"), PlaceHolder)

@@ -21,8 +21,8 @@ Partial Public Class FrmCaseOther
             CBAccPassFlag.Checked = False
             CBAccPassFlag.ToolTip = ""
         End If
-        ' Both CBSecrearyFlag and CBSeparateFlag reflect acmProdKind.
-        Me.CBSecrearyFlag.Checked = IIf(parRow("acmProdKind") & "" = "1", True, False)
+        ' The secretary's confirmation is stored on the case's procurement row, not in acmProdKind (the separate-payment flag).
+        Me.CBSecrearyFlag.Checked = IIf(MsDbFun.Scalar(Nothing, "Select acmProdAssFlag From actMainProd Where acmYear=@p0 And acmNo=@p1 And acmNo1=0", parRow("acmYear"), parRow("acmNo")) & "" = "1", True, False)
 
         If parRow("acmUnitPassFlag") & "" = "1" Then
             CBAcmUnitPassFlag.Checked = True

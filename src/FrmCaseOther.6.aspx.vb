@@ -345,9 +345,8 @@ Partial Class FrmCaseOther
             End If
 
 
-            If strUnitKey <> Nothing Then
-                UpdateOtherUnitData(intDefYear, objCtrl1.GetAcmNo, intDefYear, 1, strUnitKey, 0, 0, False, Nothing, Nothing, trans)
-            End If
+            ' Frees the rows linked to the case, also on a later visit when no hand-over (strUnitKey) is open.
+            UpdateOtherUnitData(intDefYear, objCtrl1.GetAcmNo, intDefYear, 1, strUnitKey, 0, 0, False, Nothing, Nothing, trans)
 
             DB.BaseSql.DAT.BasePayMDL.UpdateMyFinalFlag(intDefYear, objCtrl1.GetAcmWordNum, IIf(CBAccPassFlag.Checked, "1", "0"), objCtrl1.GetPassDate, Nothing, "12", comtmp:=comm, contmp:=conn, trtmp:=trans)
 

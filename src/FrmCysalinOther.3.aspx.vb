@@ -93,7 +93,7 @@ Partial Public Class FrmCysalinOther
         strAcmWordNum = (Request.QueryString("acmwordnum")) & ""
 
         If LCase(strDefKidNum) = LCase("ProdEx") Then
-            strShowFlagByAcmKidNum = "display:black"
+            strShowFlagByAcmKidNum = "display:block"
             Dim myPlaceHolder As PlaceHolder = CType(Me.FindControl("PlaceHolder3"), PlaceHolder)
             If myPlaceHolder IsNot Nothing Then
                 Try

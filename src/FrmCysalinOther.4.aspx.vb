@@ -148,7 +148,7 @@ Partial Public Class FrmCysalinOther
                 .strCtrlAutoPrePayFlag = IIf(objTmp.Checked = True, "1", "0")
             End If
             If strShowPassFlag = "1" Then
-                .strShowByPassFlag = "display:black"
+                .strShowByPassFlag = "display:block"
             End If
             .strCtrlEnableMarkDate = strEnableMarkDate
             .strCtrlEnableWorkUserName = strEnableWorkUserName

@@ -52,7 +52,7 @@ Namespace AppCtrls
         Public strCtrlLoginDepNo As String
         Public strCtrlCateGrpFlag As String
         Public strCtrlAutoPrePayFlag As String
-        ''' <summary>Style of the approval line ("display:black" shows it).</summary>
+        ''' <summary>Style of the approval line ("display:block" shows it).</summary>
         Public strShowByPassFlag As String = "display:none"
         ''' <summary>"1": the date can be typed; else a new case is dated today.</summary>
         Public strCtrlEnableMarkDate As String
