@@ -167,6 +167,10 @@ Public Class FrmCaseOtherTests
         ' Opening the hand-over's address again, once its rows were taken, opens the page to browse.
         b.Open(handed)
         Assert.Equal((True, False), (Disabled(b, "BtnSave"), Disabled(b, "BtnAdd")))
+        ' Deleting the case on a later visit frees the rows it had taken.
+        Find(Browser.SignIn(1).OpenMenu("值班費報支"), no).Click("BtnDelete")
+        Assert.Equal(0, Rows("actmain", no))
+        Assert.Empty(Browser.Rows("SELECT * FROM actpaydtlextra WHERE acmyear=@p0 AND acmno=@p1", Year, no))
     End Sub
 
     ' ---- the rules the jobs rest on ----
@@ -212,29 +216,6 @@ Public Class FrmCaseOtherTests
         Browser.Rows("UPDATE actpayvisa SET acvbgtdepcode='03' WHERE acmyear=@p0 AND acmno=@p1", Year, no)
         b.Click("BtnEdit")
         Assert.False(Disabled(b, "BtnSave"))
-    End Sub
-
-    <Fact>
-    Public Sub APaymentDrawingOnAnotherCaseCannotBeChangedOrDeleted()
-        Dim parent = InsertCase("03", Date.Today.Month, 10, kind:="Case")
-        Dim no = InsertCase("03", Date.Today.Month, 10)
-        Browser.Rows("UPDATE actpayvisa SET acmnoprv=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, no, parent)
-        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
-        Assert.Equal(no.ToString(), Current(b))
-        Assert.True(Disabled(b, "BtnEdit") AndAlso Disabled(b, "BtnDelete"))
-    End Sub
-
-    <Fact>
-    Public Sub WhileEditingNoOtherRowOfTheListCanBeChosen()
-        Browser.Rows("DELETE FROM actmain WHERE acmyear=@p0 AND acmworkunitno='04' AND acmkidnum='Other'", Year)
-        Dim nos = {InsertCase("04", Date.Today.Month, 10, "1"), InsertCase("04", Date.Today.Month, 20, "1")}
-        Dim b = Browser.SignIn(5).OpenMenu(Accounting)
-        b.Fields("DDLSortDep") = "04" : b.PostBack("DDLSortDep")
-        b.PostBack(Grid(b)(1)(0))
-        b.Click("BtnEdit")
-        Assert.Equal(nos(1).ToString(), Current(b))
-        Assert.False(Disabled(b, "BtnSave"))
-        Assert.Equal({"", "V"}, Grid(b).Select(Function(r) r(0)))
     End Sub
 
     <Fact>

@@ -226,14 +226,6 @@ Public Class FrmCysalinOtherTests
     End Sub
 
     <Fact>
-    Public Sub TheSecretarysBoxShowsTheStoredConfirmationNotTheSeparatePaymentFlag()
-        Dim no = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 20, Sub(x) x.Check("CBSeparateFlag"))
-        Assert.Equal("1", Vals(CaseRow(no), "acmprodkind"))
-        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
-        Assert.Equal((no.ToString(), True, False), (Current(b), Checked(b, "CBSeparateFlag"), Checked(b, "CBSecrearyFlag")))
-    End Sub
-
-    <Fact>
     Public Sub TheSupervisorsSaveKeepsTheDayTheCaseWasUnitPassed()
         Dim s = Browser.SignIn(3).OpenMenu(Supervisor)
         Dim no = AddCase(s, Tag(), 60)
@@ -244,24 +236,5 @@ Public Class FrmCysalinOtherTests
         s.Fields("UCOtherMain$TBAcmMemo") = Tag() : s.Click("BtnSave")
         Assert.Empty(s.Alerts())
         Assert.Equal((New Date(Date.Today.Year, 1, 5), New Date(Date.Today.Year, 1, 5)), (CDate(CaseRow(no)("acmunitpassdate")), CDate(Pay(no)("acpunitpassdate"))))
-    End Sub
-
-    <Fact>
-    Public Sub ACaseWhosePaymentLinesBelongToAnEarlierCaseCannotBeEditedOrDeletedHere()
-        Dim earlier = InsertCase("03", Date.Today.Month, 30)
-        Dim no = InsertCase("03", Date.Today.Month, 40)
-        Browser.Rows("UPDATE actpayvisa SET acmnoprv=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, no, earlier)
-        Dim b = Find(Browser.SignIn(1).OpenMenu(Clerk), no)
-        Assert.Equal((no.ToString(), True, True), (Current(b), Disabled(b, "BtnEdit"), Disabled(b, "BtnDelete")))
-    End Sub
-
-    <Fact>
-    Public Sub WhileEditingTheListsRowsCannotBeChosen()
-        InsertCase("03", Date.Today.Month, 50)
-        Dim b = Browser.SignIn(1).OpenMenu(Clerk)
-        AddCase(b, Tag(), 70)
-        b.Click("BtnEdit")
-        Assert.True(Grid(b).Count > 1)
-        Assert.All(Grid(b), Sub(r) Assert.Contains(r(0), {"V", ""}))
     End Sub
 End Class

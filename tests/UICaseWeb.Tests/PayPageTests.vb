@@ -94,7 +94,7 @@ Public MustInherit Class PayPageTests
     <Fact>
     Public Sub Job7_ProdExShowsAndSavesTheProcurementAndProductSubForms()
         Dim b = Browser.SignIn(1).OpenMenu(strProdMenu)
-        Assert.Contains("display:black", b.Doc.GetElementbyId("UCProdApply_DGProd").ParentNode.ParentNode.OuterHtml)
+        Assert.Contains("display:block", b.Doc.GetElementbyId("UCProdApply_DGProd").ParentNode.ParentNode.OuterHtml)
         Dim no = AddCase(b, Tag(), 300, Sub(x)
                                             x.Fields("UCProdApply$TBName") = "紙" : x.Fields("UCProdApply$TBQty") = "3" : x.Fields("UCProdApply$TBPrice") = "100"
                                             x.Click("UCProdApply$BtnAddItem")
@@ -136,5 +136,32 @@ Public MustInherit Class PayPageTests
         ' One more in January fits January's amount but not what is left up to this month.
         Assert.Equal(0, AddCase(b, Tag(), 1, Sub(x) x.Fields(strMain & "$TBAcmMarkDate") = $"{Year}/01/02", "P02", "1:2054"))
         Assert.Contains($"截至 {m} 月", b.Alerts().Single())
+    End Sub
+
+    <Fact>
+    Public Sub APaymentDrawingOnAnotherCaseCannotBeChangedOrDeleted()
+        Dim parent = InsertCase("03", Date.Today.Month, 10, kind:="Case")
+        Dim no = InsertCase("03", Date.Today.Month, 10)
+        Browser.Rows("UPDATE actpayvisa SET acmnoprv=@p2 WHERE acmyear=@p0 AND acmno=@p1", Year, no, parent)
+        Dim b = Find(Browser.SignIn(1).OpenMenu(strClerk), no)
+        Assert.Equal((no.ToString(), True, True), (Current(b), Disabled(b, "BtnEdit"), Disabled(b, "BtnDelete")))
+    End Sub
+
+    <Fact>
+    Public Sub WhileEditingNoOtherRowOfTheListCanBeChosen()
+        InsertCase("03", Date.Today.Month, 50)
+        Dim b = Find(Browser.SignIn(1).OpenMenu(strClerk), InsertCase("03", Date.Today.Month, 70))
+        b.Click("BtnEdit")
+        Assert.False(Disabled(b, "BtnSave"))
+        Assert.True(Grid(b).Count > 1)
+        Assert.All(Grid(b), Sub(r) Assert.Contains(r(0), {"V", ""}))
+    End Sub
+
+    <Fact>
+    Public Sub TheSecretarysBoxShowsTheStoredConfirmationNotTheSeparatePaymentFlag()
+        Dim no = AddCase(Browser.SignIn(1).OpenMenu(strClerk), Tag(), 20, Sub(x) x.Check("CBSeparateFlag"))
+        Assert.Equal("1", Vals(CaseRow(no), "acmprodkind"))
+        Dim b = Find(Browser.SignIn(1).OpenMenu(strClerk), no)
+        Assert.Equal((no.ToString(), True, False), (Current(b), Checked(b, "CBSeparateFlag"), Checked(b, "CBSecrearyFlag")))
     End Sub
 End Class
