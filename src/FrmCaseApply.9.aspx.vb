@@ -331,10 +331,11 @@ Partial Public Class FrmCaseApply
     ''' </summary>
     Private Sub AccPassProcess()
         Dim strChk As String
-        ' A result other than "OK" is shown to the user, but the update below still runs.
+        ' A result other than "OK" is shown to the user, and the approval is left as it is.
         strChk = BaseFun.ChkStageData(intDefYear, TBAcmWordNum.ToolTip, 1)
         If strChk <> "OK" Then
             WebMsgFun.Show(strChk)
+            Exit Sub
         End If
 
         Dim ts1 As SqlTransaction

@@ -220,6 +220,18 @@ Public Class FrmCaseApplyTests
     ' ---- the rules the jobs rest on ----
 
     <Fact>
+    Public Sub TheAccountingOfficeCannotPassACaseWhoseLinesDoNotAddUpToItsMoney()
+        Dim no = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 300)
+        Browser.Rows("UPDATE actmain SET acmmoney=400, acmunitpassflag='1' WHERE acmyear=@p0 AND acmno=@p1", Year, no)
+        Dim b = Browser.SignIn(5).OpenMenu(Accounting)
+        b.Fields("DDLSortDep") = "" : b.PostBack("DDLSortDep")
+        Find(b, no)
+        b.Check("CBAccPassFlag") : b.PostBack("CBAccPassFlag")
+        Assert.Equal({"簽證金額(300)與動支金額(400)不符。"}, b.Alerts())
+        Assert.Equal("0", Vals(CaseRow(no), "acmpassflag"))
+    End Sub
+
+    <Fact>
     Public Sub SaveRefusesWithEveryCheckNumberedAndKeepsTheNewCase()
         Dim b = Browser.SignIn(1).OpenMenu(Clerk)
         b.Click("BtnAdd")
