@@ -204,7 +204,8 @@ Partial Public Class FrmCaseOther
             ' buttons, so the user can submit the add again from the same screen.
             objCtrl1.strWorkStatus = Me.ViewState("strWorkStatus")
             objCtrl2.SetWorkStatus = Me.ViewState("strWorkStatus")
-            sqlTrans.Rollback()
+            ' A step after Commit may throw; the committed transaction is not rolled back then.
+            If sqlTrans.Connection IsNot Nothing Then sqlTrans.Rollback()
 
             If Not objCtrl3 Is Nothing Then
                 objCtrl3.SetWorkStatus = Me.ViewState("strWorkStatus")
@@ -461,8 +462,9 @@ Partial Public Class FrmCaseOther
             If bolChkCn Then
                 ToolsFun.WebMsgFun.Show(ex.Message)
                 parSqlTrans.Rollback()
+            Else
+                Throw ex
             End If
-            ToolsFun.WebMsgFun.Show(ex.Message)
         Finally
             If bolChkCn Then
                 parSqlCm.Dispose()
