@@ -218,10 +218,10 @@ Partial Class FrmCaseOther
                     objCtrlMoney = ToolsFun.MsDbFun.GetDbVal(strSqlTxt)
                 Case LCase("Trl1")
                     strPayName = "國內差旅"
-                    objCtrlMoney = GetOtherUnitTrlMoney()
+                    objCtrlMoney = DB.BaseSql.DAT.BasePayVal.GetPayDtlTrlMoneyVal(intDefYear, SplitUnitKeys(strUnitKey))
                 Case LCase("Trl2")
                     strPayName = "國外差旅"
-                    objCtrlMoney = GetOtherUnitTrlMoney()
+                    objCtrlMoney = DB.BaseSql.DAT.BasePayVal.GetPayDtlTrlMoneyVal(intDefYear, SplitUnitKeys(strUnitKey))
                 Case LCase("STrl")
                     strPayName = "短差費"
                     strSqlTxt = " Select Sum(acpExtMoney) From actPayExtraTrl Where acmYear =" & intDefYear & " And acpExtNo In (" & strUnitKey & ")"
@@ -281,23 +281,6 @@ Partial Class FrmCaseOther
             strM = "OK"
         End If
         Return strM
-    End Function
-
-    ''' <summary>
-    ''' The total of the handed travel detail rows (actPayDtlTrl) that strUnitKey lists, its keys
-    ''' bound as parameters; 0 when it lists none.
-    ''' </summary>
-    Private Function GetOtherUnitTrlMoney() As Double
-        Dim lstUnitKeys As System.Collections.Generic.List(Of String) = SplitUnitKeys(strUnitKey)
-        Dim lstParamNames As New System.Collections.Generic.List(Of String)
-        Dim lstValues As New System.Collections.Generic.List(Of Object)
-        If lstUnitKeys.Count = 0 Then Return 0
-        lstValues.Add(intDefYear)
-        For intIdx As Integer = 0 To lstUnitKeys.Count - 1
-            lstParamNames.Add("@p" & CStr(intIdx + 1))
-            lstValues.Add(lstUnitKeys(intIdx))
-        Next
-        Return Val(ToolsFun.MsDbFun.Scalar(Nothing, " Select Sum(apdMoney) From actPayDtlTrl Where acmYear =@p0 And acpExtNo In (" & String.Join(", ", lstParamNames.ToArray()) & ")", lstValues.ToArray()) & "")
     End Function
 
     Private Function UpdateDeleteData() As String

@@ -270,7 +270,7 @@ Partial Public Class FrmCysalinOther
 
                 Case LCase("Travel")
                     strOthType = "差旅費"
-                    dblOthVisaMoney = GetOtherUnitTrlMoney()
+                    dblOthVisaMoney = DB.BaseSql.DAT.BasePayVal.GetPayDtlTrlMoneyVal(intDefYear, SplitUnitKeys(strUnitKey))
                 Case LCase("STrl")
                     strOthType = "短差費"
                     strSql = " Select Sum(acpExtMoney) From actPayExtraTrl Where acmYear =" & intDefYear & " And acpExtNo In (" & strUnitKey & ")"
@@ -343,23 +343,6 @@ Partial Public Class FrmCysalinOther
         If strCheck = "" Then strCheck = "OK"
         Return strCheck
 
-    End Function
-
-    ''' <summary>
-    ''' The total of the handed travel detail rows (actPayDtlTrl) that strUnitKey lists, its keys
-    ''' bound as parameters; 0 when it lists none.
-    ''' </summary>
-    Private Function GetOtherUnitTrlMoney() As Double
-        Dim lstUnitKeys As System.Collections.Generic.List(Of String) = SplitUnitKeys(strUnitKey)
-        Dim lstParamNames As New System.Collections.Generic.List(Of String)
-        Dim lstValues As New System.Collections.Generic.List(Of Object)
-        If lstUnitKeys.Count = 0 Then Return 0
-        lstValues.Add(intDefYear)
-        For intIdx As Integer = 0 To lstUnitKeys.Count - 1
-            lstParamNames.Add("@p" & CStr(intIdx + 1))
-            lstValues.Add(lstUnitKeys(intIdx))
-        Next
-        Return Val(ToolsFun.MsDbFun.Scalar(Nothing, " Select Sum(apdMoney) From actPayDtlTrl Where acmYear =@p0 And acpExtNo In (" & String.Join(", ", lstParamNames.ToArray()) & ")", lstValues.ToArray()) & "")
     End Function
 
     '刪除資料，找出對應的子檔資料 
