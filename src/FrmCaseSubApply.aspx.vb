@@ -358,7 +358,7 @@ Public Class FrmCaseSubApply
 
     End Sub
 
-    Private Sub FrmTravelApply_PreRender(sender As Object, e As System.EventArgs) Handles Me.PreRender
+    Private Sub FrmCaseSubApply_PreRender(sender As Object, e As System.EventArgs) Handles Me.PreRender
 
         If BindFlag = True Then
             DataGrid1.DataBind()
@@ -420,7 +420,7 @@ Public Class FrmCaseSubApply
 
     End Sub
 
-    Private Sub FrmProdSubApply_PreRenderComplete(sender As Object, e As EventArgs) Handles Me.PreRenderComplete
+    Private Sub FrmCaseSubApply_PreRenderComplete(sender As Object, e As EventArgs) Handles Me.PreRenderComplete
 
         Dim ShowUrl As String = "&acmYear=" & intDefYear & "&acmNo=" & Val(TBAcmWordNum.ToolTip) & "&acmwordnum=" & TBAcmWordNum.Text & _
             "&acmNo1=" & objCtrl1.GetAcmNo1Val & "&acpPayYear=0&acpPayNo=0&acmkidnum=" & strDefKidNum & "&page1qty=7&page2qty=43"

@@ -184,7 +184,7 @@ Partial Public Class FrmCysalinOther
 
     End Sub
 
-    Private Sub FrmCaseOther_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
+    Private Sub FrmCysalinOther_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
         If BindFlag = True Then
             DataGrid1.DataBind()
             BindFlag = False
@@ -239,7 +239,7 @@ Partial Public Class FrmCysalinOther
     ''' <summary>
     ''' 頁面最後加載的時候
     ''' </summary>
-    Private Sub FrmCaseOther_PreRenderComplete(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRenderComplete
+    Private Sub FrmCysalinOther_PreRenderComplete(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRenderComplete
         Dim tmpBtn As HtmlControls.HtmlInputButton
 
 

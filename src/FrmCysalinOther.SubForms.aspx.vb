@@ -15,7 +15,7 @@ Partial Class FrmCysalinOther
 
 
     '在此處放置使用者程式碼以初始化網頁
-    Private Sub FrmCaseOther_InitComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.InitComplete
+    Private Sub FrmCysalinOther_InitComplete(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.InitComplete
 
         '每一個 Tab 要先在 Aspx 放置 Place Holder 然後程式才能 Add Control
         objTmpCtrl1 = Me.LoadControl("..\AppCtrls\CtrlsAct\UCOtherMain.ascx") '一般出差
