@@ -49,8 +49,8 @@ Public Class FrmCaseBid
         PlaceHolder1.Controls.Add(objCtrl1)
         PlaceHolder3.Controls.Add(objCtrl3)
         '自訂Delegate
-        AddHandler UCActVisa2.GetCurrentAcmNo2Val, AddressOf GetCurrentAcmNo1Val
-        AddHandler UCActMain2.DDLAcmNo2_ChangeEven, AddressOf SetDDLAcmNo1Flag
+        AddHandler UCActVisa2.GetCurrentAcmNo2Val, AddressOf GetCurrentAcmNo2Val
+        AddHandler UCActMain2.DDLAcmNo2_ChangeEven, AddressOf SetDDLAcmNo2Flag
         AddHandler UCActMain2.GetAllSessionData_Even, AddressOf SetAllCtrlVariable
         AddHandler UCActVisa2.SetBtnStatusByVisaMoneyLeft, AddressOf SetBtnEnabledByVisaMoney
         AddHandler UCActMain2.SetBtnStatusByVisaMoneyLeft, AddressOf SetBtnEnabledByVisaMoney
@@ -73,7 +73,7 @@ Public Class FrmCaseBid
         If parDelFlag Then Me.BtnDelete.Enabled = False
     End Sub
 
-    Private Sub SetDDLAcmNo1Flag(ByVal parFlag As Boolean)
+    Private Sub SetDDLAcmNo2Flag(ByVal parFlag As Boolean)
         bolDDLAcmNo2Flag = parFlag
     End Sub
 
@@ -81,7 +81,7 @@ Public Class FrmCaseBid
         parAcmMarkDate = objCtrl1.GetAcmMarkDate
     End Sub
 
-    Private Sub GetCurrentAcmNo1Val()
+    Private Sub GetCurrentAcmNo2Val()
         objCtrl3.SetDefAcmNo2 = objCtrl1.GetAcmNo2Val
     End Sub
 
@@ -222,8 +222,8 @@ Public Class FrmCaseBid
             Call CheckBtnFun()
         End If
 
-        RemoveHandler UCActVisa2.GetCurrentAcmNo2Val, AddressOf GetCurrentAcmNo1Val
-        RemoveHandler UCActMain2.DDLAcmNo2_ChangeEven, AddressOf SetDDLAcmNo1Flag
+        RemoveHandler UCActVisa2.GetCurrentAcmNo2Val, AddressOf GetCurrentAcmNo2Val
+        RemoveHandler UCActMain2.DDLAcmNo2_ChangeEven, AddressOf SetDDLAcmNo2Flag
         RemoveHandler UCActMain2.GetAllSessionData_Even, AddressOf SetAllCtrlVariable
         RemoveHandler UCActVisa2.SetBtnStatusByVisaMoneyLeft, AddressOf SetBtnEnabledByVisaMoney
         RemoveHandler UCActMain2.SetBtnStatusByVisaMoneyLeft, AddressOf SetBtnEnabledByVisaMoney
@@ -278,7 +278,7 @@ Public Class FrmCaseBid
             Else
                 .SetDefAcmNo1 = 0
             End If
-            .SetDefAcmNo2 = Val(objCtrl1.GetAcmNo2Val)
+            .SetDefAcmNo2 = objCtrl1.GetAcmNo2Val
         End With
     End Sub
     '檢查index的值是否合理
