@@ -354,8 +354,8 @@ Partial Class FrmCaseApply
                     Exit Sub
                 Else
                     '----------------為增加資料導向所設置變數
-                    strAddAcmYear = intDefYear
-                    strAddAcmNo = Val(TBAcmWordNum.ToolTip)
+                    intAddAcmYear = intDefYear
+                    intAddAcmNo = Val(TBAcmWordNum.ToolTip)
 
                     Call ClearGrid1Index()
                     strLoadAddMe = TBAcmWordNum.Text

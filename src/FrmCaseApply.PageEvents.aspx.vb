@@ -73,7 +73,7 @@ Partial Public Class FrmCaseApply
                         ' The value is converted implicitly to Integer.
                         intHisListFlag = Split(arrObjs(i), "=")(1)
                     ElseIf LCase(Split(arrObjs(i), "=")(0)) = LCase("AllowAdd") Then
-                        bolAllowAdd = Split(arrObjs(i), "=")(1)
+                        strAllowAdd = Split(arrObjs(i), "=")(1)
                     ElseIf LCase(Split(arrObjs(i), "=")(0)) = LCase("LoadSortDepFlag") Then
                         strLoadSortDepFlag = Split(arrObjs(i), "=")(1)
                     ElseIf LCase(Split(arrObjs(i), "=")(0)) = LCase("ShowNotUnitPass") Then
@@ -279,11 +279,11 @@ Partial Public Class FrmCaseApply
         ElseIf ViewState("strWorkStatus") <> "add" AndAlso ViewState("strWorkStatus") <> "edit" Then
             If DataGrid1.Items.Count > 0 Then
                 Call CheckGrid1IndexValide()                '檢查DataGrid1的索引值是否合理
-                ' strAddAcmNo is an Integer, so comparing it with Nothing means comparing with 0.
+                ' intAddAcmNo is an Integer, so comparing it with Nothing means comparing with 0.
                 ' A new number of 0 counts as no new entry.
-                If strAddAcmNo <> Nothing Then
-                    Call MoveToCurrentData(strAddAcmNo, Nothing, Nothing, Nothing, 0, 0)
-                    strAddAcmNo = Nothing
+                If intAddAcmNo <> Nothing Then
+                    Call MoveToCurrentData(intAddAcmNo, Nothing, Nothing, Nothing, 0, 0)
+                    intAddAcmNo = Nothing
                 Else
                     Call GetCurrentData(CInt(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(2).Text), DataGrid1.Items(DataGrid1.SelectedIndex).Cells(14).Text, Nothing, Nothing)
                 End If
@@ -336,7 +336,7 @@ Partial Public Class FrmCaseApply
         End With
         '增加列印 權限控制 end
 
-        If bolAllowAdd = "0" Then BtnAdd.Enabled = False
+        If strAllowAdd = "0" Then BtnAdd.Enabled = False
 
         ' Handlers are detached before the references are cleared below. RemoveHandler for a
         ' handler that is not attached does nothing.

@@ -82,12 +82,8 @@ Partial Class FrmCaseApply
     Public strDefKidNum As String
     Public strModFlag As String
 
-    ''' <summary>
-    ''' These hold Integers despite the str prefix. With Option Strict Off, assigning non-numeric
-    ''' text converts at run time and throws.
-    ''' </summary>
-    Dim strAddAcmNo As Integer
-    Dim strAddAcmYear As Integer
+    Dim intAddAcmNo As Integer
+    Dim intAddAcmYear As Integer
     '登入者帳號相關資料
     Dim strDefUserNo As String
     ''' <summary>
@@ -128,10 +124,7 @@ Partial Class FrmCaseApply
 
     '其他檢查旗號
     Dim strLoadAddMe As String = ""
-    ''' <summary>
-    ''' This is a String flag despite the bol prefix. Compare it with "1", not with True.
-    ''' </summary>
-    Dim bolAllowAdd As String = "1"
+    Dim strAllowAdd As String = "1"
     Dim strLoadSortDepFlag As String = "0"
 
     Private objCtrl1 As AppCtrls.UCProdApply    '一般主檔

@@ -21,7 +21,7 @@ Public Class FrmCaseBid
     Private strDefKidNum As String '直接用最後的類別代號去預設
     Private strDefKidNumNot As String '直接用最後的類別的代號去篩選
     Public strModFlag As String
-    Private strAddAcmNo As Integer, strAddAcmNo1 As Integer
+    Private intAddAcmNo As Integer, intAddAcmNo1 As Integer
     Private strDefUserNo As String
     Private strDefUserName As String
     Private strDefUserLevel As String
@@ -195,9 +195,9 @@ Public Class FrmCaseBid
             'cancel,delete 
             If DataGrid1.Items.Count > 0 Then
                 Call CheckGrid1IndexValide()
-                If strAddAcmNo <> 0 Then '新增時，將findsql的值代入
-                    Call MoveToCurrentData(strAddAcmNo, strAddAcmNo1) '找到新增的資料
-                    strAddAcmNo = 0
+                If intAddAcmNo <> 0 Then '新增時，將findsql的值代入
+                    Call MoveToCurrentData(intAddAcmNo, intAddAcmNo1) '找到新增的資料
+                    intAddAcmNo = 0
                 Else
                     Call GetCurrentData(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(2).Text, DataGrid1.Items(DataGrid1.SelectedIndex).Cells(11).Text, DataGrid1.Items(DataGrid1.SelectedIndex).Cells(4).Text)
                 End If
@@ -536,8 +536,8 @@ Public Class FrmCaseBid
                     objCtrl1.BtnAddStatus() '儲存失敗 重複新增
                     Exit Sub
                 Else
-                    strAddAcmNo = CInt(TBAcmWordNum.ToolTip)
-                    strAddAcmNo1 = CInt(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(11).Text)
+                    intAddAcmNo = CInt(TBAcmWordNum.ToolTip)
+                    intAddAcmNo1 = CInt(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(11).Text)
                     ClearGrid1Index() '清除掉索引值 以利取最新值
                 End If
             End If

@@ -465,8 +465,8 @@ Partial Public Class FrmCaseOther
 
                     ' The year and number of the new record are kept so it can be located again
                     ' after the grid index is cleared.
-                    strAddAcmYear = intDefYear
-                    strAddAcmNo = objCtrl1.GetAcmNo
+                    intAddAcmYear = intDefYear
+                    intAddAcmNo = objCtrl1.GetAcmNo
                     ClearGrid1Index()
                 End If
             End If

@@ -88,7 +88,7 @@ Partial Public Class FrmCaseOther
                         ' A non-numeric HisListFlag value makes CInt throw.
                         intHisListFlag = CInt(Split(arrMode(ll), "=")(1))
                     ElseIf LCase(Split(arrMode(ll), "=")(0) & "") = LCase("AllowAdd") Then
-                        bolAllowAdd = Split(arrMode(ll), "=")(1)
+                        strAllowAdd = Split(arrMode(ll), "=")(1)
                     ElseIf LCase(Split(arrMode(ll), "=")(0) & "") = LCase("ShowNotUnitPass") Then
                         strShowNotUnitPass = Split(arrMode(ll), "=")(1)
                     ElseIf LCase(Split(arrMode(ll), "=")(0) & "") = LCase("LoadSortDepFlag") Then
@@ -301,9 +301,9 @@ Partial Public Class FrmCaseOther
                 Call CheckGrid1IndexValide()
                 ' After an add, the grid moves to the new case number once, and then the number is
                 ' cleared.
-                If strAddAcmNo <> Nothing Then
-                    Call MoveToCurrentData(strAddAcmNo)
-                    strAddAcmNo = Nothing
+                If intAddAcmNo <> Nothing Then
+                    Call MoveToCurrentData(intAddAcmNo)
+                    intAddAcmNo = Nothing
                 Else
                     GetCurrentData(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(2).Text, DataGrid1.Items(DataGrid1.SelectedIndex).Cells(4).Text)
                 End If
@@ -351,7 +351,7 @@ Partial Public Class FrmCaseOther
         End If
         ' Only the exact value "0" disables adding. An empty or missing AllowAdd leaves the button
         ' enabled.
-        If bolAllowAdd = "0" Then
+        If strAllowAdd = "0" Then
             Me.BtnAdd.Enabled = False
         End If
 

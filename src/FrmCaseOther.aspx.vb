@@ -66,11 +66,8 @@ Partial Public Class FrmCaseOther
     Dim BindFlag As Boolean = False
     Public strDefKidNum As String
     Public strModFlag As String
-    ''' <summary>
-    ''' Declared As Integer, so it starts at 0 and cannot hold text.
-    ''' </summary>
-    Private strAddAcmNo As Integer
-    Private strAddAcmYear As Integer
+    Private intAddAcmNo As Integer
+    Private intAddAcmYear As Integer
     Private strDefUserNo As String
     Private strDefUserName As String
     Private strDefUserLevel As String
@@ -114,10 +111,7 @@ Partial Public Class FrmCaseOther
     Private strShowPassFlag As String
     Private intHisListFlag As Integer
     Private strLoadAddMe As String = ""
-    ''' <summary>
-    ''' Typed as String with "1" as the default. Compare it as text, not as a Boolean.
-    ''' </summary>
-    Private bolAllowAdd As String = "1"
+    Private strAllowAdd As String = "1"
     Private strShowNotUnitPass As String = "0"
     Private strLoadSortDepFlag As String = "0"
     ''' <summary>

@@ -33,9 +33,9 @@ Public Class FrmCaseSubApply
     Public strDefKidNum As String
     Dim strDefBaseKidNum As String
     Public strModFlag As String  '功能選項
-    Dim strAddAcmNo As Integer
-    Dim strAddAcmNo1 As Integer
-    Dim strAddAcmYear As Integer
+    Dim intAddAcmNo As Integer
+    Dim intAddAcmNo1 As Integer
+    Dim intAddAcmYear As Integer
     Dim strDefUserNo, strDefUserName As String
     Dim strDefDepNo, strDefDepName As String
     Dim strDefRankNo, strDefTeamNo, strDefTeamName As String
@@ -47,7 +47,7 @@ Public Class FrmCaseSubApply
     Dim strLoadSortDepFlag As String = "0"
     Dim strAcmWordNum As String
     Dim intHisListFlag As Integer = 9
-    Dim bolAllowAdd As String
+    Dim strAllowAdd As String
     Dim strShowNotUnitPass As String  '是否顯示已經通過承辦個判，尚未通過單位審核
     Dim strLoadAddMe As String = ""
     Dim strLoadWorkDepFlag As String '新增預設帶入的股別
@@ -264,7 +264,7 @@ Public Class FrmCaseSubApply
                     ElseIf LCase(Split(strTmpAry(i), "=")(0)) = LCase("HisListFlag") Then
                         intHisListFlag = Split(strTmpAry(i), "=")(1)
                     ElseIf LCase(Split(strTmpAry(i), "=")(0)) = LCase("AllowAdd") Then
-                        bolAllowAdd = Split(strTmpAry(i), "=")(1)
+                        strAllowAdd = Split(strTmpAry(i), "=")(1)
                     ElseIf LCase(Split(strTmpAry(i), "=")(0)) = LCase("ShowNotUnitPass") Then
                         strShowNotUnitPass = Split(strTmpAry(i), "=")(1)
                     ElseIf LCase(Split(strTmpAry(i), "=")(0)) = LCase("loadWorkDepflag") Then
@@ -386,12 +386,12 @@ Public Class FrmCaseSubApply
                 CheckGrid1IndexValide()
                 DataGrid1.Items(DataGrid1.SelectedIndex).Cells(0).Text = "V"
 
-                If strAddAcmNo <> Nothing And strAddAcmNo <> 0 Then
-                    Call MoveToCurrentData(strAddAcmNo)
-                    If strAddAcmNo1 <> Nothing And strAddAcmNo1 <> 0 Then
-                        intFindAcmNo1 = strAddAcmNo1
+                If intAddAcmNo <> Nothing And intAddAcmNo <> 0 Then
+                    Call MoveToCurrentData(intAddAcmNo)
+                    If intAddAcmNo1 <> Nothing And intAddAcmNo1 <> 0 Then
+                        intFindAcmNo1 = intAddAcmNo1
                     End If
-                    strAddAcmNo = 0
+                    intAddAcmNo = 0
                 Else
                     Call GetCurrentData(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(2).Text, DataGrid1.Items(DataGrid1.SelectedIndex).Cells(4).Text)
                 End If
@@ -1433,10 +1433,10 @@ Public Class FrmCaseSubApply
 
                     Exit Sub
                 Else
-                    strAddAcmYear = intDefYear
-                    strAddAcmNo = TBAcmWordNum.ToolTip
+                    intAddAcmYear = intDefYear
+                    intAddAcmNo = TBAcmWordNum.ToolTip
                     strLoadAddMe = TBAcmWordNum.Text
-                    strAddAcmNo1 = objCtrl1.GetAcmNo1Val
+                    intAddAcmNo1 = objCtrl1.GetAcmNo1Val
 
                     objCtrl4.ClearVSOutlayDT() 'acpPayNo
                 End If
@@ -1468,10 +1468,10 @@ Public Class FrmCaseSubApply
 
                     Exit Sub
                 Else
-                    strAddAcmYear = intDefYear
-                    strAddAcmNo = TBAcmWordNum.ToolTip
+                    intAddAcmYear = intDefYear
+                    intAddAcmNo = TBAcmWordNum.ToolTip
                     strLoadAddMe = TBAcmWordNum.Text  '此段主要在增加後能讓UC計算其該項目的數字
-                    strAddAcmNo1 = objCtrl1.GetAcmNo1Val
+                    intAddAcmNo1 = objCtrl1.GetAcmNo1Val
 
                     Call ClearGrid1Index() '增加時將其指到空，如果不是清掉才會只是一筆，資料才不會跑page到0index
                 End If

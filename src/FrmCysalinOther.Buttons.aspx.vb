@@ -555,8 +555,8 @@ Partial Public Class FrmCysalinOther
                 ' The new case number, year and sequence number are kept so the newly added case
                 ' can be located after the grid reloads.
                 strLoadAddMe = objCtrl1.GetAcmWordNum    '將最後新增完成之案件號記錄在strLoadAddMe
-                strAddAcmYear = intDefYear            'yyyy
-                strAddAcmNo = objCtrl1.GetAcmNo      '000012
+                intAddAcmYear = intDefYear            'yyyy
+                intAddAcmNo = objCtrl1.GetAcmNo      '000012
                 ' The old selection is cleared because the row positions change once the new case
                 ' appears in the grid.
                 ClearGrid1Index()

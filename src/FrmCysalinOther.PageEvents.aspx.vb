@@ -63,7 +63,7 @@ Partial Public Class FrmCysalinOther
                     ElseIf LCase(Split(ModeAry(intCount), "=")(0)) = LCase("HisListFlag") Then
                         intHisListFlag = Split(ModeAry(intCount), "=")(1)
                     ElseIf LCase(Split(ModeAry(intCount), "=")(0)) = LCase("AllowAdd") Then
-                        bolAllowAdd = Split(ModeAry(intCount), "=")(1)
+                        strAllowAdd = Split(ModeAry(intCount), "=")(1)
                     ElseIf LCase(Split(ModeAry(intCount), "=")(0)) = LCase("ShowNotUnitPass") Then
                         strShowNotUnitPass = Split(ModeAry(intCount), "=")(1)
                     ElseIf LCase(Split(ModeAry(intCount), "=")(0)) = LCase("LoadSortDepFlag") Then
@@ -211,9 +211,9 @@ Partial Public Class FrmCysalinOther
         ElseIf ViewState("strWorkStatus") <> "add" AndAlso ViewState("strWorkStatus") <> "edit" Then
             If DataGrid1.Items.Count > 0 Then
                 CheckGrid1IndexValide()
-                If strAddAcmNo <> 0 Then
-                    MoveToCurrentData(strAddAcmNo, Nothing, Nothing, Nothing)
-                    strAddAcmNo = 0
+                If intAddAcmNo <> 0 Then
+                    MoveToCurrentData(intAddAcmNo, Nothing, Nothing, Nothing)
+                    intAddAcmNo = 0
                 Else
                     GetCurrentData(DataGrid1.Items(DataGrid1.SelectedIndex).Cells(2).Text, DataGrid1.Items(DataGrid1.SelectedIndex).Cells(4).Text, Nothing, Nothing)
                 End If
@@ -263,7 +263,7 @@ Partial Public Class FrmCysalinOther
                 End If
             End If
         End If
-        If bolAllowAdd = "0" Then
+        If strAllowAdd = "0" Then
             BtnAdd.Enabled = False
         End If
 

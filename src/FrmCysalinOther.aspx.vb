@@ -67,11 +67,8 @@ Partial Class FrmCysalinOther
 
     Dim BindFlag As Boolean = False
     Public strDefKidNum, strModFlag As String
-    ''' <summary>
-    ''' Both are Integers despite the prefix, so they start at 0 until set.
-    ''' </summary>
-    Dim strAddAcmNo As Integer
-    Dim strAddAcmYear As Integer
+    Dim intAddAcmNo As Integer
+    Dim intAddAcmYear As Integer
 
     ''' <summary>
     ''' In VB.NET one As clause types every name in the list, so all eight are String and start as
@@ -108,10 +105,7 @@ Partial Class FrmCysalinOther
     Dim strShowPassFlag As String
     Dim intHisListFlag As Integer
     Dim strLoadAddMe As String = ""
-    ''' <summary>
-    ''' This is a String flag, not a Boolean, and it starts as "1".
-    ''' </summary>
-    Dim bolAllowAdd As String = "1" ''是否允許新增資料
+    Dim strAllowAdd As String = "1" ''是否允許新增資料
     Dim strShowNotUnitPass As String = "0" '' 是否顯示未單位主管面=>否-已主管審核單位已通過/否-還主管審核=>(否/是)
     Dim strLoadSortDepFlag As String = "0" '' 是否在一開始時就外帶欄位,一進頁面時會比較慢,因為會有很多重複判斷
 
