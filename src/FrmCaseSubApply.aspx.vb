@@ -2501,7 +2501,7 @@ Public Class FrmCaseSubApply
 
 #Region " Dep Pass "
 
-    Protected Sub CBDepPassFlag_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CBAcmUnitPassFlag.CheckedChanged
+    Protected Sub CBAcmUnitPassFlag_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CBAcmUnitPassFlag.CheckedChanged
 
         If Me.ViewState("strWorkStatus") <> "add" And Me.ViewState("strWorkStatus") <> "edit" Then
             If CBAcmUnitPassFlag.Enabled = True AndAlso (Request.Form(postEventSourceID) = CBAcmUnitPassFlag.UniqueID) Then
