@@ -327,12 +327,12 @@ Partial Class FrmCaseApply
     End Sub
 
     Private Sub LoadDDLStaffData()
-        Dim obj As DropDownList
+        Dim objDDLStaff As DropDownList
         Dim objWebCtrl As WebControl
         Dim strWorkDepNo As String
 
-        obj = CType(FindControl("DDLStaffName"), DropDownList)
-        If Not obj Is Nothing Then
+        objDDLStaff = CType(FindControl("DDLStaffName"), DropDownList)
+        If Not objDDLStaff Is Nothing Then
             Select Case strModFlag
                 Case "2", "3"  '請示憑證、人員時與其他明細費用
 
@@ -340,15 +340,15 @@ Partial Class FrmCaseApply
                     ' set when this runs.
                     strWorkDepNo = objCtrl2.GetBgtDep
 
-                    With obj
-                        ToolsFun.WebDDListFun.SetItems(obj, DB.BasicData.DAT.BasicData.GetStaffDataForDDL(1, strWorkDepNo), , , True, True)
+                    With objDDLStaff
+                        ToolsFun.WebDDListFun.SetItems(objDDLStaff, DB.BasicData.DAT.BasicData.GetStaffDataForDDL(1, strWorkDepNo), , , True, True)
                         If Me.ViewState("strWorkStatus") = "add" Then
                             .SelectedIndex = ToolsFun.WebDDListFun.FindIdx(.Items, strDefUserNo)
                             objWebCtrl = CType(FindControl("TBTel"), TextBox)
                             If Not objWebCtrl Is Nothing Then
                                 ' The phone field is filled only in add mode here. In edit mode it
                                 ' keeps its loaded value.
-                                CType(objWebCtrl, TextBox).Text = GetWorkUserTel(obj.SelectedValue)   '2016/09/26 加入傳真
+                                CType(objWebCtrl, TextBox).Text = GetWorkUserTel(objDDLStaff.SelectedValue)   '2016/09/26 加入傳真
                             End If
                         End If
                     End With
@@ -356,13 +356,13 @@ Partial Class FrmCaseApply
                 ' the department lists.
                 Case "5"  '待分攤
                     '只能顯示在案件上所登錄承辦單位之人員清單，不可變換，但可以再從人員清單上變更人員
-                    With obj
-                        ToolsFun.WebDDListFun.SetItems(obj, DB.BasicData.DAT.BasicData.GetStaffDataForDDL(1, strDefDepNo), , , True, True)
+                    With objDDLStaff
+                        ToolsFun.WebDDListFun.SetItems(objDDLStaff, DB.BasicData.DAT.BasicData.GetStaffDataForDDL(1, strDefDepNo), , , True, True)
                         If Me.ViewState("strWorkStatus") = "add" Then
                             .SelectedIndex = ToolsFun.WebDDListFun.FindIdx(.Items, strDefUserNo)
                             objWebCtrl = CType(FindControl("TBTel"), TextBox)
                             If Not objWebCtrl Is Nothing Then
-                                CType(objWebCtrl, TextBox).Text = GetWorkUserTel(obj.SelectedValue)   '2016/09/26 加入傳真
+                                CType(objWebCtrl, TextBox).Text = GetWorkUserTel(objDDLStaff.SelectedValue)   '2016/09/26 加入傳真
                             End If
                         End If
                     End With
@@ -373,7 +373,7 @@ Partial Class FrmCaseApply
                     itm = New ListItem
                     itm.Text = strDefUserNo & " " & strDefUserName
                     itm.Value = strDefUserNo
-                    With obj
+                    With objDDLStaff
                         .Items.Clear()
                         .Items.Add(itm)
                     End With
@@ -381,7 +381,7 @@ Partial Class FrmCaseApply
                     '其他功能選項－修改時，DDLStaffName 要顯示創建人員僅該人員姓名
                     objWebCtrl = CType(FindControl("TBTel"), TextBox)
                     If Not objWebCtrl Is Nothing Then
-                        CType(objWebCtrl, TextBox).Text = GetWorkUserTel(obj.SelectedValue)   '2016/09/26 加入傳真
+                        CType(objWebCtrl, TextBox).Text = GetWorkUserTel(objDDLStaff.SelectedValue)   '2016/09/26 加入傳真
                     End If
             End Select
         End If

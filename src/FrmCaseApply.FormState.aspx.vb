@@ -68,27 +68,27 @@ Partial Class FrmCaseApply
         DDLWorkDep.Items.Clear()
         DDLWorkDep.Items.Add(lvDDLItem)
 
-        Dim lvDDLItem2 As DropDownList
-        lvDDLItem2 = CType(FindControl("DDLStaffName"), DropDownList)
-        If Not lvDDLItem2 Is Nothing Then
+        Dim lvDdl As DropDownList
+        lvDdl = CType(FindControl("DDLStaffName"), DropDownList)
+        If Not lvDdl Is Nothing Then
             lvDDLItem = New ListItem
             ' The text is the employee number and the work user number separated by a space. The
             ' value is the employee number alone.
             lvDDLItem.Text = parRow.Item("acmEmpNo") & " " & parRow.Item("acmWorkUserNo") & ""
             lvDDLItem.Value = parRow.Item("acmEmpNo") & ""
-            lvDDLItem2.Items.Clear()
-            lvDDLItem2.Items.Add(lvDDLItem)
-            lvDDLItem2.ToolTip = parRow.Item("acmEmpNo") & ""
+            lvDdl.Items.Clear()
+            lvDdl.Items.Add(lvDDLItem)
+            lvDdl.ToolTip = parRow.Item("acmEmpNo") & ""
         End If
         '-- 抓承辦員額
         '-- 抓電話
         lvTb = CType(FindControl("TBTel"), TextBox)
         If Not lvTb Is Nothing Then
-            If Not lvDDLItem2 Is Nothing Then
+            If Not lvDdl Is Nothing Then
                 ' This reads the staff list filled just above, so it must stay after that fill and
-                ' before lvDDLItem2 is reused for DDLAcmProdDepCode. The list holds one item, so
+                ' before lvDdl is reused for DDLAcmProdDepCode. The list holds one item, so
                 ' SelectedValue is the row's acmEmpNo.
-                lvTb.Text = GetWorkUserTel(lvDDLItem2.SelectedValue)
+                lvTb.Text = GetWorkUserTel(lvDdl.SelectedValue)
             End If
         End If
 
@@ -187,43 +187,43 @@ Partial Class FrmCaseApply
         End If
 
         'acmProdDepCode
-        lvDDLItem2 = CType(FindControl("DDLAcmProdDepCode"), DropDownList)
-        If Not lvDDLItem2 Is Nothing Then
+        lvDdl = CType(FindControl("DDLAcmProdDepCode"), DropDownList)
+        If Not lvDdl Is Nothing Then
             lvDDLItem = New ListItem
             lvDDLItem.Text = parRow.Item("baiName") & ""
             ' The value joins kind code and department code with ":", e.g. "A" and "12" give
             ' "A:12". The ToolTip keeps only the department code.
             lvDDLItem.Value = parRow.Item("acmBaseItemsKindCode") & ":" & parRow.Item("acmProdDepCode") & ""
-            lvDDLItem2.Items.Clear()
-            lvDDLItem2.Items.Add(lvDDLItem)
-            lvDDLItem2.ToolTip = parRow.Item("acmProdDepCode") & ""
+            lvDdl.Items.Clear()
+            lvDdl.Items.Add(lvDDLItem)
+            lvDdl.ToolTip = parRow.Item("acmProdDepCode") & ""
         End If
 
         'acmVisaKindCode
-        lvDDLItem2 = CType(FindControl("DDLAcmVisaKind"), DropDownList)
-        If Not lvDDLItem2 Is Nothing Then
+        lvDdl = CType(FindControl("DDLAcmVisaKind"), DropDownList)
+        If Not lvDdl Is Nothing Then
             lvDDLItem = New ListItem
             lvDDLItem.Value = parRow.Item("acmVisaKindCode") & ""
             lvDDLItem.Text = parRow.Item("vskName") & ""
-            With lvDDLItem2
+            With lvDdl
                 .Items.Clear()
                 .Items.Add(lvDDLItem)
             End With
-            lvDDLItem2.ToolTip = parRow.Item("acmVisaKindCode") & ""
+            lvDdl.ToolTip = parRow.Item("acmVisaKindCode") & ""
         End If
 
         'acmProdMethodCode
-        lvDDLItem2 = CType(FindControl("DDLAcmProdMethod"), DropDownList)
-        If Not lvDDLItem2 Is Nothing Then
+        lvDdl = CType(FindControl("DDLAcmProdMethod"), DropDownList)
+        If Not lvDdl Is Nothing Then
             lvDDLItem = New ListItem
             lvDDLItem.Value = parRow.Item("acmProdMethodCode") & ""
             lvDDLItem.Text = parRow.Item("pcmName") & ""
 
-            With lvDDLItem2
+            With lvDdl
                 .Items.Clear()
                 .Items.Add(lvDDLItem)
             End With
-            lvDDLItem2.ToolTip = parRow.Item("acmProdMethodCode") & ""
+            lvDdl.ToolTip = parRow.Item("acmProdMethodCode") & ""
         End If
         'acpPayHour,acpReturnDate
 
@@ -249,13 +249,13 @@ Partial Class FrmCaseApply
 
 
         '2010/2/24 請購科別　以記錄資料為主
-        lvDDLItem2 = CType(FindControl("DDLRequireDep"), DropDownList)
-        If Not lvDDLItem2 Is Nothing Then
+        lvDdl = CType(FindControl("DDLRequireDep"), DropDownList)
+        If Not lvDdl Is Nothing Then
             lvDDLItem = New ListItem
             lvDDLItem.Text = parRow.Item("acmRequireDepName") & ""  '-- add 2011.02.17
             lvDDLItem.Value = parRow.Item("acmRequireDepCode") & ""
-            lvDDLItem2.Items.Clear()
-            lvDDLItem2.Items.Add(lvDDLItem)
+            lvDdl.Items.Clear()
+            lvDdl.Items.Add(lvDDLItem)
         End If
 
         '-- 請購人員： txt 記錄資料

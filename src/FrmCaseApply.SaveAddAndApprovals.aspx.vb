@@ -15,10 +15,10 @@ Partial Public Class FrmCaseApply
     ''' Returns "Y" on success and "N" after a rollback.
     ''' </summary>
     Private Function UpdateAddData()
-        Dim intBeginYear As Integer
-        Dim intBeginMonth As Integer
-        Dim strProjNo As String
-        Dim strLiquDate As String
+        Dim intAccMonth As Integer
+        Dim intAccDay As Integer
+        Dim strPayName As String
+        Dim strStaffName As String
 
         Dim objConnect As SqlConnection
         Dim cmdChild As SqlCommand
@@ -42,17 +42,17 @@ Partial Public Class FrmCaseApply
 
             '計算預算歸屬年月
             If strShowDDLOulYear = "1" Then
-                intBeginYear = 1
-                intBeginMonth = 1
+                intAccMonth = 1
+                intAccDay = 1
                 strDepNo = "1"
             Else
-                BaseBiz.GetAccountDate(TBAcmMarkDate.Text, intDefYear, intDefMonth, intBeginYear, intBeginMonth)
+                BaseBiz.GetAccountDate(TBAcmMarkDate.Text, intDefYear, intDefMonth, intAccMonth, intAccDay)
             End If
 
             strBgtDepNo = objCtrl2.GetBgtDep
             ' The year part is intDefYear plus 1911, with no zero padding. For example, 112 with
-            ' begin values 1 and 1 gives "2023/1/1".
-            strAccountDate = (intDefYear + 1911) & "/" & intBeginYear & "/" & intBeginMonth
+            ' accounting month and day 1 and 1 gives "2023/1/1".
+            strAccountDate = (intDefYear + 1911) & "/" & intAccMonth & "/" & intAccDay
 
             '零用金領取人
             Dim TxtCtrl As TextBox
@@ -60,7 +60,7 @@ Partial Public Class FrmCaseApply
             ' Nothing.
             TxtCtrl = CType(FindControl("TBAcmPayName"), TextBox)
             If Not (TxtCtrl Is Nothing) Then
-                strProjNo = TxtCtrl.Text
+                strPayName = TxtCtrl.Text
             End If
 
             'ddl控制項處理
@@ -68,7 +68,7 @@ Partial Public Class FrmCaseApply
 
             ddlCtrl = CType(FindControl("DDLStaffName"), DropDownList)
             If Not (ddlCtrl Is Nothing) Then
-                strLiquDate = ddlCtrl.SelectedValue
+                strStaffName = ddlCtrl.SelectedValue
             End If
 
             'checkbox控制項處理
@@ -181,16 +181,16 @@ Partial Public Class FrmCaseApply
 
             '2012/1/4 新增需求單位與請購人員
             Dim dep_Ctrl As DropDownList
-            Dim dispatchNo As String = ""
+            Dim strRequireDepCode As String = ""
             Dim txt_Ctrl As TextBox
-            Dim deputyName As String = ""
+            Dim strRequireUserName As String = ""
             dep_Ctrl = CType(FindControl("DDLRequireDep"), DropDownList)
             If Not (dep_Ctrl Is Nothing) Then
-                dispatchNo = dep_Ctrl.SelectedValue
+                strRequireDepCode = dep_Ctrl.SelectedValue
             End If
             txt_Ctrl = CType(FindControl("TBRequireUserName"), TextBox)
             If Not (txt_Ctrl Is Nothing) Then
-                deputyName = txt_Ctrl.Text
+                strRequireUserName = txt_Ctrl.Text
             End If
 
             '計畫群組判斷
@@ -213,17 +213,17 @@ Partial Public Class FrmCaseApply
             ' The budget department is stored only when it differs from DDLWorkDep. The amount has
             ' its commas stripped before Val, so "1,234.5" becomes 1234.5 and non-numeric text
             ' becomes 0.
-            BaseAct.InsertActMainData(intDefYear, Trim(TBAcmWordNum.ToolTip), strDefKidNum, intBeginYear, intBeginMonth, _
+            BaseAct.InsertActMainData(intDefYear, Trim(TBAcmWordNum.ToolTip), strDefKidNum, intAccMonth, intAccDay, _
             strAccountDate, strDepNo, 0, 0, 0, IIf(strBgtDepNo = DDLWorkDep.SelectedValue, vbNullString, strBgtDepNo), vbNullString, vbNullString, _
             TBAcmWordNum.Text, CInt(strSubNum), TBAcmTopWordNum.Text, TBAcmTopWordNum.Text, strAppDate, strDefTeamNo, strLoginDepNo, _
             vbNullString, strLoginUserNo, DDLWorkDep.SelectedValue, vbNullString, TBEmpName.Text, vbNullString, vbNullString, vbNullString, _
             vbNullString, vbNullString, vbNullString, Val(Replace(TBAcmMoney.Text, ",", "")), strMemo, strSubMemo, 0, vbNullString, 0.0, strDocFlag, strAllowanceFlag, _
-            strSeparateFlag, strProjNo, 0, vbNullString, Date.Now, strLoginUserName, Date.Now, strLoginUserName, IIf(CBAccPassFlag.Checked = True, "1", "0") _
+            strSeparateFlag, strPayName, 0, vbNullString, Date.Now, strLoginUserName, Date.Now, strLoginUserName, IIf(CBAccPassFlag.Checked = True, "1", "0") _
             , vbNullString, vbNullString, strLoginUserName, vbNullString, vbNullString, vbNullString, 0, vbNullString _
-            , strLiquDate, IIf(CBAcmUnitPassFlag.Checked = True, "1", "0"), vbNullString, vbNullString, strLoginUserName _
+            , strStaffName, IIf(CBAcmUnitPassFlag.Checked = True, "1", "0"), vbNullString, vbNullString, strLoginUserName _
             , -1, Nothing, trs, Nothing, strEpayment, strAutoTempPay, _
             vbNullString, strAcmProdDepCode, strAcmVisaKind, strProdMethod, Format(Date.Now(), "yyyy/MM/dd HH:mm:ss"), strAutoBid, intActPayHour, _
-            strReturnDate, vbNullString, strPrePayDate, dispatchNo, deputyName, StrGrpFlag, vbNullString, strFlowFlag, _
+            strReturnDate, vbNullString, strPrePayDate, strRequireDepCode, strRequireUserName, StrGrpFlag, vbNullString, strFlowFlag, _
             vbNullString, vbNullString, vbNullString, vbNullString, vbNullString, _
             vbNullString, vbNullString, vbNullString, vbNullString, vbNullString)
 

@@ -35,29 +35,29 @@ Partial Public Class FrmCaseApply
         Try
             Dim strAcmMarkDate As String = StrToDate(TBAcmMarkDate.Text, 0)
             Dim strAcmMemo As String = ""
-            Dim strYear As Integer
-            Dim strMon As Integer
+            Dim intAccMonth As Integer
+            Dim intAccDay As Integer
             '2016/5/24 如果是共用預設機關,則不須再作月份轉會計月份的計算
             If strShowDDLOulYear = "1" Then
                 ' Both parts are fixed at 1, so no accounting period is looked up.
-                strYear = 1
-                strMon = 1
+                intAccMonth = 1
+                intAccDay = 1
                 strAcmMemo = "1"
             Else
-                BaseBiz.GetAccountDate(TBAcmMarkDate.Text, intDefYear, intDefMonth, strYear, strMon, Nothing)
+                BaseBiz.GetAccountDate(TBAcmMarkDate.Text, intDefYear, intDefMonth, intAccMonth, intAccDay, Nothing)
             End If
             Dim strPreBgtDep As String = objCtrl2.GetBgtDep '先保存，因為後會改變
-            Dim strBgtNo As String = ""
-            Dim strBgtCode As String = ""
+            Dim strUnitPassUser As String = ""
+            Dim strUnitPassDate As String = ""
             'ControlPassDeal 用了｜符號，Split後可能變成三個
             If CBAcmUnitPassFlag.ToolTip.IndexOf("｜") > 0 Then
-                strBgtNo = CBAcmUnitPassFlag.ToolTip.Split("｜")(0)
-                strBgtCode = CBAcmUnitPassFlag.ToolTip.Split("｜")(1)
+                strUnitPassUser = CBAcmUnitPassFlag.ToolTip.Split("｜")(0)
+                strUnitPassDate = CBAcmUnitPassFlag.ToolTip.Split("｜")(1)
             End If
 
-            ' Built as (intDefYear + 1911)/strYear/strMon with no zero padding, so 105, 3 and 7
+            ' Built as (intDefYear + 1911)/intAccMonth/intAccDay with no zero padding, so 105, 3 and 7
             ' give "2016/3/7". When strShowDDLOulYear is "1" it always ends in "/1/1".
-            Dim ActMarkDate As String = (intDefYear + 1911) & "/" & strYear & "/" & strMon
+            Dim ActMarkDate As String = (intDefYear + 1911) & "/" & intAccMonth & "/" & intAccDay
             Dim tbPayName As TextBox = DirectCast(FindControl("TBAcmPayName"), TextBox)
             Dim strPayName As String
             ' strPayName, and strStaffName below, stay Nothing when their control is absent.
@@ -74,11 +74,11 @@ Partial Public Class FrmCaseApply
             Dim strAcmEPayment As String '電子支付
             Dim strAcpAutoTempPay As String '自動暫付
             Dim strAcpAutoBid As String '自動開標
-            Dim strAcpVisaKind As String
+            Dim strAcmProdDepCode As String
             Dim strAcpProdMethod As String '付款方式
             Dim strAcmMemo_New As String '摘要
             Dim strAcmSubMemo As String '註解
-            Dim strAcmCaseKind As String '表單種類
+            Dim strAcmVisaKind As String '表單種類
             Dim strAcmAllowanceFlag As String '津貼旗號
             Dim strAcmDocFlag As String '公文旗號
             Dim strAcmSeparateFlag As String '分段請款註記
@@ -86,11 +86,11 @@ Partial Public Class FrmCaseApply
             strAcmEPayment = ""
             strAcpAutoTempPay = ""
             strAcpAutoBid = ""
-            strAcpVisaKind = ""
+            strAcmProdDepCode = ""
             strAcpProdMethod = ""
             strAcmMemo_New = ""
             strAcmSubMemo = ""
-            strAcmCaseKind = ""
+            strAcmVisaKind = ""
             strAcmAllowanceFlag = ""
             strAcmDocFlag = ""
             strAcmSeparateFlag = ""
@@ -129,12 +129,12 @@ Partial Public Class FrmCaseApply
             End If
             Dim tmpDDLList As DropDownList = DirectCast(FindControl("DDLAcmProdDepCode"), DropDownList)
             If Not tmpDDLList Is Nothing Then
-                strAcpVisaKind = tmpDDLList.SelectedValue
+                strAcmProdDepCode = tmpDDLList.SelectedValue
             End If
             '表單種類
             tmpDDLList = DirectCast(FindControl("DDLAcmVisaKind"), DropDownList)
             If Not tmpDDLList Is Nothing Then
-                strAcmCaseKind = tmpDDLList.SelectedValue
+                strAcmVisaKind = tmpDDLList.SelectedValue
             End If
             '付款方式
             tmpDDLList = DirectCast(FindControl("DDLAcmProdMethod"), DropDownList)
@@ -203,7 +203,7 @@ Partial Public Class FrmCaseApply
             ' gives 1234567, not 1. The old budget department is passed only when it differs from
             ' the DDLWorkDep choice, otherwise Nothing. Passing tx puts the main record in the
             ' same unit of work.
-            BaseAct.EditActMainData(intDefYear, Trim(TBAcmWordNum.ToolTip), strDefKidNum, strYear, strMon, ActMarkDate, Nothing, 0, 0, 0, IIf(strPreBgtDep = DDLWorkDep.SelectedValue, Nothing, strPreBgtDep), Nothing, Nothing, TBAcmWordNum.Text, strAcmWordSubNum, TBAcmTopWordNum.Text, TBAcmTopWordNum.Text, strAcmMarkDate, strDefTeamNo, strLoginDepNo, Nothing, strLoginUserNo, DDLWorkDep.SelectedValue, Nothing, TBEmpName.Text, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Val(Replace(TBAcmMoney.Text, ",", "")), strAcmMemo_New, strAcmSubMemo, 0, Nothing, 0, strAcmDocFlag, strAcmAllowanceFlag, strAcmSeparateFlag, strPayName, 0, Nothing, Nothing, Nothing, Now, strLoginUserName, IIf(CBAccPassFlag.Checked, "1", "0"), Nothing, Nothing, strLoginUserName, Nothing, Nothing, Nothing, 0, Nothing, strStaffName, IIf(CBAcmUnitPassFlag.Checked, "1", "0"), Nothing, strBgtCode, strBgtNo, -1, Nothing, tx, Nothing, strAcmEPayment, strAcpAutoTempPay, Nothing, strAcpVisaKind, strAcmCaseKind, strAcpProdMethod, Format(Now, "yyyy/MM/dd HH:mm:ss"), strAcpAutoBid, intAcpPayHour, strAcpReturnDate, Nothing, strAcpPrePayDate, strAcpApplyDepCode, strAcpApplyUserName, strAcmCateGrpFlag, Nothing, strAcmSelfProdFlag, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            BaseAct.EditActMainData(intDefYear, Trim(TBAcmWordNum.ToolTip), strDefKidNum, intAccMonth, intAccDay, ActMarkDate, Nothing, 0, 0, 0, IIf(strPreBgtDep = DDLWorkDep.SelectedValue, Nothing, strPreBgtDep), Nothing, Nothing, TBAcmWordNum.Text, strAcmWordSubNum, TBAcmTopWordNum.Text, TBAcmTopWordNum.Text, strAcmMarkDate, strDefTeamNo, strLoginDepNo, Nothing, strLoginUserNo, DDLWorkDep.SelectedValue, Nothing, TBEmpName.Text, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Val(Replace(TBAcmMoney.Text, ",", "")), strAcmMemo_New, strAcmSubMemo, 0, Nothing, 0, strAcmDocFlag, strAcmAllowanceFlag, strAcmSeparateFlag, strPayName, 0, Nothing, Nothing, Nothing, Now, strLoginUserName, IIf(CBAccPassFlag.Checked, "1", "0"), Nothing, Nothing, strLoginUserName, Nothing, Nothing, Nothing, 0, Nothing, strStaffName, IIf(CBAcmUnitPassFlag.Checked, "1", "0"), Nothing, strUnitPassDate, strUnitPassUser, -1, Nothing, tx, Nothing, strAcmEPayment, strAcpAutoTempPay, Nothing, strAcmProdDepCode, strAcmVisaKind, strAcpProdMethod, Format(Now, "yyyy/MM/dd HH:mm:ss"), strAcpAutoBid, intAcpPayHour, strAcpReturnDate, Nothing, strAcpPrePayDate, strAcpApplyDepCode, strAcpApplyUserName, strAcmCateGrpFlag, Nothing, strAcmSelfProdFlag, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
             ' Each section control that exists on this page saves inside the same transaction,
             ' after the main record.
             If Not objCtrl1 Is Nothing Then

@@ -43,20 +43,20 @@ Partial Public Class FrmCaseApply
     End Sub
 
     Private Sub DepPassProcess()
-        Dim Sn As SqlClient.SqlConnection
-        Dim Sc As SqlClient.SqlCommand
-        Dim Ta As SqlClient.SqlTransaction
+        Dim cn As SqlClient.SqlConnection
+        Dim cmd As SqlClient.SqlCommand
+        Dim tr As SqlClient.SqlTransaction
         Dim blnHasTrans As Boolean
 
         Dim strPassDate As String
         Dim strSavePass As String
-        Dim CBMyCheckBox2 As CheckBox
+        Dim chkBox As CheckBox
 
 
         Dim intTmpTrlNo As Integer
-        Dim intIsTmpPay As Integer
+        Dim intBidFlag As Integer
 
-        blnHasTrans = CheckConnection(Sc, Ta, Sn)
+        blnHasTrans = CheckConnection(cmd, tr, cn)
 
         Try
             strPassDate = ""
@@ -69,52 +69,52 @@ Partial Public Class FrmCaseApply
             End If
             DB.BaseSql.DAT.BaseAct.UpdateAcmUnitPassFlag _
                         ("actMain", intDefYear, CInt(Val(TBAcmWordNum.ToolTip)), _
-                        IIf(Me.CBAcmUnitPassFlag.Checked, "1", "0"), strPassDate, strLoginUserName, 0, -1, -1, Nothing, Sn, Sc, Ta)
+                        IIf(Me.CBAcmUnitPassFlag.Checked, "1", "0"), strPassDate, strLoginUserName, 0, -1, -1, Nothing, cn, cmd, tr)
 
             intTmpTrlNo = 0
-            intIsTmpPay = 0
+            intBidFlag = 0
 
-            CBMyCheckBox2 = Me.FindControl("CBEPayment")
-            If Not (CBMyCheckBox2 Is Nothing) Then
-                CBMyCheckBox2.Enabled = False
+            chkBox = Me.FindControl("CBEPayment")
+            If Not (chkBox Is Nothing) Then
+                chkBox.Enabled = False
             End If
 
-            CBMyCheckBox2 = Me.FindControl("CBAutoBid")
-            If Not (CBMyCheckBox2 Is Nothing) Then
-                If CBMyCheckBox2.Checked Then
+            chkBox = Me.FindControl("CBAutoBid")
+            If Not (chkBox Is Nothing) Then
+                If chkBox.Checked Then
 
 
                     DB.BaseSql.DAT.BaseAct.UpdateAcmUnitPassFlag _
                                 ("actMain2", intDefYear, CInt(Val(TBAcmWordNum.ToolTip)), _
-                                IIf(Me.CBAcmUnitPassFlag.Checked, "1", "0"), strPassDate, strLoginUserName, 0, -1, -1, Nothing, Sn, Sc, Ta)
+                                IIf(Me.CBAcmUnitPassFlag.Checked, "1", "0"), strPassDate, strLoginUserName, 0, -1, -1, Nothing, cn, cmd, tr)
 
-                    intIsTmpPay = 1
+                    intBidFlag = 1
 
                 End If
             End If
 
-            CBMyCheckBox2 = Me.FindControl("CBAutoTempPay")
-            If Not (CBMyCheckBox2 Is Nothing) Then
-                If CBMyCheckBox2.Checked Then
+            chkBox = Me.FindControl("CBAutoTempPay")
+            If Not (chkBox Is Nothing) Then
+                If chkBox.Checked Then
 
                     DB.BaseSql.DAT.BasePayMDL.UpdateAcpUnitPassFlag _
                             ("actPay", Me.intDefYear, CInt(Val(TBAcmWordNum.ToolTip)), _
-                             IIf(Me.CBAcmUnitPassFlag.Checked, "1", "0"), strPassDate, strLoginUserName, -1, intTmpTrlNo, intIsTmpPay, Me.intDefYear, 1, -1, Nothing, Sn, Sc, Ta)
+                             IIf(Me.CBAcmUnitPassFlag.Checked, "1", "0"), strPassDate, strLoginUserName, -1, intTmpTrlNo, intBidFlag, Me.intDefYear, 1, -1, Nothing, cn, cmd, tr)
 
                 End If
             End If
 
-            Ta.Commit()
+            tr.Commit()
 
 
         Catch ex As Exception
-            Ta.Rollback()
+            tr.Rollback()
             WebMsgFun.Show(ex.Message)
         Finally
-            Ta.Dispose()
-            Sc.Dispose()
-            Sn.Close()
-            Sn.Dispose()
+            tr.Dispose()
+            cmd.Dispose()
+            cn.Close()
+            cn.Dispose()
 
         End Try
     End Sub
