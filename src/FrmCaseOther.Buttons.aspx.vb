@@ -34,29 +34,29 @@ Partial Public Class FrmCaseOther
 
         ' FindControl returns Nothing when the page has no such control, so each optional control
         ' is skipped if absent.
-        Dim objCBAllowanceFlag As CheckBox = FindControl("CBAllowanceFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Checked = IIf(parRow("acmProdVisaKind") & "" = "1", True, False)
+        Dim objChk As CheckBox = FindControl("CBAllowanceFlag")
+        If Not objChk Is Nothing Then
+            objChk.Checked = IIf(parRow("acmProdVisaKind") & "" = "1", True, False)
         End If
 
-        objCBAllowanceFlag = FindControl("CBDocFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Checked = IIf(parRow("acmProdLevelKind") & "" = "1", True, False)
+        objChk = FindControl("CBDocFlag")
+        If Not objChk Is Nothing Then
+            objChk.Checked = IIf(parRow("acmProdLevelKind") & "" = "1", True, False)
         End If
 
-        objCBAllowanceFlag = FindControl("CBSeparateFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Checked = IIf(parRow("acmProdKind") & "" = "1", True, False)
+        objChk = FindControl("CBSeparateFlag")
+        If Not objChk Is Nothing Then
+            objChk.Checked = IIf(parRow("acmProdKind") & "" = "1", True, False)
         End If
 
-        objCBAllowanceFlag = FindControl("CBAutoTempPay")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Checked = IIf(parRow("acmAutoPrePayFlag") & "" = "1", True, False)
+        objChk = FindControl("CBAutoTempPay")
+        If Not objChk Is Nothing Then
+            objChk.Checked = IIf(parRow("acmAutoPrePayFlag") & "" = "1", True, False)
         End If
 
-        Dim objDDLAcmProdDepCode As DropDownList = FindControl("DDLAcmProdDepCode")
+        Dim objDDL As DropDownList = FindControl("DDLAcmProdDepCode")
         Dim objListItem As System.Web.UI.WebControls.ListItem
-        If Not objDDLAcmProdDepCode Is Nothing Then
+        If Not objDDL Is Nothing Then
             objListItem = New System.Web.UI.WebControls.ListItem
             objListItem.Text = parRow("baiName") & ""
             ' Value joins two codes with ":", e.g. kind "A" and department "12" give "A:12".
@@ -64,37 +64,37 @@ Partial Public Class FrmCaseOther
 
             ' Each list holds only the row's own item, so the saved value shows without loading
             ' the full list.
-            objDDLAcmProdDepCode.Items.Clear()
-            objDDLAcmProdDepCode.Items.Add(objListItem)
-            objDDLAcmProdDepCode.ToolTip = parRow("acmProdDepCode") & ""
+            objDDL.Items.Clear()
+            objDDL.Items.Add(objListItem)
+            objDDL.ToolTip = parRow("acmProdDepCode") & ""
         End If
 
-        objDDLAcmProdDepCode = FindControl("DDLAcmVisaKind")
-        If Not objDDLAcmProdDepCode Is Nothing Then
+        objDDL = FindControl("DDLAcmVisaKind")
+        If Not objDDL Is Nothing Then
             objListItem = New System.Web.UI.WebControls.ListItem
             objListItem.Value = parRow("acmVisaKindCode") & ""
             objListItem.Text = parRow("vskName") & ""
 
-            With objDDLAcmProdDepCode
+            With objDDL
                 .Items.Clear()
                 .Items.Add(objListItem)
             End With
 
-            objDDLAcmProdDepCode.ToolTip = parRow("acmVisaKindCode") & ""
+            objDDL.ToolTip = parRow("acmVisaKindCode") & ""
         End If
 
-        objDDLAcmProdDepCode = FindControl("DDLAcmProdMethod")
-        If Not objDDLAcmProdDepCode Is Nothing Then
+        objDDL = FindControl("DDLAcmProdMethod")
+        If Not objDDL Is Nothing Then
             objListItem = New System.Web.UI.WebControls.ListItem
             objListItem.Value = parRow("acmProdMethodCode") & ""
             objListItem.Text = parRow("pcmName") & ""
 
-            With objDDLAcmProdDepCode
+            With objDDL
                 .Items.Clear()
                 .Items.Add(objListItem)
             End With
 
-            objDDLAcmProdDepCode.ToolTip = parRow("acmProdMethodCode") & ""
+            objDDL.ToolTip = parRow("acmProdMethodCode") & ""
         End If
     End Sub
 
@@ -136,36 +136,36 @@ Partial Public Class FrmCaseOther
             Me.CBAcmUnitPassFlag.Enabled = False
         End If
 
-        Dim objCBAllowanceFlag As CheckBox = FindControl("CBAllowanceFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = True
+        Dim objChk As CheckBox = FindControl("CBAllowanceFlag")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = True
         End If
 
-        objCBAllowanceFlag = FindControl("CBDocFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = True
+        objChk = FindControl("CBDocFlag")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = True
         End If
 
-        objCBAllowanceFlag = FindControl("CBSeparateFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = True
+        objChk = FindControl("CBSeparateFlag")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = True
         End If
 
-        objCBAllowanceFlag = FindControl("CBAddVisa")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = True
+        objChk = FindControl("CBAddVisa")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = True
         End If
 
-        objCBAllowanceFlag = FindControl("CBEPayment")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = True
+        objChk = FindControl("CBEPayment")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = True
         End If
 
-        objCBAllowanceFlag = FindControl("CBAutoTempPay")
-        If Not objCBAllowanceFlag Is Nothing Then
+        objChk = FindControl("CBAutoTempPay")
+        If Not objChk Is Nothing Then
             ' In VB a Nothing string equals "", so the box is locked only for a non-empty default.
             ' BtnAdd_Click applies that default.
-            If strDefAcvPrePayFlag <> "" Then objCBAllowanceFlag.Enabled = False Else objCBAllowanceFlag.Enabled = True
+            If strDefAcvPrePayFlag <> "" Then objChk.Enabled = False Else objChk.Enabled = True
         End If
 
         Me.DDLSortMonth.Enabled = False
@@ -209,34 +209,34 @@ Partial Public Class FrmCaseOther
             Me.CBAcmUnitPassFlag.Enabled = False
         End If
 
-        Dim objCBAllowanceFlag As CheckBox = FindControl("CBAllowanceFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = False
+        Dim objChk As CheckBox = FindControl("CBAllowanceFlag")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = False
         End If
 
-        objCBAllowanceFlag = FindControl("CBDocFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = False
+        objChk = FindControl("CBDocFlag")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = False
         End If
 
-        objCBAllowanceFlag = FindControl("CBSeparateFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = False
+        objChk = FindControl("CBSeparateFlag")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = False
         End If
 
-        objCBAllowanceFlag = FindControl("CBAddVisa")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = False
+        objChk = FindControl("CBAddVisa")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = False
         End If
 
-        objCBAllowanceFlag = FindControl("CBEPayment")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = False
+        objChk = FindControl("CBEPayment")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = False
         End If
 
-        objCBAllowanceFlag = FindControl("CBAutoTempPay")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Enabled = False
+        objChk = FindControl("CBAutoTempPay")
+        If Not objChk Is Nothing Then
+            objChk.Enabled = False
         End If
         Me.DDLSortMonth.Enabled = True
         Me.DDLSortDep.Enabled = True
@@ -257,34 +257,34 @@ Partial Public Class FrmCaseOther
         Me.CBAcmUnitPassFlag.Checked = False
         Me.CBAcmUnitPassFlag.ToolTip = ""
 
-        Dim objCBAllowanceFlag As CheckBox = FindControl("CBAllowanceFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Checked = False
+        Dim objChk As CheckBox = FindControl("CBAllowanceFlag")
+        If Not objChk Is Nothing Then
+            objChk.Checked = False
         End If
 
-        objCBAllowanceFlag = FindControl("CBDocFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Checked = False
+        objChk = FindControl("CBDocFlag")
+        If Not objChk Is Nothing Then
+            objChk.Checked = False
         End If
 
-        objCBAllowanceFlag = FindControl("CBSeparateFlag")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Checked = False
+        objChk = FindControl("CBSeparateFlag")
+        If Not objChk Is Nothing Then
+            objChk.Checked = False
         End If
 
-        objCBAllowanceFlag = FindControl("CBAddVisa")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Checked = False
+        objChk = FindControl("CBAddVisa")
+        If Not objChk Is Nothing Then
+            objChk.Checked = False
         End If
 
-        objCBAllowanceFlag = FindControl("CBEPayment")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Checked = False
+        objChk = FindControl("CBEPayment")
+        If Not objChk Is Nothing Then
+            objChk.Checked = False
         End If
 
-        objCBAllowanceFlag = FindControl("CBAutoTempPay")
-        If Not objCBAllowanceFlag Is Nothing Then
-            objCBAllowanceFlag.Checked = False
+        objChk = FindControl("CBAutoTempPay")
+        If Not objChk Is Nothing Then
+            objChk.Checked = False
         End If
 
         Dim objTextBox1 As TextBox = FindControl("TBAcmPassDate")
@@ -332,11 +332,11 @@ Partial Public Class FrmCaseOther
             Me.CBAcmUnitPassFlag.Checked = False
         End If
 
-        Dim objCBAllowanceFlag As CheckBox = FindControl("CBAutoTempPay")
-        If Not objCBAllowanceFlag Is Nothing Then
+        Dim objChk As CheckBox = FindControl("CBAutoTempPay")
+        If Not objChk Is Nothing Then
             ' Only "1" pre-checks the box. Any other non-empty default leaves it unchecked but
             ' still locked by BtnAddStatus.
-            If If(strDefAcvPrePayFlag, "") = "1" Then objCBAllowanceFlag.Checked = True
+            If If(strDefAcvPrePayFlag, "") = "1" Then objChk.Checked = True
         End If
 
         '--------------------------------------------------------

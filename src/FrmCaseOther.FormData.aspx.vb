@@ -51,19 +51,19 @@ Partial Public Class FrmCaseOther
 
     '檢查正式公文刪除，還是可編輯或刪除
     Private Sub ChkActDataInCash()
-        Dim parMsg As String
+        Dim strMsg As String
 
-        parMsg = DB.ActComFun.DAT.ActDataStatus.ChkActDataInCash(intDefYear, Val(objCtrl1.GetAcmNo), intDefYear, 1, strDefUserLevel)
+        strMsg = DB.ActComFun.DAT.ActDataStatus.ChkActDataInCash(intDefYear, Val(objCtrl1.GetAcmNo), intDefYear, 1, strDefUserLevel)
 
         If Not (strModFlag = "2" Or strModFlag = "3") Then
-            If parMsg <> "" Then
+            If strMsg <> "" Then
                 If CDbl(strDefUserLevel) > 2 Then
                     BtnEdit.Enabled = False  '若已有自動代辦則不可刪除及修改
                     BtnDelete.Enabled = False  '若已有自動代辦則不可刪除及修改
                 End If
             End If
         End If
-        LBDataMsg.Text = parMsg
+        LBDataMsg.Text = strMsg
     End Sub
 
 

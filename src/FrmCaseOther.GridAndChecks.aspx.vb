@@ -174,17 +174,17 @@ Partial Class FrmCaseOther
             Return "OK"
         End If
 
-        Dim sw As String = DB.Base.BIZ.BaseBiz.ReadFromTextFile(path)
+        Dim strChkPVSQL As String = DB.Base.BIZ.BaseBiz.ReadFromTextFile(path)
         Dim strTableYear = "Y" & Right("0" & intDefYear, 3)
-        sw = sw.Replace("{@parAcmYear}", intDefYear) _
+        strChkPVSQL = strChkPVSQL.Replace("{@parAcmYear}", intDefYear) _
             .Replace("{@parTableYear}", strTableYear) _
             .Replace("{@parAcmNo1}", 0)
 
-        sw = sw.Replace("{@parAcmNo}", objCtrl1.GetAcmNo) _
+        strChkPVSQL = strChkPVSQL.Replace("{@parAcmNo}", objCtrl1.GetAcmNo) _
             .Replace("{@parAcpPayNo}", 1) _
             .Replace("{@parAcmWordNum}", objCtrl1.GetAcmWordNum)
 
-        Dim dt As DataTable = ToolsFun.MsDbFun.GetDbTable(sw)
+        Dim dt As DataTable = ToolsFun.MsDbFun.GetDbTable(strChkPVSQL)
         If dt.Rows.Count > 0 Then
             Dim strM As String = ""
             For ii As Integer = 0 To dt.Rows.Count - 1
@@ -208,30 +208,30 @@ Partial Class FrmCaseOther
         Dim strM As String = ""
 
         If Me.TBOtherUnitFlag.Value <> Nothing AndAlso strUnitKey <> Nothing Then
-            Dim objCtrlMoney As Double
+            Dim dblOthVisaMoney As Double
             Dim strPayName As String
             Dim strSqlTxt As String
             Select Case LCase(strDefKidNum)
                 Case LCase("Extra")
                     strPayName = "值班費"
                     strSqlTxt = " Select Sum(acpExtMoney) From actPayExtra Where acmYear =" & intDefYear & " And acpExtNo In (" & strUnitKey & ")"
-                    objCtrlMoney = ToolsFun.MsDbFun.GetDbVal(strSqlTxt)
+                    dblOthVisaMoney = ToolsFun.MsDbFun.GetDbVal(strSqlTxt)
                 Case LCase("Trl1")
                     strPayName = "國內差旅"
-                    objCtrlMoney = DB.BaseSql.DAT.BasePayVal.GetPayDtlTrlMoneyVal(intDefYear, SplitUnitKeys(strUnitKey))
+                    dblOthVisaMoney = DB.BaseSql.DAT.BasePayVal.GetPayDtlTrlMoneyVal(intDefYear, SplitUnitKeys(strUnitKey))
                 Case LCase("Trl2")
                     strPayName = "國外差旅"
-                    objCtrlMoney = DB.BaseSql.DAT.BasePayVal.GetPayDtlTrlMoneyVal(intDefYear, SplitUnitKeys(strUnitKey))
+                    dblOthVisaMoney = DB.BaseSql.DAT.BasePayVal.GetPayDtlTrlMoneyVal(intDefYear, SplitUnitKeys(strUnitKey))
                 Case LCase("STrl")
                     strPayName = "短差費"
                     strSqlTxt = " Select Sum(acpExtMoney) From actPayExtraTrl Where acmYear =" & intDefYear & " And acpExtNo In (" & strUnitKey & ")"
-                    objCtrlMoney = ToolsFun.MsDbFun.GetDbVal(strSqlTxt)
+                    dblOthVisaMoney = ToolsFun.MsDbFun.GetDbVal(strSqlTxt)
             End Select
 
-            Dim objOtherMoney = objCtrl2.GetVisaTotalMoney
-            If objCtrlMoney <> objOtherMoney Then
+            Dim dblVisaMoney = objCtrl2.GetVisaTotalMoney
+            If dblOthVisaMoney <> dblVisaMoney Then
                 If strM <> "" Then strM &= vbCrLf
-                strM &= strPayName & "資料總金額($" & Format(objCtrlMoney, "#,0") & ")，與報支總金額($" & Format(objOtherMoney, "#,0") & ")不相符，請確認金額。"
+                strM &= strPayName & "資料總金額($" & Format(dblOthVisaMoney, "#,0") & ")，與報支總金額($" & Format(dblVisaMoney, "#,0") & ")不相符，請確認金額。"
             End If
         End If
 

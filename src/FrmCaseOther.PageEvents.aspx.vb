@@ -215,17 +215,17 @@ Partial Public Class FrmCaseOther
 
         '========================
         If IsPostBack = False Then
-            Dim PageControllerName As String
+            Dim strPayName As String
             Call GetOtherUnitData()
             Select Case LCase(strDefKidNum)
                 Case LCase("Extra")
-                    PageControllerName = "值班費"
+                    strPayName = "值班費"
                 Case LCase("Trl1")
-                    PageControllerName = "國內差旅"
+                    strPayName = "國內差旅"
                 Case LCase("Trl2")
-                    PageControllerName = "國外差旅"
+                    strPayName = "國外差旅"
                 Case LCase("STrl")
-                    PageControllerName = "短差費"
+                    strPayName = "短差費"
             End Select
 
             ' The month number is used directly as the item index. For example, month 5 selects
@@ -342,10 +342,10 @@ Partial Public Class FrmCaseOther
             Dim strTmp As String
             strTmp = objCtrl1.GetAcmTopWordNum
             If strTmp <> "" Then
-                Dim TopWordNum As CheckBox
-                TopWordNum = CType(FindControl("CBAddVisa"), CheckBox)
-                If Not TopWordNum Is Nothing Then
-                    TopWordNum.Checked = True
+                Dim objCBAddVisa As CheckBox
+                objCBAddVisa = CType(FindControl("CBAddVisa"), CheckBox)
+                If Not objCBAddVisa Is Nothing Then
+                    objCBAddVisa.Checked = True
                 End If
             End If
         End If

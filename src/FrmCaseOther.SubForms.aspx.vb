@@ -35,8 +35,8 @@ Partial Public Class FrmCaseOther
         AddHandler objCtrl2.SetBtnStatusByVisaMoneyLeft, AddressOf SetBtnEnabledByVisaMoney
         ' PlaceHolder6 is optional in the markup. If it is absent, or loading the payee control
         ' throws, objCtrl6 stays Nothing and the page carries on without it.
-        Dim plOfficer As PlaceHolder = FindControl("PlaceHolder6")
-        If Not plOfficer Is Nothing Then
+        Dim myPlaceHolder As PlaceHolder = FindControl("PlaceHolder6")
+        If Not myPlaceHolder Is Nothing Then
             Try
                 objTmpCtrl6 = LoadControl("..\AppCtrls\CtrlsPay\UCPayName.ascx")
             Catch ex As Exception
@@ -44,20 +44,20 @@ Partial Public Class FrmCaseOther
             End Try
             If Not objTmpCtrl6 Is Nothing Then
                 objCtrl6 = CType(objTmpCtrl6, UCPayName)
-                plOfficer.Controls.Add(objCtrl6)
+                myPlaceHolder.Controls.Add(objCtrl6)
             End If
         End If
         ' The document sub-form is loaded only when strDefKidNum equals "Other", ignoring case.
         ' strDefKidNum must be set before InitComplete; if it is Nothing, LCase gives "" and the
         ' control is skipped.
         If LCase(strDefKidNum) = LCase("Other") Then
-            plOfficer = FindControl("PlaceHolder7")
-            If Not plOfficer Is Nothing Then
+            myPlaceHolder = FindControl("PlaceHolder7")
+            If Not myPlaceHolder Is Nothing Then
                 Try
                     objTmpCtrl7 = LoadControl("..\AppCtrlOfficial\UCActMainDoc.ascx")
                     objCtrl7 = objTmpCtrl7
                     If Not objCtrl7 Is Nothing Then
-                        plOfficer.Controls.Add(objCtrl7)
+                        myPlaceHolder.Controls.Add(objCtrl7)
                     End If
                 Catch ex As Exception
                     objTmpCtrl7 = Nothing
@@ -65,28 +65,28 @@ Partial Public Class FrmCaseOther
                 End Try
             End If
         End If
-        plOfficer = FindControl("PlaceHolder8")
-        If Not plOfficer Is Nothing Then
+        myPlaceHolder = FindControl("PlaceHolder8")
+        If Not myPlaceHolder Is Nothing Then
             Try
                 objTmpCtrl8 = LoadControl("..\AppCtrlInformDep\UCInformDep.ascx")
                 objCtrl8 = objTmpCtrl8
                 If Not objCtrl8 Is Nothing Then
-                    plOfficer.Controls.Add(objCtrl8)
+                    myPlaceHolder.Controls.Add(objCtrl8)
                 End If
             Catch ex As Exception
                 objTmpCtrl8 = Nothing
                 objCtrl8 = Nothing
             End Try
         End If
-        plOfficer = FindControl("PlaceHolder9")
-        If Not plOfficer Is Nothing Then
+        myPlaceHolder = FindControl("PlaceHolder9")
+        If Not myPlaceHolder Is Nothing Then
             Try
                 ' If the load or the cast fails, both fields are reset to Nothing. Code that uses
                 ' objCtrl9 has to allow for that.
                 objTmpCtrl9 = LoadControl("..\AppCtrlGrpItem\CtrlPayGrpItemData.ascx")
                 objCtrl9 = CType(objTmpCtrl9, CtrlPayGrpItemData)
                 If Not objCtrl9 Is Nothing Then
-                    plOfficer.Controls.Add(objCtrl9)
+                    myPlaceHolder.Controls.Add(objCtrl9)
                 End If
             Catch ex As Exception
                 objTmpCtrl9 = Nothing

@@ -28,7 +28,7 @@ Partial Public Class FrmCaseOther
 
             Dim intAcmNo As Integer        '資金控制編號
             Dim strSQLstring As String
-            Dim strIsey As String
+            Dim strDepPassDate As String
             Dim strAcmUnitPassFlagDate As String
             Dim strDtlDate As String
 
@@ -36,7 +36,7 @@ Partial Public Class FrmCaseOther
             intAcmNo = objCtrl1.GetAcmNo '取得主檔之資金控制編號
 
             strSQLstring = ""
-            strIsey = ""
+            strDepPassDate = ""
             strDtlDate = ""
             ' A case passed before keeps its pass date, which the box's tooltip holds as "user｜date".
             If CBAcmUnitPassFlag.ToolTip.IndexOf("｜") > 0 Then
@@ -48,18 +48,18 @@ Partial Public Class FrmCaseOther
             If CBAcmUnitPassFlag.Checked Then  '同一撥款單多需上傳項目部份已通過
 
                 If Trim(strDtlDate) <> "" Then
-                    strIsey = StrToDate(strDtlDate, 0)  '取得日期
+                    strDepPassDate = StrToDate(strDtlDate, 0)  '取得日期
                 End If
 
                 ' A missing date falls back to today's date.
-                If strIsey = "" Then '若同一撥款單多需上傳項目部份已通過日尚未設定則
-                    strIsey = CStr(System.DateTime.Today.Date)          '以當時作業時間為同一撥款單多需上傳項目部份已通過日
+                If strDepPassDate = "" Then '若同一撥款單多需上傳項目部份已通過日尚未設定則
+                    strDepPassDate = CStr(System.DateTime.Today.Date)          '以當時作業時間為同一撥款單多需上傳項目部份已通過日
                 End If
 
             End If
 
             ' Unchecked clears the pass date; checked keeps the resolved date.
-            strAcmUnitPassFlagDate = IIf(Not CBAcmUnitPassFlag.Checked, "", strIsey) '取得同一撥款單多需上傳項目部份已通過日
+            strAcmUnitPassFlagDate = IIf(Not CBAcmUnitPassFlag.Checked, "", strDepPassDate) '取得同一撥款單多需上傳項目部份已通過日
 
             '主檔
             UpdateAcmUnitPassFlag("actMain", intDefYear, intAcmNo, IIf(CBAcmUnitPassFlag.Checked, "1", "0"), strAcmUnitPassFlagDate, strLoginUserName, 0, -1, -1, strSQLstring, parCn, parSqlCm, parSqlTrans, Nothing)

@@ -313,12 +313,12 @@ Partial Public Class FrmCysalinOther
         ' itself; otherwise the caller owns them.
         Dim blnCloseConn As Boolean = DB.BaseSql.DAT.BaseFun.ChecMSDbCon(parSqlCm, parSqlTrans, parCn)
 
-        Dim intKidNum As Integer
+        Dim intAcmNo As Integer
         Dim strAccPassDate As String
         Dim objCtrl As System.Web.UI.WebControls.TextBox
         Dim strAccPassMemo As String
         Try
-            intKidNum = objCtrl1.GetAcmNo
+            intAcmNo = objCtrl1.GetAcmNo
 
             objCtrl = FindControl("TBAcmPassMemo")
             If objCtrl IsNot Nothing Then strAccPassMemo = objCtrl.Text
@@ -352,11 +352,11 @@ Partial Public Class FrmCysalinOther
             If strSentFlag = "1" Then DB.ActToOldAcc.BIZ.PayVisaToAccData.DeleteAccVisaData(intDefYear, objCtrl1.GetAcmNo, , , intDefYear, "1", , , parSqlCm, parCn, parSqlTrans)
 
             '更新actPay的會計確認Flag、會計確認日期 
-            DB.BaseSql.DAT.BasePayMDL.UpdateAccPassFlag("actPay", intDefYear, intKidNum, intDefYear, 1, IIf(CBAccPassFlag.Checked, "1", "0"), strAccPassDate, , , strAccPassMemo, strLoginUserName, , , parCn, parSqlCm, parSqlTrans)
+            DB.BaseSql.DAT.BasePayMDL.UpdateAccPassFlag("actPay", intDefYear, intAcmNo, intDefYear, 1, IIf(CBAccPassFlag.Checked, "1", "0"), strAccPassDate, , , strAccPassMemo, strLoginUserName, , , parCn, parSqlCm, parSqlTrans)
             '更新actMain的processChief、會計確認Flag、會計確認日期 
             '判斷actMain.acmUnitPassFlag有無被加註"(代)"
-            If CBAcmUnitPassFlag.ToolTip.Replace("｜", "") = "" Then DB.BaseSql.DAT.BaseAct.UpdateAcmUnitPassFlag("actMain", intDefYear, intKidNum, IIf(CBAcmUnitPassFlag.Checked, "1", "0"), strAccPassDate, strLoginUserName & "-(代)", , , , , parCn, parSqlCm, parSqlTrans)
-            DB.BaseSql.DAT.BaseAct.UpdateAccPassFlag("actMain", intDefYear, intKidNum, IIf(CBAccPassFlag.Checked, "1", "0"), strAccPassDate, strLoginUserName, , , , strAccPassMemo, parCn, parSqlCm, parSqlTrans)
+            If CBAcmUnitPassFlag.ToolTip.Replace("｜", "") = "" Then DB.BaseSql.DAT.BaseAct.UpdateAcmUnitPassFlag("actMain", intDefYear, intAcmNo, IIf(CBAcmUnitPassFlag.Checked, "1", "0"), strAccPassDate, strLoginUserName & "-(代)", , , , , parCn, parSqlCm, parSqlTrans)
+            DB.BaseSql.DAT.BaseAct.UpdateAccPassFlag("actMain", intDefYear, intAcmNo, IIf(CBAccPassFlag.Checked, "1", "0"), strAccPassDate, strLoginUserName, , , , strAccPassMemo, parCn, parSqlCm, parSqlTrans)
             '提供會計是否更新項目審核狀態欄位寫入動作， 2008/10/01
             DB.BaseSql.DAT.BasePayMDL.UpdateMyFinalFlag(intDefYear, objCtrl1.GetAcmWordNum, IIf(CBAccPassFlag.Checked, "1", "0"), objCtrl1.GetPassDate, Nothing, "12", parSqlCm, parCn, parSqlTrans)
 

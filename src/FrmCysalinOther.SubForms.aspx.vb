@@ -43,12 +43,12 @@ Partial Class FrmCysalinOther
         AddHandler objCtrl2.SetBtnStatusByVisaMoneyLeft, AddressOf SetBtnEnabledByVisaMoney ' 根據代墊款剩餘金額來判斷是否可以新增/刪除
         '===============================================================================
         '會計業務請款部分:[其他-代支]
-        Dim placeHolderPayDoc As PlaceHolder
-        placeHolderPayDoc = FindControl("PlaceHolder6")
+        Dim myPlaceHolder As PlaceHolder
+        myPlaceHolder = FindControl("PlaceHolder6")
 
         ' A missing placeholder or a failed LoadControl leaves the page without this sub-form
         ' rather than failing. The error is discarded.
-        If Not placeHolderPayDoc Is Nothing Then
+        If Not myPlaceHolder Is Nothing Then
             Try
                 objTmpCtrl6 = Me.LoadControl("..\AppCtrls\CtrlsPay\UCPayName.ascx")
             Catch ex As Exception
@@ -57,7 +57,7 @@ Partial Class FrmCysalinOther
 
             If Not objTmpCtrl6 Is Nothing Then
                 objCtrl6 = objTmpCtrl6
-                placeHolderPayDoc.Controls.Add(objCtrl6)
+                myPlaceHolder.Controls.Add(objCtrl6)
             End If
         End If
 
@@ -66,15 +66,15 @@ Partial Class FrmCysalinOther
         '註：一般出差沒有附件
 
         If LCase(strDefKidNum) = LCase("TOther") Then
-            placeHolderPayDoc = FindControl("PlaceHolder7")
+            myPlaceHolder = FindControl("PlaceHolder7")
 
-            If Not placeHolderPayDoc Is Nothing Then
+            If Not myPlaceHolder Is Nothing Then
                 Try
                     objTmpCtrl7 = Me.LoadControl("..\AppCtrlOfficial\UCActMainDoc.ascx") '會計業務附件
                     objCtrl7 = objTmpCtrl7
 
                     If Not objCtrl7 Is Nothing Then
-                        placeHolderPayDoc.Controls.Add(objCtrl7)
+                        myPlaceHolder.Controls.Add(objCtrl7)
                     End If
                 Catch ex As Exception
                     objTmpCtrl7 = Nothing
@@ -86,15 +86,15 @@ Partial Class FrmCysalinOther
 
         '===============================================================================
         '通知部門：
-        placeHolderPayDoc = FindControl("PlaceHolder8")
+        myPlaceHolder = FindControl("PlaceHolder8")
 
-        If Not placeHolderPayDoc Is Nothing Then
+        If Not myPlaceHolder Is Nothing Then
             Try
                 objTmpCtrl8 = Me.LoadControl("..\AppCtrlInformDep\UCInformDep.ascx")
                 objCtrl8 = objTmpCtrl8
 
                 If Not objCtrl8 Is Nothing Then
-                    placeHolderPayDoc.Controls.Add(objCtrl8)
+                    myPlaceHolder.Controls.Add(objCtrl8)
                 End If
             Catch ex As Exception
                 objTmpCtrl8 = Nothing
@@ -104,15 +104,15 @@ Partial Class FrmCysalinOther
 
         '=======================================================================
         '群組：
-        placeHolderPayDoc = FindControl("PlaceHolder9")
+        myPlaceHolder = FindControl("PlaceHolder9")
 
-        If Not placeHolderPayDoc Is Nothing Then
+        If Not myPlaceHolder Is Nothing Then
             Try
                 objTmpCtrl9 = Me.LoadControl("..\AppCtrlGrpItem\CtrlPayGrpItemData.ascx")
                 objCtrl9 = objTmpCtrl9
 
                 If Not objCtrl9 Is Nothing Then
-                    placeHolderPayDoc.Controls.Add(objCtrl9)
+                    myPlaceHolder.Controls.Add(objCtrl9)
                 End If
             Catch ex As Exception
                 objTmpCtrl9 = Nothing

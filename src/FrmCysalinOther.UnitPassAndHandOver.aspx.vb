@@ -27,7 +27,7 @@ Partial Class FrmCysalinOther
         Dim booTempTrans As Boolean = DB.BaseSql.DAT.BaseFun.ChecMSDbCon(parSqlCm, parSqlTrans, parCn)
 
         Try
-            Dim strAcmNo As Integer = objCtrl1.GetAcmNo
+            Dim intAcmNo As Integer = objCtrl1.GetAcmNo
             Dim strStrUnitKey As String = "", strDepDate As String = ""
             Dim strDepPassDate As String = ""
             ' A case already passed keeps its pass date (the ToolTip's "user｜date" of the row shown).
@@ -48,14 +48,14 @@ Partial Class FrmCysalinOther
 
             '更新支出單位核64結帳
             '2015/07/03 修正廠商核結時，將單位核結也一併更新
-            DB.BaseSql.DAT.BaseAct.UpdateAcmUnitPassFlag("actMain", intDefYear, strAcmNo, _
+            DB.BaseSql.DAT.BaseAct.UpdateAcmUnitPassFlag("actMain", intDefYear, intAcmNo, _
                                                          IIf(CBAcmUnitPassFlag.Checked, "1", "0"), strDepPassDate, _
                                                          strLoginUserName, _
                                                          0, _
                                                          -1, -1, _
                                                          strStrUnitKey, parCn, parSqlCm, parSqlTrans, Nothing)
             '更新請款單位核64結帳
-            DB.BaseSql.DAT.BasePayMDL.UpdateAcpUnitPassFlag("actPay", intDefYear, strAcmNo, _
+            DB.BaseSql.DAT.BasePayMDL.UpdateAcpUnitPassFlag("actPay", intDefYear, intAcmNo, _
                                                             IIf(CBAcmUnitPassFlag.Checked, "1", "0"), strDepPassDate, _
                                                             strLoginUserName, _
                                                             -1, _
