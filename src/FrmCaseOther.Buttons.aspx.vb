@@ -336,7 +336,7 @@ Partial Public Class FrmCaseOther
         If Not objChk Is Nothing Then
             ' Only "1" pre-checks the box. Any other non-empty default leaves it unchecked but
             ' still locked by BtnAddStatus.
-            If If(strDefAcvPrePayFlag, "") = "1" Then objChk.Checked = True
+            If strDefAcvPrePayFlag = "1" Then objChk.Checked = True
         End If
 
         '--------------------------------------------------------

@@ -53,7 +53,7 @@ Partial Public Class FrmCaseOther
     Private Sub ChkActDataInCash()
         Dim strMsg As String
 
-        strMsg = DB.ActComFun.DAT.ActDataStatus.ChkActDataInCash(intDefYear, Val(objCtrl1.GetAcmNo), intDefYear, 1, strDefUserLevel)
+        strMsg = DB.ActComFun.DAT.ActDataStatus.ChkActDataInCash(intDefYear, objCtrl1.GetAcmNo, intDefYear, 1, strDefUserLevel)
 
         If Not (strModFlag = "2" Or strModFlag = "3") Then
             If strMsg <> "" Then

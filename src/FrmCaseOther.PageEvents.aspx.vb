@@ -125,7 +125,7 @@ Partial Public Class FrmCaseOther
         ' This is a case-insensitive substring test, so "Trl1", "Trl2" and "STrl" all hide these
         ' four check boxes.
         If LCase(strDefKidNum).Contains(LCase("Trl")) Then
-            strSentFlag = Val(0)
+            strSentFlag = "0"
 
             '差旅費程式主單元要把此項隱藏起來
             Dim chkBox As System.Web.UI.WebControls.CheckBox
@@ -339,9 +339,7 @@ Partial Public Class FrmCaseOther
         End If
 
         If ViewState("strWorkStatus") <> "add" AndAlso ViewState("strWorkStatus") <> "edit" Then  '因為增加狀態帳單號碼還不存在所以不會找到資料
-            Dim strTmp As String
-            strTmp = objCtrl1.GetAcmTopWordNum
-            If strTmp <> "" Then
+            If objCtrl1.GetAcmTopWordNum <> "" Then
                 Dim objCBAddVisa As CheckBox
                 objCBAddVisa = CType(FindControl("CBAddVisa"), CheckBox)
                 If Not objCBAddVisa Is Nothing Then
@@ -377,12 +375,10 @@ Partial Public Class FrmCaseOther
 
         BtnPrint1.Attributes.Add("onclick", "fnCallReportMenu('" & strPrintOnClick02 & "');")
 
-        Dim tmpOnClick As String
         Dim btnPayDtlData As System.Web.UI.HtmlControls.HtmlInputButton
         btnPayDtlData = CType(FindControl("BtnPayDtlData"), HtmlInputButton)
         If Not btnPayDtlData Is Nothing Then
-            tmpOnClick = "fnCallPayDtlDialog('" & strPrintOnClick02 & "');"
-            btnPayDtlData.Attributes.Add("onclick", tmpOnClick)
+            btnPayDtlData.Attributes.Add("onclick", "fnCallPayDtlDialog('" & strPrintOnClick02 & "');")
         End If
 
         ' objCtrl1 and objCtrl2 are not null-checked here, so both must exist on every request.

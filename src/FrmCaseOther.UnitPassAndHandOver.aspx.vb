@@ -126,7 +126,7 @@ Partial Public Class FrmCaseOther
         ' Each key gets its own parameter so the IN list is bound, not concatenated. Example:
         ' three keys give "@acpExtNo0, @acpExtNo1, @acpExtNo2".
         For intIdx As Integer = 0 To lstUnitKeys.Count - 1
-            lstParamNames.Add("@acpExtNo" & CStr(intIdx))
+            lstParamNames.Add("@acpExtNo" & intIdx)
         Next
         Dim strUnitKeyParams As String = String.Join(", ", lstParamNames.ToArray())
 
@@ -138,24 +138,24 @@ Partial Public Class FrmCaseOther
             ' Detail rows now linked to this payment are unlinked first, then only the listed
             ' keys are linked. Running the two statements in the other order would make the
             ' clearing undo the new links.
-            strSQL = " Update actPayDtlExtra Set acmNo= Null, acmNo1=Null, acpPayYear=Null, acpPayNo=Null" & vbCrLf & "                   Where acmYear=" & CStr(parAcmYear) & " And  acmNo=" & CStr(parAcmNo) & " And acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                        And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
+            strSQL = " Update actPayDtlExtra Set acmNo= Null, acmNo1=Null, acpPayYear=Null, acpPayNo=Null" & vbCrLf & "                   Where acmYear=" & parAcmYear & " And  acmNo=" & parAcmNo & " And acmNo1=" & parAcmNo1 & vbCrLf & "                        And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
             ' When parUpdateFlag is False, or no key is listed, the rows are only unlinked.
             If parUpdateFlag AndAlso lstUnitKeys.Count > 0 Then
-                strSQL = strSQL & "; Update actPayDtlExtra Set acmNo=" & CStr(parAcmNo) & ", acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                       , acpPayYear=" & parAcpPayYear & ", acpPayNo=" & parAcpPayNo & vbCrLf _
-                    & "                   Where acmYear=" & CStr(parAcmYear) & " And acpExtNo In (" & strUnitKeyParams & ")"
+                strSQL = strSQL & "; Update actPayDtlExtra Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & vbCrLf & "                       , acpPayYear=" & parAcpPayYear & ", acpPayNo=" & parAcpPayNo & vbCrLf _
+                    & "                   Where acmYear=" & parAcmYear & " And acpExtNo In (" & strUnitKeyParams & ")"
             End If
 
         ElseIf (strKindNum = LCase("Travel") OrElse strKindNum = LCase("Trl1") OrElse strKindNum = LCase("Trl2")) Then
-            strSQL = " Update actPayDtlTrl Set acmNo= Null, acvNo=Null, acmNo1=Null, acvNo1=Null, acpPayYear=Null, acpPayNo=Null, acvSubNo=Null " & vbCrLf & "                   Where acmYear=" & CStr(parAcmYear) & " And  acmNo=" & CStr(parAcmNo) & " And acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                        And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
+            strSQL = " Update actPayDtlTrl Set acmNo= Null, acvNo=Null, acmNo1=Null, acvNo1=Null, acpPayYear=Null, acpPayNo=Null, acvSubNo=Null " & vbCrLf & "                   Where acmYear=" & parAcmYear & " And  acmNo=" & parAcmNo & " And acmNo1=" & parAcmNo1 & vbCrLf & "                        And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
             If parUpdateFlag AndAlso lstUnitKeys.Count > 0 Then
-                strSQL = strSQL & "; Update actPayDtlTrl Set acmNo=" & CStr(parAcmNo) & ", acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                       , acpPayYear=" & parAcpPayYear & ", acpPayNo=" & parAcpPayNo & vbCrLf _
-                    & "                   Where acmYear=" & CStr(parAcmYear) & " And acpExtNo In (" & strUnitKeyParams & ")"
+                strSQL = strSQL & "; Update actPayDtlTrl Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & vbCrLf & "                       , acpPayYear=" & parAcpPayYear & ", acpPayNo=" & parAcpPayNo & vbCrLf _
+                    & "                   Where acmYear=" & parAcmYear & " And acpExtNo In (" & strUnitKeyParams & ")"
             End If
 
         ElseIf (strKindNum = LCase("STrl")) Then
-            strSQL = " Update actPayDtlExtraTrl Set acmNo= Null, acmNo1=Null, acpPayYear=Null, acpPayNo=Null" & vbCrLf & "                   Where acmYear=" & CStr(parAcmYear) & " And  acmNo=" & CStr(parAcmNo) & " And acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                        And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
+            strSQL = " Update actPayDtlExtraTrl Set acmNo= Null, acmNo1=Null, acpPayYear=Null, acpPayNo=Null" & vbCrLf & "                   Where acmYear=" & parAcmYear & " And  acmNo=" & parAcmNo & " And acmNo1=" & parAcmNo1 & vbCrLf & "                        And  acpPayYear=" & parAcpPayYear & " And acpPayNo=" & parAcpPayNo & vbCrLf
             If parUpdateFlag AndAlso lstUnitKeys.Count > 0 Then
-                strSQL = strSQL & "; Update actPayDtlExtraTrl Set acmNo=" & CStr(parAcmNo) & ", acmNo1=" & CStr(parAcmNo1) & vbCrLf & "                       , acpPayYear=" & parAcpPayYear & " , acpPayNo=" & parAcpPayNo & vbCrLf & "                   Where acmYear=" & CStr(parAcmYear) & " And acpExtNo In (" & strUnitKeyParams & ")"
+                strSQL = strSQL & "; Update actPayDtlExtraTrl Set acmNo=" & parAcmNo & ", acmNo1=" & parAcmNo1 & vbCrLf & "                       , acpPayYear=" & parAcpPayYear & " , acpPayNo=" & parAcpPayNo & vbCrLf & "                   Where acmYear=" & parAcmYear & " And acpExtNo In (" & strUnitKeyParams & ")"
             End If
 
         End If
@@ -228,6 +228,6 @@ Partial Public Class FrmCaseOther
     ''' </summary>
     Private Sub UpdateAcmReadyFlag()
         '檢查資金控制是否已可撥付經費
-        Call UpdatePayReadyFlag("actPayStage", "actPay", intDefYear, Trim(objCtrl1.GetAcmNo), 0, 0, intDefYear, 1, 0, Nothing, Nothing, Nothing)
+        Call UpdatePayReadyFlag("actPayStage", "actPay", intDefYear, objCtrl1.GetAcmNo, 0, 0, intDefYear, 1, 0, Nothing, Nothing, Nothing)
     End Sub
 End Class

@@ -10,7 +10,7 @@ Partial Public Class FrmCysalinOther
 
     Private Sub ChkActDataInCash()
         Dim strTmp As String
-        strTmp = DB.ActComFun.DAT.ActDataStatus.ChkActDataInCash(intDefYear, CInt(Val(objCtrl1.GetAcmNo)), intDefYear, 1, CInt(strDefUserLevel))
+        strTmp = DB.ActComFun.DAT.ActDataStatus.ChkActDataInCash(intDefYear, objCtrl1.GetAcmNo, intDefYear, 1, CInt(strDefUserLevel))
 
         If strModFlag <> "2" AndAlso strModFlag <> "3" Then
             If strTmp <> "" Then

@@ -300,7 +300,7 @@ Partial Public Class FrmCysalinOther
                    & "           , (Select count(*) From actPayVisa PVD Where PVD.acmYear=M.acmYear And (PVD.acmNo=M.acmNo Or PVD.acmNoPrv=M.acmNo)  ) As PCnt " & vbCrLf _
                    & "       From actMain M " & vbCrLf _
                    & "               Left Join actMainProd MP On MP.acmYear=M.acmYear And MP.acmNo=M.acmNo And MP.acmNo1=0  " & vbCrLf _
-                   & "           Where M.acmYear= " & intDefYear & " And M.acmNo=" & Val(objCtrl1.GetAcmNo)
+                   & "           Where M.acmYear= " & intDefYear & " And M.acmNo=" & objCtrl1.GetAcmNo
 
             Dim chkDT As DataTable = MsDbFun.GetDbTable(strSql, Nothing, Nothing, Nothing, -1)
             If chkDT.Rows.Count > 0 Then

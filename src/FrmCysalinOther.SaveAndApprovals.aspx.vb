@@ -260,11 +260,11 @@ Partial Public Class FrmCysalinOther
                     If LCase(objTbl.Rows(i)("acmKidNum") & "") = LCase(strDefKidNum) Then
                         TBFindSql.Value = ""
                         If strLoadSortDepFlag = 0 Then
-                            DDLSortDep.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(DDLSortDep.Items, CStr(objTbl.Rows(i)("acmWorkUnitNo") & ""))
+                            DDLSortDep.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(DDLSortDep.Items, objTbl.Rows(i)("acmWorkUnitNo") & "")
                         Else
-                            DDLSortDep.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(DDLSortDep.Items, CStr(objTbl.Rows(i)("acmBgtUnitNo") & ""))
+                            DDLSortDep.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(DDLSortDep.Items, objTbl.Rows(i)("acmBgtUnitNo") & "")
                         End If
-                        DDLSortMonth.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(DDLSortMonth.Items, CStr(objTbl.Rows(i)("acmMonth") & ""))
+                        DDLSortMonth.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(DDLSortMonth.Items, objTbl.Rows(i)("acmMonth") & "")
                         ' PassFlag comes from acmPassFlag in mode 2 and from acmUnitPassFlag
                         ' otherwise, as chosen in the SELECT.
                         DDLSortAccPassFlag.SelectedIndex = ToolsFun.WebDDListFun.FindIdx(DDLSortAccPassFlag.Items, IIf((objTbl.Rows(i)("PassFlag") & "") = "1", "1", "0"))

@@ -212,7 +212,7 @@ Partial Class FrmCysalinOther
 
     '更新付現際結案碼
     Private Sub UpdateAcmReadyFlag()
-        DB.BaseSql.DAT.BaseAct.UpdatePayReadyFlag("actPayStage", "actPay", intDefYear, Trim(objCtrl1.GetAcmNo),
+        DB.BaseSql.DAT.BaseAct.UpdatePayReadyFlag("actPayStage", "actPay", intDefYear, objCtrl1.GetAcmNo,
                                    0, 0, intDefYear, 1, 0, Nothing, Nothing, Nothing)
     End Sub
 #End Region
