@@ -182,9 +182,9 @@ Public Class FrmCaseSubApply
         End If
 
 
-        If objCtrl2 IsNot Nothing Then CType(objCtrl2, AppCtrls.UCActMainProd).SetDefAcmNo1 = intCurValue
-        If objCtrl3 IsNot Nothing Then CType(objCtrl3, AppCtrls.UCProdApply).SetDefAcmNo1 = intCurValue
-        If objCtrl4 IsNot Nothing Then CType(objCtrl4, AppCtrls.UCActVisa1).SetDefAcmNo1 = intCurValue
+        If objCtrl2 IsNot Nothing Then objCtrl2.SetDefAcmNo1 = intCurValue
+        If objCtrl3 IsNot Nothing Then objCtrl3.SetDefAcmNo1 = intCurValue
+        If objCtrl4 IsNot Nothing Then objCtrl4.SetDefAcmNo1 = intCurValue
 
 
         If objCtrl7 IsNot Nothing Then
@@ -765,9 +765,7 @@ Public Class FrmCaseSubApply
 
                 .intCtrlAcmNo1 = intAcmNo1
                 .intCtrlAcpPayYear = intDefYear
-                Dim intAcpPayNo As Integer = GetTmpPayNo(Val(TBAcmWordNum.ToolTip), intAcmNo1)
-
-                objCtrl7.intCtrlAcpPayNo = intAcpPayNo
+                objCtrl7.intCtrlAcpPayNo = GetTmpPayNo(Val(TBAcmWordNum.ToolTip), intAcmNo1)
                 .intCtrlAcpPayNo1 = 0
 
                 .strCtrlMenuCode = strMenuID
@@ -1253,8 +1251,7 @@ Public Class FrmCaseSubApply
 
         Dim intPreAcmNo As Integer = IIf(IsNumeric(TBAcmWordNum.ToolTip) = True, Val(TBAcmWordNum.ToolTip), 0)
         If intPreAcmNo > 0 Then
-            Dim result = VerifyRule01(Sys.BusinessLayer.Info.SysSessions.default_Year, intPreAcmNo)
-            If Not result Then
+            If Not VerifyRule01(Sys.BusinessLayer.Info.SysSessions.default_Year, intPreAcmNo) Then
                 ToolsFun.WebMsgFun.Show("此筆動支不可進行再簽。原因為決標或報支階段已經有資料存在。")
                 Exit Sub
             End If
@@ -1318,9 +1315,7 @@ Public Class FrmCaseSubApply
                 .strCtrlAtkCode = strAtkCodeForTmpPay
 
                 .intCtrlAcpPayYear = intDefYear
-                Dim intAcpPayNo As Integer = GetTmpPayNo(Val(TBAcmWordNum.ToolTip), intAcmNo1)
-
-                objCtrl7.intCtrlAcpPayNo = intAcpPayNo
+                objCtrl7.intCtrlAcpPayNo = GetTmpPayNo(Val(TBAcmWordNum.ToolTip), intAcmNo1)
                 .intCtrlAcpPayNo1 = 0
 
                 .AddData()
