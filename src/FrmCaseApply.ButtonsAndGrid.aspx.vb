@@ -449,12 +449,12 @@ Partial Class FrmCaseApply
         Dim dt As DataTable
 
         If strModFlag = "5" Then
-            dt = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth = Nothing Or parEMonth = Nothing, DDLSortMonth.SelectedValue, parEMonth), Nothing, IIf(parBgtUnitNo <> Nothing, parBgtUnitNo, DDLSortDep.SelectedValue), parField, FrmSearch.FindWhere(TBFindSql.Value), TBOrderTxt.Value)
+            dt = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth = Nothing, DDLSortMonth.SelectedValue, parEMonth), Nothing, IIf(parBgtUnitNo <> Nothing, parBgtUnitNo, DDLSortDep.SelectedValue), parField, FrmSearch.FindWhere(TBFindSql.Value), TBOrderTxt.Value)
         Else
             If strLoadSortDepFlag = 0 Then
-                dt = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth = Nothing Or parEMonth = Nothing, DDLSortMonth.SelectedValue, parEMonth), IIf(parBgtUnitNo <> Nothing, parBgtUnitNo, DDLSortDep.SelectedValue), Nothing, parField, FrmSearch.FindWhere(TBFindSql.Value), TBOrderTxt.Value)
+                dt = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth = Nothing, DDLSortMonth.SelectedValue, parEMonth), IIf(parBgtUnitNo <> Nothing, parBgtUnitNo, DDLSortDep.SelectedValue), Nothing, parField, FrmSearch.FindWhere(TBFindSql.Value), TBOrderTxt.Value)
             Else
-                dt = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth = Nothing Or parEMonth = Nothing, DDLSortMonth.SelectedValue, parEMonth), Nothing, IIf(parBgtUnitNo <> Nothing, parBgtUnitNo, DDLSortDep.SelectedValue), parField, FrmSearch.FindWhere(TBFindSql.Value), TBOrderTxt.Value)
+                dt = LoadGrid1Data(parAcmNo, parAcmWordNum, parSMonth, IIf(parEMonth = Nothing, DDLSortMonth.SelectedValue, parEMonth), Nothing, IIf(parBgtUnitNo <> Nothing, parBgtUnitNo, DDLSortDep.SelectedValue), parField, FrmSearch.FindWhere(TBFindSql.Value), TBOrderTxt.Value)
             End If
         End If
         DataGrid1.DataSource = dt

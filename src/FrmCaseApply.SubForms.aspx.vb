@@ -68,8 +68,7 @@ Partial Public Class FrmCaseApply
             ' An empty flag leaves the unit fields as they were.
             If TBOtherUnitFlag.Value <> "" Then
                 Dim strFlag As String() = TBOtherUnitFlag.Value.Split("&"c)
-                Dim mlng As Integer = UBound(strFlag)
-                For mintI As Integer = 0 To mlng Step 1
+                For mintI As Integer = 0 To UBound(strFlag) Step 1
                     If LCase(Split(strFlag(mintI), "=")(0)) = "acmno" Then
                     ElseIf LCase(Split(strFlag(mintI), "=")(0)) = LCase("acmyear") Then
                         intUnitAcmYear = CInt(Split(strFlag(mintI), "=")(1))
