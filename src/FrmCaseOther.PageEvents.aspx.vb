@@ -257,8 +257,6 @@ Partial Public Class FrmCaseOther
         ' This runs on every request, not only on first load, so the other-unit data is reapplied
         ' after postbacks.
         Call SetOtherUnitData()
-        If ViewState("strWorkStatus") = "add" OrElse ViewState("strWorkStatus") = "edit" Then
-        End If
 
         Call SetAllCtrlVariable(, 1)
         TBModFlag.Value = strModFlag

@@ -9,7 +9,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
 
@@ -18,7 +18,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents TablePass As Global.System.Web.UI.HtmlControls.HtmlTable
 
@@ -27,7 +27,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents LBPassDate As Global.System.Web.UI.WebControls.Label
 
@@ -36,7 +36,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents TBAcmPassDate As Global.System.Web.UI.WebControls.TextBox
 
@@ -45,7 +45,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents CBAcmUnitPassFlag As Global.System.Web.UI.WebControls.CheckBox
 
@@ -54,7 +54,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents CBSecrearyFlag As Global.System.Web.UI.WebControls.CheckBox
 
@@ -63,7 +63,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents CBAccPassFlag As Global.System.Web.UI.WebControls.CheckBox
 
@@ -72,7 +72,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents CBAllowanceFlag As Global.System.Web.UI.WebControls.CheckBox
 
@@ -81,7 +81,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents CBSeparateFlag As Global.System.Web.UI.WebControls.CheckBox
 
@@ -90,7 +90,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents CBEPayment As Global.System.Web.UI.WebControls.CheckBox
 
@@ -99,7 +99,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents CBDocFlag As Global.System.Web.UI.WebControls.CheckBox
 
@@ -108,7 +108,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents CBAutoTempPay As Global.System.Web.UI.WebControls.CheckBox
 
@@ -117,7 +117,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents CBAutoBid As Global.System.Web.UI.WebControls.CheckBox
 
@@ -126,7 +126,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents TBAcmWordNum As Global.System.Web.UI.WebControls.TextBox
 
@@ -135,7 +135,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents TBWordSubNum As Global.System.Web.UI.WebControls.TextBox
 
@@ -144,7 +144,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents TBAcmMarkDate As Global.System.Web.UI.WebControls.TextBox
 
@@ -153,7 +153,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents TBAcmMoney As Global.System.Web.UI.WebControls.TextBox
 
@@ -162,7 +162,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents PlaceHolder1 As Global.System.Web.UI.WebControls.PlaceHolder
 
@@ -171,7 +171,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents PlaceHolder4 As Global.System.Web.UI.WebControls.PlaceHolder
 
@@ -180,7 +180,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents PlaceHolder3 As Global.System.Web.UI.WebControls.PlaceHolder
 
@@ -189,7 +189,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents PlaceHolder2 As Global.System.Web.UI.WebControls.PlaceHolder
 
@@ -198,7 +198,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents PlaceHolder7 As Global.System.Web.UI.WebControls.PlaceHolder
 
@@ -207,7 +207,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents BtnAdd As Global.System.Web.UI.WebControls.Button
 
@@ -216,7 +216,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents BtnEdit As Global.System.Web.UI.WebControls.Button
 
@@ -225,7 +225,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents BtnDelete As Global.System.Web.UI.WebControls.Button
 
@@ -234,7 +234,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents BtnSave As Global.System.Web.UI.WebControls.Button
 
@@ -243,7 +243,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents BtnCancel As Global.System.Web.UI.WebControls.Button
 
@@ -252,7 +252,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents BtnSearch As Global.System.Web.UI.WebControls.Button
 
@@ -261,7 +261,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents BtnPrint1 As Global.System.Web.UI.HtmlControls.HtmlInputButton
 
@@ -270,7 +270,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents BtnPrint As Global.System.Web.UI.WebControls.Button
 
@@ -279,7 +279,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents TBSearchSql As Global.System.Web.UI.WebControls.TextBox
 
@@ -288,7 +288,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents TBFindSql As Global.System.Web.UI.HtmlControls.HtmlInputHidden
 
@@ -297,7 +297,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents TBOrderTxt As Global.System.Web.UI.HtmlControls.HtmlInputHidden
 
@@ -306,7 +306,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents TBModFlag As Global.System.Web.UI.HtmlControls.HtmlInputHidden
 
@@ -315,7 +315,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents DataGrid1 As Global.System.Web.UI.WebControls.DataGrid
 
@@ -324,7 +324,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents LBRecordCnt As Global.System.Web.UI.WebControls.Label
 
@@ -333,7 +333,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents DDLSortMonth As Global.System.Web.UI.WebControls.DropDownList
 
@@ -342,7 +342,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents DDLSortDep As Global.System.Web.UI.WebControls.DropDownList
 
@@ -351,7 +351,7 @@ Partial Public Class FrmCaseSubApply
     '''</summary>
     '''<remarks>
     '''自動產生的欄位。
-    '''修改為宣告欄位，移動檔案 Web.designer.vb 中的宣告。
+    '''修改此項，請將宣告從設計工具檔案移到程式碼後置檔案。
     '''</remarks>
     Protected WithEvents DDLSortPassFlag As Global.System.Web.UI.WebControls.DropDownList
 End Class
