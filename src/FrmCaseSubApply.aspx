@@ -11,7 +11,7 @@
       var e = window.event;
       if (e) { if (e.preventDefault) e.preventDefault(); e.returnValue = false; }
       var mod = "<%= strModFlag %>";
-      window.open("FrmSearch.aspx?mod=" + (mod == "2" ? "2" : mod) + "&stageflag=1", "FrmSearch", "width=720,height=420,resizable=yes");
+      window.open("FrmSearch.aspx?mod=" + mod + "&stageflag=1", "FrmSearch", "width=720,height=420,resizable=yes");
     }
     // Save turns itself off once its postback has started, so a second click cannot post the re-sign twice.
     function DisableAfterSubmit() {
