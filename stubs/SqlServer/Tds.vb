@@ -414,31 +414,31 @@ Public Class PayloadReader
                     Case Else : Return CLng(ULongLE(8))
                 End Select
             Case &H68 : Return ReadByte() <> 0
-            Case &H6D : Return If(n = 4, CObj(Value4()), CObj(Value8()))
+            Case &H6D : Return If(n = 4, CObj(ReadSingle()), CObj(ReadDouble()))
             Case &H6E, &H3C, &H7A                                          ' money: 1/10000 units
                 If n = 4 Then Return ReadInt() / 10000D
-                Dim hi = CLng(ReadInt()), lo = CLng(CUInt(ReadInt() And &HFFFFFFFFL))
+                Dim hi = CLng(ReadInt()), lo = ReadInt() And &HFFFFFFFFL
                 Return ((hi << 32) Or lo) / 10000D
             Case &H6F, &H3D, &H3A                                          ' datetime: days since 1900, 1/300 s
                 If n = 4 Then Return New DateTime(1900, 1, 1).AddDays(ReadUShort()).AddMinutes(ReadUShort())
                 Dim days = ReadInt()
-                Dim t300 = CLng(CUInt(ReadInt() And &HFFFFFFFFL))
+                Dim t300 = ReadInt() And &HFFFFFFFFL
                 Return New DateTime(1900, 1, 1).AddDays(days).AddTicks(CLng(Math.Round(t300 * 10000000.0 / 300)))
             Case &H24 : Return New Guid(Bytes(16))
         End Select
         Throw New NotSupportedException("parameter type 0x" & t.ToString("X2"))
     End Function
-    Private Function Value4() As Single
+    Private Function ReadSingle() As Single
         Pos += 4 : Return BitConverter.ToSingle(B, Pos - 4)
     End Function
-    Private Function Value8() As Double
+    Private Function ReadDouble() As Double
         Pos += 8 : Return BitConverter.ToDouble(B, Pos - 8)
     End Function
 End Class
 
 ' Builds a token stream (MS-TDS 2.2.7).
 Public Class TokenWriter
-    Public Shared ReadOnly Collation As Byte() = {&H9, &H4, &HD0, &H0, &H34} ' Latin1_General CI_AS (NVARCHAR only here)
+    Public Shared ReadOnly Collation As Byte() = {&H9, &H4, &HD0, &H0, &H34} ' SQL_Latin1_General_CP1_CI_AS (NVARCHAR only here)
     Private ReadOnly Ms As New MemoryStream
     Private ReadOnly W As New BinaryWriter(Ms)
 
