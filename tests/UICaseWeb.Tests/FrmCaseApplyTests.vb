@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-''' <summary>FrmCaseApply (簽案): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
+''' <summary>FrmCaseApply (簽案): each task through the page as a user runs it, then the rules the tasks rest on.</summary>
 Public Class FrmCaseApplyTests
     Private Const Clerk = "簽案申請", Supervisor = "簽案單位主管審核", Secretary = "簽案秘書室確認", Accounting = "簽案會計室審核"
 
@@ -25,10 +25,10 @@ Public Class FrmCaseApplyTests
                         " FROM (SELECT COALESCE(MAX(acmno), 0) + 1 AS n FROM actmain WHERE acmyear=@p0) s RETURNING acmno", Year, unit, month, money, unitPass, pass)("acmno"))
     End Function
 
-    ' ---- the jobs ----
+    ' ---- the tasks ----
 
     <Fact>
-    Public Sub Job1_OpenListsTheYearsCasesAndRefusesWithoutAMenuEntry()
+    Public Sub OpenListsTheYearsCasesAndRefusesWithoutAMenuEntry()
         Dim b = Browser.SignIn(1).OpenMenu(Clerk)
         Dim expected = Row("SELECT count(*) AS n FROM actmain WHERE acmyear=@p0 AND acmkidnum='Case' AND acmworkunitno='03' AND acmmonth<=@p1", Year, Date.Today.Month)("n")
         Assert.Equal(CInt(expected), Count(b))
@@ -38,7 +38,7 @@ Public Class FrmCaseApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job2_ListFiltersByMonthUnitAndPassStatePagesSortsAndShowsTheChosenCase()
+    Public Sub ListFiltersByMonthUnitAndPassStatePagesSortsAndShowsTheChosenCase()
         Browser.Rows("DELETE FROM actvisa WHERE acmyear=@p0 AND acvbgtdepcode='04'; DELETE FROM actmain WHERE acmyear=@p0 AND acmworkunitno='04'", Year)
         Dim nos = Enumerable.Range(1, 12).Select(Function(i) InsertCase("04", i Mod 3 + 1, 100 * i, "1", If(i <= 4, "1", "0"))).ToList()
         Browser.Rows("INSERT INTO actvisa (acmyear, acmno, acvno, acvbgtdepcode, acvplancode, codcodever, ouloutlaycode, acvmemo, acvmoney) VALUES (@p0, @p1, 1, '04', 'P01', 1, '2003', 'visa-line', 700)", Year, nos(6))
@@ -70,7 +70,7 @@ Public Class FrmCaseApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job3_FindJumpsToAWordNumberAndSearchFiltersThroughFrmSearch()
+    Public Sub FindJumpsToAWordNumberAndSearchFiltersThroughFrmSearch()
         Dim b = Browser.SignIn(1).OpenMenu(Clerk)
         Dim subject = Tag()
         Dim no = AddCase(b, subject, 500)
@@ -87,7 +87,7 @@ Public Class FrmCaseApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job4_AddSavesTheCaseAndItsSubFormsInOneGo()
+    Public Sub AddSavesTheCaseAndItsSubFormsInOneGo()
         Dim b = Browser.SignIn(1).OpenMenu(Clerk)
         Dim nextNo = CInt(Row("SELECT COALESCE(MAX(acmno), 0) + 1 AS n FROM actmain WHERE acmyear=@p0", Year)("n"))
         b.Click("BtnAdd")
@@ -128,7 +128,7 @@ Public Class FrmCaseApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job5_EditSavesTheChangesAndCancelReturnsToTheSavedCase()
+    Public Sub EditSavesTheChangesAndCancelReturnsToTheSavedCase()
         ' A case of an earlier month sits in the list (every month up to the chosen one) before the new one.
         If Date.Today.Month > 1 Then InsertCase("03", Date.Today.Month - 1, 5)
         Dim b = Browser.SignIn(1).OpenMenu(Clerk)
@@ -155,7 +155,7 @@ Public Class FrmCaseApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job6_DeleteRemovesTheCaseItsSubFormsAndItsAutomaticBidAndPayment()
+    Public Sub DeleteRemovesTheCaseItsSubFormsAndItsAutomaticBidAndPayment()
         Dim b = Browser.SignIn(2).OpenMenu(Clerk)
         Dim no = AddCase(b, Tag(), 800, Sub(x)
                                               x.Check("CBAutoBid") : x.Check("CBAutoTempPay")
@@ -171,7 +171,7 @@ Public Class FrmCaseApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job7_ApprovalsSetAndClearTheirFlagsAlongTheChain()
+    Public Sub ApprovalsSetAndClearTheirFlagsAlongTheChain()
         Dim no = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 700)
         Dim b = Browser.SignIn(3).OpenMenu(Supervisor)
         Find(b, no)
@@ -198,7 +198,7 @@ Public Class FrmCaseApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job8_HandOverOpensAddWithTheHandedAmountAndLinksTheTransferRecord()
+    Public Sub HandOverOpensAddWithTheHandedAmountAndLinksTheTransferRecord()
         Browser.Rows("UPDATE actmaintrl SET acmno=NULL WHERE acmyear=@p0 AND acmtrlno=1", Year)
         Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOver.aspx")
         Dim trlNo = CInt(b.Fields("txt_acmTrlNo"))
@@ -217,7 +217,7 @@ Public Class FrmCaseApplyTests
         Assert.Equal("", b.Fields("TBOtherUnitFlag"))
     End Sub
 
-    ' ---- the rules the jobs rest on ----
+    ' ---- the rules the tasks rest on ----
 
     <Fact>
     Public Sub TheAccountingOfficeCannotPassACaseWhoseLinesDoNotAddUpToItsMoney()

@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>FrmCaseBid (決標): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
+''' <summary>FrmCaseBid (決標): each task through the page as a user runs it, then the rules the tasks rest on.</summary>
 Public Class FrmCaseBidTests
     Private Const Entry = "決標登錄", Accounting = "決標會計室結案"
 
@@ -51,10 +51,10 @@ Public Class FrmCaseBidTests
         Return CDec(Row("SELECT COALESCE(SUM(gbgmoney), 0) AS m FROM gbgtbudget WHERE bgtyear=@p0 AND acmno=@p1 AND plncode=@p2 AND bgtmonth=@p3", Year, no, plan, Date.Today.Month)("m"))
     End Function
 
-    ' ---- the jobs ----
+    ' ---- the tasks ----
 
     <Fact>
-    Public Sub Job1_OpenListsTheCasesAndReSignsWithTheirAwardsByMonthAndUnitPagedAndSortedAndShowsTheChosenRow()
+    Public Sub OpenListsTheCasesAndReSignsWithTheirAwardsByMonthAndUnitPagedAndSortedAndShowsTheChosenRow()
         AssertRefusedWithoutMenuEntry(Browser.SignIn(1), "FrmCaseBid")
         Dim nos = Enumerable.Range(1, 11).Select(Function(i) InsertCase(100 * i)).ToList()
         InsertReSign(nos(10), 1, 40)
@@ -95,7 +95,7 @@ Public Class FrmCaseBidTests
     End Sub
 
     <Fact>
-    Public Sub Job2_FindGoesToTheCaseOrItsReSignAndSearchFiltersThroughFrmSearch()
+    Public Sub FindGoesToTheCaseOrItsReSignAndSearchFiltersThroughFrmSearch()
         Dim memo = Tag()
         Dim no = InsertCase(500)
         InsertReSign(no, 1, 60) : InsertReSign(no, 2, 80)
@@ -119,7 +119,7 @@ Public Class FrmCaseBidTests
     End Sub
 
     <Fact>
-    Public Sub Job3_AddEditCancelAndDeleteAnAwardOrAreRefusedWithoutPowerOverTheFundingUnit()
+    Public Sub AddEditCancelAndDeleteAnAwardOrAreRefusedWithoutPowerOverTheFundingUnit()
         Dim no = InsertCase(800, lines:={("03", "P01", "2051", 500), ("03", "P02", "3030", 300)})
         Dim b = Find(Browser.SignIn(1).OpenMenu(Entry), WordNum(no))
         b.Click("BtnAdd")
@@ -155,7 +155,7 @@ Public Class FrmCaseBidTests
     End Sub
 
     <Fact>
-    Public Sub Job4_ClosingGivesTheLeftoverBackToTheBudgetAndReopeningOrDeletingTakesItOutUnlessTheLineWouldBeOverspent()
+    Public Sub ClosingGivesTheLeftoverBackToTheBudgetAndReopeningOrDeletingTakesItOutUnlessTheLineWouldBeOverspent()
         Dim plan = Tag()
         Browser.Rows("INSERT INTO bgtbudget (bgtyear, bgtdepcode, plncode, codcodever, ouloutlaycode, bgtmonth, bgtmoney) VALUES (@p0, '03', @p1, 1, '2051', 1, 1000)", Year, plan)
         Dim no = InsertCase(1000, lines:={("03", plan, "2051", 1000)})
@@ -190,7 +190,7 @@ Public Class FrmCaseBidTests
         Assert.Equal((0, 0D), (Pages.Rows("actmain2", no), Leftover(no, plan)))
     End Sub
 
-    ' ---- the rules the jobs rest on ----
+    ' ---- the rules the tasks rest on ----
 
     <Fact>
     Public Sub AnAwardCannotExceedTheApprovedMoneyLeftAndAClosedAwardLocksTheRowForTheClerk()

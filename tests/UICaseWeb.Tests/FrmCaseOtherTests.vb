@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>FrmCaseOther (報支): each job through the page as a user runs it, then the rules the jobs rest on; Job4, Job7 and the rules both payment pages share are in PayPageTests.</summary>
+''' <summary>FrmCaseOther (報支): each task through the page as a user runs it, then the rules the tasks rest on; editing, cancelling and deleting, the procurement kind and the rules both payment pages share are in PayPageTests.</summary>
 Public Class FrmCaseOtherTests
     Inherits PayPageTests
     Private Const Clerk = "其他報支", Supervisor = "其他報支單位主管審核", Accounting = "其他報支會計室審核", Own = "其他報支(本人)"
@@ -9,10 +9,10 @@ Public Class FrmCaseOtherTests
         MyBase.New("UCActMain", "UCActPayVisa", "Other", Clerk, "採購報支")
     End Sub
 
-    ' ---- the jobs ----
+    ' ---- the tasks ----
 
     <Fact>
-    Public Sub Job1_OpenListsTheYearsCasesOfTheKindFilteredPagedSortedAndShowsTheChosenOne()
+    Public Sub OpenListsTheYearsCasesOfTheKindFilteredPagedSortedAndShowsTheChosenOne()
         AssertRefusedWithoutMenuEntry(Browser.SignIn(4), "FrmCaseOther")
         Browser.Rows("DELETE FROM actmain WHERE acmyear=@p0 AND acmworkunitno='01'", Year)
         Dim nos = Enumerable.Range(1, 12).Select(Function(i) InsertCase("01", i Mod 3 + 1, 100 * i, If(i <= 4, "1", "0"))).ToList()
@@ -44,7 +44,7 @@ Public Class FrmCaseOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job2_FindByWordNumberAndSearchThroughFrmSearch()
+    Public Sub FindByWordNumberAndSearchThroughFrmSearch()
         Dim b = Browser.SignIn(1).OpenMenu(Clerk)
         Dim subject = Tag()
         Dim no = AddCase(b, subject, 300)
@@ -70,7 +70,7 @@ Public Class FrmCaseOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job3_AddSavesTheCaseItsPaymentLinesAndPayeesInOneGo()
+    Public Sub AddSavesTheCaseItsPaymentLinesAndPayeesInOneGo()
         Dim b = Browser.SignIn(1).OpenMenu(Clerk)
         Dim nextNo = CInt(Row("SELECT COALESCE(MAX(acmno), 0) + 1 AS n FROM actmain WHERE acmyear=@p0", Year)("n"))
         b.Click("BtnAdd")
@@ -98,7 +98,7 @@ Public Class FrmCaseOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job5_UnitAndAccountingPassSetAndClearTheirFlagsAndTheOldAccountingRows()
+    Public Sub UnitAndAccountingPassSetAndClearTheirFlagsAndTheOldAccountingRows()
         Dim no = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 600)
         Dim b = Find(Browser.SignIn(3).OpenMenu(Supervisor), no)
         b.Check("CBAcmUnitPassFlag") : b.PostBack("CBAcmUnitPassFlag")
@@ -142,7 +142,7 @@ Public Class FrmCaseOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job6_HandOverStartsAddWithTheAmountAndLinksTheHandedRows()
+    Public Sub HandOverStartsAddWithTheAmountAndLinksTheHandedRows()
         Browser.Rows("UPDATE actpaydtlextra SET acmno=NULL, acmno1=NULL, acppayyear=NULL, acppayno=NULL WHERE acmyear=@p0", Year)
         Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx")
         b.Fields("CBLRecord$0") = "E001" : b.Fields("CBLRecord$1") = "E002"
@@ -173,7 +173,7 @@ Public Class FrmCaseOtherTests
         Assert.Empty(Browser.Rows("SELECT * FROM actpaydtlextra WHERE acmyear=@p0 AND acmno=@p1", Year, no))
     End Sub
 
-    ' ---- the rules the jobs rest on ----
+    ' ---- the rules the tasks rest on ----
 
     <Fact>
     Public Sub SaveChecksAnswerWithTheirMessagesAndKeepTheNewCase()

@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>FrmCaseSubApply (再簽): each job through the page as a user runs it, then the rules the jobs rest on.</summary>
+''' <summary>FrmCaseSubApply (再簽): each task through the page as a user runs it, then the rules the tasks rest on.</summary>
 Public Class FrmCaseSubApplyTests
     Private Const Entry = "再簽申請", UnitAcc = "再簽單位會計審核", Supervisor = "再簽主管審核", Accounting = "再簽會計室審核"
 
@@ -45,10 +45,10 @@ Public Class FrmCaseSubApplyTests
         Return CInt(Row("SELECT COALESCE(MAX(acmno1), 0) AS n FROM actmain1 WHERE acmyear=@p0 AND acmno=@p1", Year, CInt(Current(b)))("n"))
     End Function
 
-    ' ---- the jobs ----
+    ' ---- the tasks ----
 
     <Fact>
-    Public Sub Job1_OpenRefusesWithoutAMenuEntryAndListsTheUsersCasesByMonthAndPassStateAndShowsTheChosenOnesReSigns()
+    Public Sub OpenRefusesWithoutAMenuEntryAndListsTheUsersCasesByMonthAndPassStateAndShowsTheChosenOnesReSigns()
         Dim other = InsertCase("A002", 50)
         Dim later = InsertCase("A001", 70, month:=2)
         Dim mine = Enumerable.Range(1, 11).Select(Function(i) InsertCase("A001", 100 * i)).ToList()
@@ -86,7 +86,7 @@ Public Class FrmCaseSubApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job2_FindGoesToTheWordNumberOrItsReSignAndSearchFiltersThroughFrmSearch()
+    Public Sub FindGoesToTheWordNumberOrItsReSignAndSearchFiltersThroughFrmSearch()
         Dim memo = Tag()
         Dim no = InsertCase("A001", 500)
         InsertReSign(no, 1, 40, memo:=memo) : InsertReSign(no, 2, 60)
@@ -109,7 +109,7 @@ Public Class FrmCaseSubApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job3_AddWritesTheReSignWithItsAutomaticBidAndPaymentOrIsRefusedOnceTheCaseHasLaterStages()
+    Public Sub AddWritesTheReSignWithItsAutomaticBidAndPaymentOrIsRefusedOnceTheCaseHasLaterStages()
         Dim no = InsertCase("A001", 800)
         Dim b = Browser.SignIn(1).OpenMenu(Entry)
         Assert.Equal(no.ToString(), Current(b))
@@ -149,7 +149,7 @@ Public Class FrmCaseSubApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job4_EditSavesCancelKeepsAndDeleteRemovesTheReSignWithItsAutomaticRows()
+    Public Sub EditSavesCancelKeepsAndDeleteRemovesTheReSignWithItsAutomaticRows()
         Dim no = InsertCase("A001", 900)
         Dim b = Browser.SignIn(1).OpenMenu(Entry)
         Assert.Equal(1, AddReSign(b, 100, Sub(x) x.Check("CBAutoBid")))
@@ -182,7 +182,7 @@ Public Class FrmCaseSubApplyTests
     End Sub
 
     <Fact>
-    Public Sub Job5_ApprovalsSetAndClearTheirFlagsOnTheReSignItsBidAndPaymentAndItsReadyFlag()
+    Public Sub ApprovalsSetAndClearTheirFlagsOnTheReSignItsBidAndPaymentAndItsReadyFlag()
         Dim no = InsertCase("A001", 700)
         Dim b = Browser.SignIn(1).OpenMenu(Entry)
         AddReSign(b, 150, Sub(x)
@@ -228,7 +228,7 @@ Public Class FrmCaseSubApplyTests
         Assert.Equal("1|李主任-(代)", Vals(ReSign(plain, 1), "acmunitpassflag", "acmunitpassuser"))
     End Sub
 
-    ' ---- the rules the jobs rest on ----
+    ' ---- the rules the tasks rest on ----
 
     <Fact>
     Public Sub AnApprovedLaterStageOrLockedReSignCannotBeEditedOrDeletedByTheApplicant()

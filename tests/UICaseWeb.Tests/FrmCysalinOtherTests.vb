@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>FrmCysalinOther (其他-代支): each job through the page as a user runs it, then the rules the jobs rest on; Job4, Job7 and the rules both payment pages share are in PayPageTests.</summary>
+''' <summary>FrmCysalinOther (其他-代支): each task through the page as a user runs it, then the rules the tasks rest on; editing, cancelling and deleting, the procurement kind and the rules both payment pages share are in PayPageTests.</summary>
 Public Class FrmCysalinOtherTests
     Inherits PayPageTests
     Private Const Clerk = "其他代支", Supervisor = "其他代支單位主管審核", Secretary = "其他代支秘書室確認", Accounting = "其他代支會計室審核"
@@ -9,10 +9,10 @@ Public Class FrmCysalinOtherTests
         MyBase.New("UCOtherMain", "UCOtherVisa", "TOther", Clerk, "採購代支")
     End Sub
 
-    ' ---- the jobs ----
+    ' ---- the tasks ----
 
     <Fact>
-    Public Sub Job1_OpenListsTheYearsCasesOfTheKindFilteredPagedSortedAndShowsTheChosenOne()
+    Public Sub OpenListsTheYearsCasesOfTheKindFilteredPagedSortedAndShowsTheChosenOne()
         AssertRefusedWithoutMenuEntry(Browser.SignIn(4), "FrmCysalinOther")
         Browser.Rows("DELETE FROM actmain WHERE acmyear=@p0 AND acmworkunitno='01' AND acmkidnum='TOther'", Year)
         Dim nos = Enumerable.Range(1, 11).Select(Function(i) InsertCase("01", i Mod 2 + 1, 100 * i, If(i <= 3, "1", "0"))).ToList()
@@ -42,7 +42,7 @@ Public Class FrmCysalinOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job2_FindByWordNumberAndSearchThroughFrmSearch()
+    Public Sub FindByWordNumberAndSearchThroughFrmSearch()
         Dim b = Browser.SignIn(1).OpenMenu(Clerk)
         Dim subject = Tag()
         Dim no = AddCase(b, subject, 300)
@@ -63,7 +63,7 @@ Public Class FrmCysalinOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job3_AddSavesTheCaseItsPaymentLinesAndPayeesInOneGo()
+    Public Sub AddSavesTheCaseItsPaymentLinesAndPayeesInOneGo()
         Dim b = Browser.SignIn(1).OpenMenu(Clerk)
         b.Click("BtnAdd")
         Dim no = CInt(Current(b))
@@ -88,7 +88,7 @@ Public Class FrmCysalinOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job5_UnitAndAccountingPassSetAndClearTheirFlagsAndTheOldAccountingRows()
+    Public Sub UnitAndAccountingPassSetAndClearTheirFlagsAndTheOldAccountingRows()
         Dim no = AddCase(Browser.SignIn(1).OpenMenu(Clerk), Tag(), 600)
         Dim b = Find(Browser.SignIn(3).OpenMenu(Supervisor), no)
         b.Check("CBAcmUnitPassFlag") : b.PostBack("CBAcmUnitPassFlag")
@@ -123,7 +123,7 @@ Public Class FrmCysalinOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job6_HandOverStartsAddWithTheAmountLinksTheHandedRowsAndDeleteFreesThem()
+    Public Sub HandOverStartsAddWithTheAmountLinksTheHandedRowsAndDeleteFreesThem()
         Dim linked = Function() Browser.Rows("SELECT concat_ws(' ', acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtlextratrl WHERE acmyear=@p0 AND acpextno='S001'", Year).Single()("x").ToString()
         Browser.Rows("UPDATE actpaydtlextratrl SET acmno=NULL, acmno1=NULL, acppayyear=NULL, acppayno=NULL WHERE acmyear=@p0", Year)
         Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx?page=FrmCysalinOther")
@@ -153,7 +153,7 @@ Public Class FrmCysalinOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job6_DeletingAHandedCaseOnALaterVisitFreesItsRows()
+    Public Sub DeletingAHandedCaseOnALaterVisitFreesItsRows()
         Dim linked = Function() Browser.Rows("SELECT concat_ws(' ', acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtlextra WHERE acmyear=@p0 AND acpextno='E002'", Year).Single()("x").ToString()
         Browser.Rows("UPDATE actpaydtlextra SET acmno=NULL, acmno1=NULL, acppayyear=NULL, acppayno=NULL WHERE acmyear=@p0", Year)
         Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx?page=FrmCysalinOther")
@@ -172,7 +172,7 @@ Public Class FrmCysalinOtherTests
     End Sub
 
     <Fact>
-    Public Sub Job6_HandedTravelRowsAreCheckedAgainstTheirTotalAndLinkedToTheCase()
+    Public Sub HandedTravelRowsAreCheckedAgainstTheirTotalAndLinkedToTheCase()
         Dim linked = Function() String.Join(",", Browser.Rows("SELECT concat_ws(' ', acmno, acmno1, acppayyear, acppayno) AS x FROM actpaydtltrl WHERE acmyear=@p0 AND acpextno='T001' ORDER BY apdno", Year).Select(Function(r) r("x").ToString()))
         Browser.Rows("UPDATE actpaydtltrl SET acmno=NULL, acvno=NULL, acmno1=NULL, acvno1=NULL, acppayyear=NULL, acppayno=NULL, acvsubno=NULL WHERE acmyear=@p0", Year)
         Dim b = Browser.SignIn(1).Open("/stubs/HandOver/HandOverOther.aspx?page=FrmCysalinOther")
@@ -191,7 +191,7 @@ Public Class FrmCysalinOtherTests
         Assert.Equal(",", linked())
     End Sub
 
-    ' ---- the rules the jobs rest on ----
+    ' ---- the rules the tasks rest on ----
 
     <Fact>
     Public Sub ApproversAddingACasePassItTheAccountingOfficeTheUnitPassOnBehalf()

@@ -4,7 +4,7 @@ Imports Xunit
 ''' <summary>
 ''' The payment pages' test classes (FrmCaseOther, FrmCysalinOther): their pages differ only in the IDs of the case's
 ''' main sub-form and of its payment lines, in the kind of their main menu entry and in the menu entries' names. The
-''' jobs and rules that read the same on both pages are here, run for each.
+''' tasks and rules that read the same on both pages are here, run for each.
 ''' </summary>
 Public MustInherit Class PayPageTests
     Private ReadOnly strMain, strVisa, strKind, strClerk, strProdMenu As String
@@ -61,10 +61,10 @@ Public MustInherit Class PayPageTests
         Assert.Equal(CaseRow(no)("acmpassdate"), CaseRow(no)("acmfinaldate"))
     End Sub
 
-    ' ---- the jobs both pages share ----
+    ' ---- the tasks both pages share ----
 
     <Fact>
-    Public Sub Job4_EditCancelAndDeleteAfterTwoConfirmations()
+    Public Sub EditCancelAndDeleteAfterTwoConfirmations()
         Dim b = Browser.SignIn(1).OpenMenu(strClerk)
         Dim no = AddCase(b, Tag(), 400)
         b.Click("BtnEdit")
@@ -92,7 +92,7 @@ Public MustInherit Class PayPageTests
     End Sub
 
     <Fact>
-    Public Sub Job7_ProdExShowsAndSavesTheProcurementAndProductSubForms()
+    Public Sub ProdExShowsAndSavesTheProcurementAndProductSubForms()
         Dim b = Browser.SignIn(1).OpenMenu(strProdMenu)
         Assert.Contains("display:block", b.Doc.GetElementbyId("UCProdApply_DGProd").ParentNode.ParentNode.OuterHtml)
         Dim no = AddCase(b, Tag(), 300, Sub(x)
